@@ -529,7 +529,7 @@ namespace Evrelio.MicroBasic.Simulator
                         {
                             str.Append((char)Read8());
                         }
-                        Console.Write(str.ToString());
+                        Console.Write("{0}", str.ToString());
                         break;
                     }
                 case DeviceCommand.PRINTVAL:
@@ -669,7 +669,7 @@ namespace Evrelio.MicroBasic.Simulator
                     {
                         int value = PopVar();
                         double sroot = Math.Round(Math.Sqrt(System.Convert.ToDouble(value)), 3) * 1000;
-                        PushVar((int)sroot);
+                        PushVar((int)Math.Round(sroot));
                         break;
                     }
                 case DeviceCommand.SIN:

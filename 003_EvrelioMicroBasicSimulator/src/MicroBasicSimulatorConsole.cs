@@ -48,6 +48,8 @@ namespace Evrelio.MicroBasic.Simulator
         /// </summary>
         public void WriteText(Color color, String format, params object[] args)
         {
+            if (IsDisposed)
+                return;
             WriteTextDelegate worker = new WriteTextDelegate(WriteTextMethod);
             this.Invoke(worker, color, format, args);
         }
