@@ -11,7 +11,7 @@ Partial Public Class Roborun
 
     Private isUpdatingFirmware As Boolean
 
-    Private TreeAliases As System.Collections.Specialized.StringDictionary
+    Private TreeAliases As New System.Collections.Specialized.StringDictionary
 
     Private ControlBoardType As String
     Private PowerBoardType As String

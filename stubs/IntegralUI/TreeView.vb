@@ -342,9 +342,11 @@ Namespace LidorSystems.IntegralUI.Lists
                 If node.Nodes.Count > 0 Then
                     Dim glyph As New Label
                     glyph.Text = IIf(node.Expanded, "-", "+")
+                    glyph.Font = New Font(FontFamily.GenericMonospace, 8)
+                    glyph.Padding = New Padding(0)
                     glyph.TextAlign = ContentAlignment.MiddleCenter
                     glyph.BorderStyle = BorderStyle.FixedSingle
-                    glyph.SetBounds(x + 2, 4, 11, 11)
+                    glyph.SetBounds(x + 1, 3, 14, 14)
                     glyph.Tag = node
                     AddHandler glyph.Click, AddressOf Glyph_Click
                     row.Controls.Add(glyph)
@@ -392,6 +394,11 @@ Namespace LidorSystems.IntegralUI.Lists
                 If n.Selected Then n.Selected = False
                 SelectNone(n.Nodes)
             Next
+        End Sub
+
+        Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+            MyBase.OnPaint(e)
+            ControlPaint.DrawBorder(e.Graphics, ClientRectangle, SystemColors.ControlDark, ButtonBorderStyle.Solid)
         End Sub
 
         Private Sub _contentPanel_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles _contentPanel.Resize

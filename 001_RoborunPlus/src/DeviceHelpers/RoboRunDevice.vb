@@ -554,6 +554,8 @@ Partial Public Class RoboRunDevice
       serialDevice.Parity = DeviceHelper.Parity
       serialDevice.StopBits = DeviceHelper.StopBits
       serialDevice.Handshake = DeviceHelper.Handshake
+      ' Under mono ReadExisting waits up to ReadTimeout (default: forever) when nothing arrived.
+      serialDevice.ReadTimeout = 0
 
       serialDevice.Open()
     Catch ex As Exception
@@ -646,6 +648,8 @@ Partial Public Class RoboRunDevice
     End If
 
     CloseCurrentPort()
+    ' A ping left unanswered must not count against the next connection.
+    Established = False
   End Sub
 
 #End Region

@@ -9,7 +9,7 @@ using Leadtools.ImageProcessing;
 using Leadtools.WinForms;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Rendering;
-using Lead.LeadManager;
+using static Lead.LeadManager;
 using DevComponents.DotNetBar.Controls;
 using Leadtools.Demos;
 

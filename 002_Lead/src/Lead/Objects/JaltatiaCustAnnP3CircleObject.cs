@@ -17,7 +17,7 @@ namespace Lead.Objects
     /// Custom object that employes IAnnRulerObject and draws a circle from 3 points.
     /// </summary>
     [Serializable]
-    public class JaltatiaCustAnnP3CircleObject : AnnObject, IAnnRulerObject
+    public class AnnP3CircleObject : AnnObject, IAnnRulerObject
     {
         // points
         [NonSerialized] protected AnnPoint _firstPoint;
@@ -30,7 +30,7 @@ namespace Lead.Objects
 
         [NonSerialized] protected AnnRulerObject _ruler;
 
-        public JaltatiaCustAnnP3CircleObject()
+        public AnnP3CircleObject()
             : base(true, true, true)
         {
             _firstPoint = AnnPoint.Empty;
@@ -47,7 +47,7 @@ namespace Lead.Objects
         /// <summary>
         /// Deserialization Constructor
         /// </summary>
-        protected JaltatiaCustAnnP3CircleObject(SerializationInfo info, StreamingContext context)
+        protected AnnP3CircleObject(SerializationInfo info, StreamingContext context)
             : base(info, context)
         {
             // These keys must match the ones written in GetObjectData. Renaming a key breaks

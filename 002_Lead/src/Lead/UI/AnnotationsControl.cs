@@ -33,7 +33,7 @@ namespace Lead.UI
         }
         // Private variables
         private string  _imageFileName = string.Empty;
-        private ImageSource _imageSource = null;
+        private ImageSource _imageSource = ImageSource.None;
         private ExtraInfo _extraInfo;
         LeadManager _leadManager;
         RasterImageViewer _viewer;

@@ -1,0 +1,199 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using Lead;
+using Lead.UI;
+using LeadExample;
+using Leadtools;
+using Leadtools.Annotations;
+using Leadtools.WinForms;
+using Xunit;
+
+namespace Lead.Tests
+{
+    /// <summary>
+    /// L1 (open an image as a document, its facts) and L8 (view modes) through LeadManager, with the
+    /// example window as the host.
+    /// </summary>
+    public class LeadManagerTests : IDisposable
+    {
+        readonly string _dir = Path.Combine(Path.GetTempPath(), "leadtests-" + Guid.NewGuid().ToString("N"));
+        readonly MainWindow _window;
+        readonly LeadManager _manager;
+
+        public LeadManagerTests()
+        {
+            Directory.CreateDirectory(_dir);
+            _window = new MainWindow();
+            _window.Show();
+            _manager = _window.getLeadManager();
+        }
+
+        public void Dispose()
+        {
+            _window.Dispose();
+            Directory.Delete(_dir, true);
+        }
+
+        /// <summary>
+        /// A w x h picture, red on the left half and blue on the right, saved at the given dpi.
+        /// </summary>
+        string MakeImage(string name, ImageFormat format, int w, int h, int dpi)
+        {
+            string file = Path.Combine(_dir, name);
+            using (Bitmap bmp = new Bitmap(w, h, PixelFormat.Format24bppRgb))
+            {
+                bmp.SetResolution(dpi, dpi);
+                using (Graphics g = Graphics.FromImage(bmp))
+                {
+                    g.FillRectangle(Brushes.Red, 0, 0, w / 2, h);
+                    g.FillRectangle(Brushes.Blue, w / 2, 0, w - w / 2, h);
+                }
+                bmp.Save(file, format);
+            }
+            return file;
+        }
+
+        /// <summary>
+        /// Runs the action and returns the text of the message box it shows (closing it), or null.
+        /// </summary>
+        static string MessageShownBy(Action action)
+        {
+            string text = null;
+            Timer timer = new Timer { Interval = 200 };
+            timer.Tick += delegate
+            {
+                foreach (Form form in Application.OpenForms)
+                {
+                    if (!form.Modal)
+                        continue;
+                    FieldInfo field = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
+                    text = field != null ? (string)field.GetValue(form) : form.Text;
+                    form.Close();
+                    timer.Stop();
+                    return;
+                }
+            };
+            timer.Start();
+            action();
+            timer.Stop();
+            return text;
+        }
+
+        [Fact]
+        public void Open_ShowsEachFormatAsDocumentWithItsFacts()
+        {
+            var cases = new[]
+            {
+                new { File = MakeImage("a.png", ImageFormat.Png, 64, 48, 96), Source = ImageSource.FileAll, Dpi = 96 },
+                new { File = MakeImage("b.jpg", ImageFormat.Jpeg, 80, 60, 300), Source = ImageSource.FileJpg, Dpi = 300 },
+                new { File = MakeImage("c.bmp", ImageFormat.Bmp, 33, 21, 72), Source = ImageSource.FileBmp, Dpi = 72 },
+                new { File = MakeImage("d.tif", ImageFormat.Tiff, 120, 90, 200), Source = ImageSource.FileTif, Dpi = 200 },
+            };
+            int opened = 0;
+            foreach (var c in cases)
+            {
+                _manager.FileOpenRecentDocument(c.File);
+                opened++;
+                Assert.Equal(opened, _window.OpenControls.Count);
+                AnnotationsControl doc = _manager.ActiveAnnotationsControl;
+                Assert.Same(_window.OpenControls[opened - 1], doc);
+                using (Bitmap bmp = new Bitmap(c.File))
+                {
+                    Assert.Equal(bmp.Width, _manager.getWidth());
+                    Assert.Equal(bmp.Height, _manager.getHeight());
+                }
+                Assert.Equal(c.Dpi, _manager.getDpi());
+                Assert.Equal(c.File, _manager.getImageFileName());
+                Assert.Equal(c.Source, doc.ImageSource);
+                // the caption is the path shortened to 22 characters, ending in the file name
+                Assert.True(doc.Text.Length <= 22 && doc.Text.EndsWith(Path.GetFileName(c.File)), doc.Text);
+                // the pixels are the file's: red on the left, blue on the right
+                RasterImage image = doc.getImage();
+                Color left = image.GetPixelColor(image.Height / 2, 2).ToGdiPlusColor();
+                Color right = image.GetPixelColor(image.Height / 2, image.Width - 3).ToGdiPlusColor();
+                Assert.True(left.R > 200 && left.B < 60, c.File + " left " + left);
+                Assert.True(right.B > 200 && right.R < 60, c.File + " right " + right);
+                // the container covers the image, for annotations in pixels
+                Assert.Equal(image.Width, (int)doc.Automation.Container.Bounds.Right);
+            }
+        }
+
+        [Fact]
+        public void Open_LoadsTheAnnotationsSavedBesideTheImage()
+        {
+            string file = MakeImage("e.png", ImageFormat.Png, 50, 40, 96);
+            _manager.FileOpenRecentDocument(file);
+            AnnContainer container = _manager.ActiveAnnotationsControl.Automation.Container;
+            AnnRectangleObject rect = new AnnRectangleObject();
+            rect.Bounds = new AnnRectangle(5, 6, 20, 10);
+            container.Objects.Add(rect);
+            new AnnCodecs().Save(_manager.GetAnnotationsFileName(file), container, AnnCodecsFormat.Xml, 1, AnnCodecsSavePageMode.Overwrite);
+            Assert.Equal(Path.Combine(_dir, "e.ann"), _manager.GetAnnotationsFileName(file));
+
+            _manager.FileOpenRecentDocument(file);
+            AnnContainer reopened = _manager.ActiveAnnotationsControl.Automation.Container;
+            Assert.NotSame(container, reopened);
+            Assert.Single(reopened.Objects);
+            Assert.Equal(20, ((AnnRectangleObject)reopened.Objects[0]).Bounds.Width);
+        }
+
+        [Fact]
+        public void Open_MissingOrNonImageFile_ShowsTheErrorAndOpensNothing()
+        {
+            string missing = Path.Combine(_dir, "missing.png");
+            string text = Path.Combine(_dir, "notes.png");
+            File.WriteAllText(text, "not an image");
+            foreach (string file in new[] { missing, text })
+            {
+                string message = MessageShownBy(() => _manager.FileOpenRecentDocument(file));
+                Assert.False(string.IsNullOrEmpty(message), file);
+                Assert.Empty(_window.OpenControls);
+                Assert.Null(_manager.ActiveAnnotationsControl);
+            }
+        }
+
+        [Fact]
+        public void View_SizeModesZoomAndInteractiveModes()
+        {
+            _manager.FileOpenRecentDocument(MakeImage("v.png", ImageFormat.Png, 400, 300, 96));
+            RasterImageViewer viewer = _manager.ActiveAnnotationsControl.Viewer;
+            Assert.Equal(RasterPaintSizeMode.Fit, viewer.SizeMode);   // a new document opens fitted
+
+            foreach (string mode in new[] { "Normal", "Fit", "FitAlways", "FitWidth", "Stretch" })
+            {
+                _manager.SizeMode(mode);
+                Assert.Equal(mode, viewer.SizeMode.ToString());
+                Assert.Equal(100, _manager.Zoom);
+            }
+
+            _manager.SizeMode("Normal");
+            _manager.Zoom = -1;
+            Assert.Equal(120, _manager.Zoom);
+            _manager.Zoom = -2;
+            Assert.Equal(100, _manager.Zoom);
+            _manager.Zoom = 250;
+            Assert.Equal(250, _manager.Zoom);
+            _manager.Zoom = 5000;                                   // clamped to the largest scale, 10.9f
+            Assert.InRange(_manager.Zoom, 1089, 1090);
+
+            _manager.InteractiveMode("Pan");
+            Assert.Equal(RasterViewerInteractiveMode.Pan, viewer.InteractiveMode);
+            Assert.Equal(Cursors.Hand, viewer.Cursor);
+            Assert.True(_manager.CheckEnabled("InteractiveModePan") == true);
+            _manager.InteractiveMode("MagnifyGlass");
+            Assert.Equal(RasterViewerInteractiveMode.MagnifyGlass, viewer.InteractiveMode);
+            _manager.InteractiveMode("None");
+            Assert.Equal(RasterViewerInteractiveMode.None, viewer.InteractiveMode);
+            Assert.True(_manager.CheckEnabled("InteractiveModePan") == false);
+
+            // the mode applies to documents opened later too
+            _manager.InteractiveMode("Pan");
+            _manager.FileOpenRecentDocument(MakeImage("w.png", ImageFormat.Png, 20, 20, 96));
+            Assert.Equal(RasterViewerInteractiveMode.Pan, _manager.ActiveAnnotationsControl.Viewer.InteractiveMode);
+        }
+    }
+}
