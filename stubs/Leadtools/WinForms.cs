@@ -418,22 +418,33 @@ namespace Leadtools.WinForms
         }
     }
 
-    /// <summary>The system clipboard, holding images as bitmaps.</summary>
+    /// <summary>The clipboard for images: the system clipboard where it works, else a copy kept in this process.</summary>
     public static class RasterClipboard
     {
-        public static bool IsReady { get { try { return Clipboard.ContainsImage(); } catch { return false; } } }
+        private static RasterImage _copy;
+        public static bool IsReady
+        {
+            get
+            {
+                if (_copy != null) return true;
+                try { return Clipboard.ContainsImage(); } catch { return false; }
+            }
+        }
         public static void Copy(IWin32Window owner, RasterImage image, RasterClipboardCopyFlags flags)
         {
             if (image == null) return;
-            using (Bitmap b = image.ToBitmap()) Clipboard.SetImage(b);
+            _copy = image.CloneAll();
+            try { using (Bitmap b = image.ToBitmap()) Clipboard.SetImage(b); } catch { }
         }
         public static RasterImage Paste(IWin32Window owner)
         {
-            using (System.Drawing.Image img = Clipboard.GetImage())
+            try
             {
-                if (img == null) return null;
-                using (Bitmap b = new Bitmap(img)) return new RasterImage(b);
+                using (System.Drawing.Image img = Clipboard.GetImage())
+                    if (img != null) using (Bitmap b = new Bitmap(img)) return new RasterImage(b);
             }
+            catch { }
+            return _copy == null ? null : _copy.CloneAll();
         }
     }
 

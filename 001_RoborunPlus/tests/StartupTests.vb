@@ -1,0 +1,39 @@
+''' <summary>
+''' R1: the main window is created and loaded as the application starts it (the joystick driver
+''' check, then Roborun), shows its four tabs with no controller attached, and the tab chosen
+''' when it closes is the one shown at the next start (SaveSettings -> user.config -> LoadSettings).
+''' </summary>
+Public Class StartupTests
+
+    <Xunit.Fact>
+    Public Sub MainWindowLoadsAndRestoresTheTabSavedOnClose()
+        ' Form1_Load lists <exe folder>/Trees; here the exe is the test host.
+        System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), "Trees"))
+        Dim joystickCheck As New RoborunPlus.frmJoystickConfig
+        joystickCheck.Dispose()
+
+        Dim form As RoborunPlus.Roborun = StartMainForm()
+        Xunit.Assert.Equal(New String() {"Configuration", "Run", "Console", "Scripting"},
+                           form.tabMain.TabPages.Cast(Of System.Windows.Forms.TabPage)().Select(Function(t) t.Text).ToArray())
+        Xunit.Assert.Equal("Disconnected", form.lblDeviceStatus.Text)
+        form.tabMain.SelectedTab = form.tabMain.TabPages(2)
+        form.Close()
+
+        Global.RoborunPlus.My.MySettings.Default.Reload()
+        Xunit.Assert.Equal(2, Global.RoborunPlus.My.MySettings.Default.StatupTabPage)
+        form = StartMainForm()
+        Try
+            Xunit.Assert.Equal("Console", form.tabMain.SelectedTab.Text)
+        Finally
+            form.tabMain.SelectedIndex = 0
+            form.Close()
+        End Try
+    End Sub
+
+    Private Function StartMainForm() As RoborunPlus.Roborun
+        Dim form As New RoborunPlus.Roborun
+        form.Show()
+        System.Windows.Forms.Application.DoEvents()
+        Return form
+    End Function
+End Class
