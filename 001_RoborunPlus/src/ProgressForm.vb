@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' Modal progress dialog for a BackgroundWorker. The caller sets Caption, Progress and Worker,
 ''' starts the worker and shows the dialog; its completion handler sets DialogResult and
@@ -7,12 +5,12 @@ Imports System.ComponentModel
 ''' </summary>
 Public Class ProgressForm
 
-    Private _worker As BackgroundWorker
-    Public Property Worker() As BackgroundWorker
+    Private _worker As System.ComponentModel.BackgroundWorker
+    Public Property Worker() As System.ComponentModel.BackgroundWorker
         Get
             Return _worker
         End Get
-        Set(ByVal value As BackgroundWorker)
+        Set(ByVal value As System.ComponentModel.BackgroundWorker)
             _worker = value
             btnCancel.Enabled = value IsNot Nothing AndAlso value.WorkerSupportsCancellation
         End Set

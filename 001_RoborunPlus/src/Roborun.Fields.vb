@@ -1,6 +1,3 @@
-Imports Evrelio.MicroBasic.Compiler.Common
-Imports RoborunPlus.TreeHelpers
-
 ' Declarations of Roborun that the designer parts and the code files use but that no part declared:
 ' the designer's control fields, the components container with its Dispose, and the code's fields.
 Partial Public Class Roborun
@@ -220,9 +217,9 @@ Partial Public Class Roborun
     Private isFormClosed As Boolean
     Private _treesPath As String
     Private changingBoard As Boolean
-    Private constantsList As CompilerConstantsList
-    Private controlBoardConfig As TreeConfig
-    Private powerBoardConfig As TreeConfig
+    Private constantsList As Evrelio.MicroBasic.Compiler.Common.CompilerConstantsList
+    Private controlBoardConfig As TreeHelpers.TreeConfig
+    Private powerBoardConfig As TreeHelpers.TreeConfig
     Private dlgKey As Integer?
     Private emulatorProcess As Process
     Private frmPinout As TreeHelpers.PinoutViewForm
@@ -230,8 +227,8 @@ Partial Public Class Roborun
     Private lastControlBoard As String
     Private lastPowerBoard As String
     Private lastRunDataReceived As Date
-    Private leftTreeListener As TreeCommandListener
-    Private rightTreeListener As TreeCommandListener
+    Private leftTreeListener As TreeHelpers.TreeCommandListener
+    Private rightTreeListener As TreeHelpers.TreeCommandListener
     Private lkLoadAliases As New Object
     Private objRevisionLock As New Object
     Private logoNumClicks As Integer

@@ -2,7 +2,9 @@
 ''' R2: RoboRunDevice finds the controller on its own (port scan, ENQ/ACK), parses its replies,
 ''' notices when it goes away and reconnects. Runs against the simulated controller in
 ''' stubs/SerialController, started here on /dev/ttyUSB90; needs LD_PRELOAD=...ptyshim.so (README).
+''' Runs alone: a main window open meanwhile would scan the ports and take the controller.
 ''' </summary>
+<Xunit.Collection("Serial port")>
 Public Class DeviceConnectionTests
     Private Const Link As String = "/dev/ttyUSB90"
     Private ReadOnly events As New Concurrent.ConcurrentQueue(Of String)
@@ -110,4 +112,8 @@ Public Class DeviceConnectionTests
         controller.StandardInput.WriteLine("q")
         If Not controller.WaitForExit(5000) Then controller.Kill()
     End Sub
+End Class
+
+<Xunit.CollectionDefinition("Serial port", DisableParallelization:=True)>
+Public Class SerialPortCollection
 End Class

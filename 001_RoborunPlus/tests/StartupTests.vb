@@ -1,3 +1,7 @@
+' The main form scans every serial port at load, so no test here may run beside another that has a
+' (simulated) controller on a port.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' R1: the main window is created and loaded as the application starts it (the joystick driver
 ''' check, then Roborun), shows its four tabs with no controller attached, and the tab chosen
@@ -7,8 +11,6 @@ Public Class StartupTests
 
     <Xunit.Fact>
     Public Sub MainWindowLoadsAndRestoresTheTabSavedOnClose()
-        ' Form1_Load lists <exe folder>/Trees; here the exe is the test host.
-        System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), "Trees"))
         Dim joystickCheck As New RoborunPlus.frmJoystickConfig
         joystickCheck.Dispose()
 
@@ -32,6 +34,10 @@ Public Class StartupTests
 
     Private Function StartMainForm() As RoborunPlus.Roborun
         Dim form As New RoborunPlus.Roborun
+        ' Form1_Load lists the tree files in <exe folder>/Trees; here the exe is the test host, so
+        ' the form is pointed at the Trees folder beside this test instead.
+        Dim trees As String = System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "Trees")).FullName
+        GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, trees & System.IO.Path.DirectorySeparatorChar)
         form.Show()
         System.Windows.Forms.Application.DoEvents()
         Return form

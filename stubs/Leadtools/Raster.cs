@@ -226,7 +226,7 @@ namespace Leadtools
         // ---- region (a rectangle or ellipse in image pixels) ----
         internal bool RegionIsEllipse;
         public bool HasRegion { get { return Region.HasValue; } }
-        public Rectangle GetRegionBounds(object xform) { return Region ?? Rectangle.Empty; }
+        public Rectangle GetRegionBounds(object xform) { return Region ?? new Rectangle(0, 0, _width, _height); }
         public void MakeRegionEmpty() { Region = null; OnChanged(); }
         internal void SetRegion(Rectangle r, bool ellipse)
         {
@@ -330,7 +330,8 @@ namespace Leadtools
         /// <summary>Draws the image into destRect.</summary>
         public void Paint(Graphics g, Rectangle destRect, RasterPaintProperties properties)
         {
-            using (Bitmap b = ToBitmap()) g.DrawImage(b, destRect);
+            // a copy: libgdiplus draws a LockBits-filled bitmap blank on a window at 1:1
+            using (Bitmap b = ToBitmap()) using (Bitmap c = new Bitmap(b)) g.DrawImage(c, destRect);
         }
     }
 }

@@ -346,10 +346,6 @@ namespace Leadtools.WinForms
             }
             base.OnMouseUp(e);
         }
-        protected override void OnMouseWheel(MouseEventArgs e)
-        {
-            if (_mode != RasterViewerInteractiveMode.None || ModifierKeys == Keys.None) base.OnMouseWheel(e);
-        }
         protected override void OnScroll(ScrollEventArgs se) { base.OnScroll(se); Invalidate(); }
 
         protected override void Dispose(bool disposing)
