@@ -1,7 +1,8 @@
 ''' <summary>
 ''' R2: RoboRunDevice finds the controller on its own (port scan, ENQ/ACK), parses its replies,
 ''' notices when it goes away and reconnects. Runs against the simulated controller in
-''' stubs/SerialController, started here on /dev/ttyUSB90; needs LD_PRELOAD=...ptyshim.so (README).
+''' stubs/SerialController, started here on /dev/ttyUSB90 (root); the project's run settings preload
+''' its ptyshim.so into the test host, so SerialPort can open the pseudo-terminal.
 ''' Runs alone: a main window open meanwhile would scan the ports and take the controller.
 ''' </summary>
 <Xunit.Collection("Serial port")>
@@ -91,7 +92,7 @@ Public Class DeviceConnectionTests
 
     Private Shared Function StartController() As Process
         Xunit.Assert.True(("" & Environment.GetEnvironmentVariable("LD_PRELOAD")).Contains("ptyshim.so"),
-                          "SerialPort needs LD_PRELOAD=<repo>/stubs/SerialController/bin/Debug/net48/ptyshim.so")
+                          "SerialPort needs LD_PRELOAD=<repo>/stubs/SerialController/bin/<config>/net48/ptyshim.so")
         Dim dir As New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until IO.Directory.Exists(IO.Path.Combine(dir.FullName, "stubs", "SerialController"))
             dir = dir.Parent

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using Lead;
@@ -39,22 +40,66 @@ namespace Lead.Tests
         }
 
         /// <summary>
-        /// A w x h picture, red on the left half and blue on the right, saved at the given dpi.
+        /// A w x h picture, red on the left half and blue on the right. GDI+ here writes no
+        /// resolution of its own choosing, so the dpi is set in the file's header afterwards.
         /// </summary>
         string MakeImage(string name, ImageFormat format, int w, int h, int dpi)
         {
             string file = Path.Combine(_dir, name);
+            MemoryStream ms = new MemoryStream();
             using (Bitmap bmp = new Bitmap(w, h, PixelFormat.Format24bppRgb))
             {
-                bmp.SetResolution(dpi, dpi);
                 using (Graphics g = Graphics.FromImage(bmp))
                 {
                     g.FillRectangle(Brushes.Red, 0, 0, w / 2, h);
                     g.FillRectangle(Brushes.Blue, w / 2, 0, w - w / 2, h);
                 }
-                bmp.Save(file, format);
+                bmp.Save(ms, format);
             }
+            byte[] b = ms.ToArray();
+            int ppm = (int)Math.Round(dpi / 0.0254);
+            if (format == ImageFormat.Bmp)          // BITMAPINFOHEADER pixels per metre
+            {
+                BitConverter.GetBytes(ppm).CopyTo(b, 38);
+                BitConverter.GetBytes(ppm).CopyTo(b, 42);
+            }
+            else if (format == ImageFormat.Jpeg)    // JFIF APP0: units 1 = dpi, then X and Y density
+                b = Patch(b, 13, new byte[] { 1, (byte)(dpi >> 8), (byte)dpi, (byte)(dpi >> 8), (byte)dpi });
+            else if (format == ImageFormat.Png)     // a pHYs chunk after IHDR
+            {
+                byte[] chunk = Concat(new byte[] { 0, 0, 0, 9 }, System.Text.Encoding.ASCII.GetBytes("pHYs"), BigEndian(ppm), BigEndian(ppm), new byte[] { 1 });
+                b = Concat(b.Take(33).ToArray(), chunk, BigEndian((int)Crc32(chunk, 4, 13)), b.Skip(33).ToArray());
+            }
+            else                                    // TIFF: the X/Y resolution rationals, unit inch
+            {
+                int ifd = BitConverter.ToInt32(b, 4);
+                for (int i = 0, n = BitConverter.ToUInt16(b, ifd); i < n; i++)
+                {
+                    int e = ifd + 2 + 12 * i, tag = BitConverter.ToUInt16(b, e);
+                    if (tag == 282 || tag == 283)
+                        Concat(BitConverter.GetBytes(dpi), BitConverter.GetBytes(1)).CopyTo(b, BitConverter.ToInt32(b, e + 8));
+                    else if (tag == 296)
+                        BitConverter.GetBytes((short)2).CopyTo(b, e + 8);
+                }
+            }
+            File.WriteAllBytes(file, b);
             return file;
+        }
+
+        static byte[] Patch(byte[] b, int at, byte[] bytes) { bytes.CopyTo(b, at); return b; }
+        static byte[] Concat(params byte[][] parts) { return parts.SelectMany(p => p).ToArray(); }
+        static byte[] BigEndian(int v) { return new[] { (byte)(v >> 24), (byte)(v >> 16), (byte)(v >> 8), (byte)v }; }
+
+        static uint Crc32(byte[] data, int start, int count)
+        {
+            uint crc = 0xFFFFFFFF;
+            for (int i = start; i < start + count; i++)
+            {
+                crc ^= data[i];
+                for (int k = 0; k < 8; k++)
+                    crc = (crc & 1) != 0 ? (crc >> 1) ^ 0xEDB88320 : crc >> 1;
+            }
+            return ~crc;
         }
 
         /// <summary>
@@ -159,7 +204,7 @@ namespace Lead.Tests
         [Fact]
         public void View_SizeModesZoomAndInteractiveModes()
         {
-            _manager.FileOpenRecentDocument(MakeImage("v.png", ImageFormat.Png, 400, 300, 96));
+            Assert.Null(MessageShownBy(() => _manager.FileOpenRecentDocument(MakeImage("v.png", ImageFormat.Png, 400, 300, 96))));
             RasterImageViewer viewer = _manager.ActiveAnnotationsControl.Viewer;
             Assert.Equal(RasterPaintSizeMode.Fit, viewer.SizeMode);   // a new document opens fitted
 

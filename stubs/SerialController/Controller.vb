@@ -12,7 +12,7 @@ Module Controller
     ' Channels per reading; what the stand-in's control unit and power unit have.
     Private ReadOnly Channels As New Dictionary(Of String, Integer) From {
         {"AI", 4}, {"AIC", 4}, {"PI", 4}, {"PIC", 4}, {"DI", 8}, {"D", 1}, {"DO", 1}, {"FS", 1}, {"FF", 1},
-        {"A", 2}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}}
+        {"A", 4}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}}
     Private Const DigitalOutputs As Integer = 4
 
     ' Constant lists for the script compiler (code = position; "-" = unused code).
@@ -347,6 +347,8 @@ Module Controller
                 ' The controller restarts into its USB loader: the serial link is silent for a while.
                 If Not confirmed Then Return "-"
                 dfuUntil = DateTime.Now.AddSeconds(5)
+                streamInterval = 0
+                Array.Clear(motor, 0, motor.Length)
             Case "SDIR"
                 Return String.Join(vbCr, sdFiles.Keys.Concat({"+"}))
             Case "SREAD"
