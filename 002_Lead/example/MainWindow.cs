@@ -254,7 +254,7 @@ namespace LeadExample
         public AnnFont getFont() { return new AnnFont(new FontFamily("Arial"), new AnnLength(10, AnnUnit.Point), FontStyle.Regular); }
         public Color getForeColor() { return Color.Yellow; }
         public int getDecimals() { return 2; }
-        public AnnUnit getUnit() { return _manager.Unit; }
+        public AnnUnit getUnit() { return AnnUnit.Micrometer; }
         public void canOpenGalleryFile(ThumbGallery tg, bool canOpen) { }
 
         public void saveThere(string fileName, RasterImageFormat format, int qualityFactor, bool saveAnnotations, bool saveExtraInfo)

@@ -5,7 +5,6 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
-using Lead;
 using Lead.UI;
 using LeadExample;
 using Leadtools;
@@ -48,12 +47,10 @@ namespace Lead.Tests
             string file = Path.Combine(_dir, name);
             MemoryStream ms = new MemoryStream();
             using (Bitmap bmp = new Bitmap(w, h, PixelFormat.Format24bppRgb))
+            using (Graphics g = Graphics.FromImage(bmp))
             {
-                using (Graphics g = Graphics.FromImage(bmp))
-                {
-                    g.FillRectangle(Brushes.Red, 0, 0, w / 2, h);
-                    g.FillRectangle(Brushes.Blue, w / 2, 0, w - w / 2, h);
-                }
+                g.FillRectangle(Brushes.Red, 0, 0, w / 2, h);
+                g.FillRectangle(Brushes.Blue, w / 2, 0, w - w / 2, h);
                 bmp.Save(ms, format);
             }
             byte[] b = ms.ToArray();
@@ -64,29 +61,33 @@ namespace Lead.Tests
                 BitConverter.GetBytes(ppm).CopyTo(b, 42);
             }
             else if (format == ImageFormat.Jpeg)    // JFIF APP0: units 1 = dpi, then X and Y density
-                b = Patch(b, 13, new byte[] { 1, (byte)(dpi >> 8), (byte)dpi, (byte)(dpi >> 8), (byte)dpi });
+                new byte[] { 1, (byte)(dpi >> 8), (byte)dpi, (byte)(dpi >> 8), (byte)dpi }.CopyTo(b, 13);
             else if (format == ImageFormat.Png)     // a pHYs chunk after IHDR
             {
                 byte[] chunk = Concat(new byte[] { 0, 0, 0, 9 }, System.Text.Encoding.ASCII.GetBytes("pHYs"), BigEndian(ppm), BigEndian(ppm), new byte[] { 1 });
                 b = Concat(b.Take(33).ToArray(), chunk, BigEndian((int)Crc32(chunk, 4, 13)), b.Skip(33).ToArray());
             }
-            else                                    // TIFF: the X/Y resolution rationals, unit inch
+            else                                    // TIFF: a new IFD that adds X/Y resolution and unit inch
             {
-                int ifd = BitConverter.ToInt32(b, 4);
-                for (int i = 0, n = BitConverter.ToUInt16(b, ifd); i < n; i++)
-                {
-                    int e = ifd + 2 + 12 * i, tag = BitConverter.ToUInt16(b, e);
-                    if (tag == 282 || tag == 283)
-                        Concat(BitConverter.GetBytes(dpi), BitConverter.GetBytes(1)).CopyTo(b, BitConverter.ToInt32(b, e + 8));
-                    else if (tag == 296)
-                        BitConverter.GetBytes((short)2).CopyTo(b, e + 8);
-                }
+                int ifd = BitConverter.ToInt32(b, 4), rational = b.Length + b.Length % 2;
+                var entries = Enumerable.Range(0, BitConverter.ToUInt16(b, ifd)).Select(i => b.Skip(ifd + 2 + 12 * i).Take(12).ToArray()).ToList();
+                entries.Add(Entry(282, 5, rational));
+                entries.Add(Entry(283, 5, rational));
+                entries.Add(Entry(296, 3, 2));
+                entries.Sort((x, y) => BitConverter.ToUInt16(x, 0).CompareTo(BitConverter.ToUInt16(y, 0)));
+                b = Concat(b, new byte[b.Length % 2], BitConverter.GetBytes(dpi), BitConverter.GetBytes(1),
+                    BitConverter.GetBytes((short)entries.Count), Concat(entries.ToArray()), new byte[4]);
+                BitConverter.GetBytes(rational + 8).CopyTo(b, 4);
             }
             File.WriteAllBytes(file, b);
             return file;
         }
 
-        static byte[] Patch(byte[] b, int at, byte[] bytes) { bytes.CopyTo(b, at); return b; }
+        static byte[] Entry(int tag, int type, int value)
+        {
+            return Concat(BitConverter.GetBytes((short)tag), BitConverter.GetBytes((short)type), BitConverter.GetBytes(1), BitConverter.GetBytes(value));
+        }
+
         static byte[] Concat(params byte[][] parts) { return parts.SelectMany(p => p).ToArray(); }
         static byte[] BigEndian(int v) { return new[] { (byte)(v >> 24), (byte)(v >> 16), (byte)(v >> 8), (byte)v }; }
 
@@ -96,8 +97,7 @@ namespace Lead.Tests
             for (int i = start; i < start + count; i++)
             {
                 crc ^= data[i];
-                for (int k = 0; k < 8; k++)
-                    crc = (crc & 1) != 0 ? (crc >> 1) ^ 0xEDB88320 : crc >> 1;
+                for (int k = 0; k < 8; k++) crc = (crc & 1) != 0 ? (crc >> 1) ^ 0xEDB88320 : crc >> 1;
             }
             return ~crc;
         }
@@ -128,12 +128,20 @@ namespace Lead.Tests
             return text;
         }
 
+        /// <summary>
+        /// Opens a file the way the example does; an error box fails the test instead of hanging it.
+        /// </summary>
+        void Open(string file)
+        {
+            Assert.Null(MessageShownBy(() => _manager.FileOpenRecentDocument(file)));
+        }
+
         [Fact]
         public void Open_ShowsEachFormatAsDocumentWithItsFacts()
         {
             var cases = new[]
             {
-                new { File = MakeImage("a.png", ImageFormat.Png, 64, 48, 96), Source = ImageSource.FileAll, Dpi = 96 },
+                new { File = MakeImage("a.png", ImageFormat.Png, 64, 48, 150), Source = ImageSource.FileAll, Dpi = 150 },
                 new { File = MakeImage("b.jpg", ImageFormat.Jpeg, 80, 60, 300), Source = ImageSource.FileJpg, Dpi = 300 },
                 new { File = MakeImage("c.bmp", ImageFormat.Bmp, 33, 21, 72), Source = ImageSource.FileBmp, Dpi = 72 },
                 new { File = MakeImage("d.tif", ImageFormat.Tiff, 120, 90, 200), Source = ImageSource.FileTif, Dpi = 200 },
@@ -141,7 +149,7 @@ namespace Lead.Tests
             int opened = 0;
             foreach (var c in cases)
             {
-                _manager.FileOpenRecentDocument(c.File);
+                Open(c.File);
                 opened++;
                 Assert.Equal(opened, _window.OpenControls.Count);
                 AnnotationsControl doc = _manager.ActiveAnnotationsControl;
@@ -171,7 +179,7 @@ namespace Lead.Tests
         public void Open_LoadsTheAnnotationsSavedBesideTheImage()
         {
             string file = MakeImage("e.png", ImageFormat.Png, 50, 40, 96);
-            _manager.FileOpenRecentDocument(file);
+            Open(file);
             AnnContainer container = _manager.ActiveAnnotationsControl.Automation.Container;
             AnnRectangleObject rect = new AnnRectangleObject();
             rect.Bounds = new AnnRectangle(5, 6, 20, 10);
@@ -179,7 +187,7 @@ namespace Lead.Tests
             new AnnCodecs().Save(_manager.GetAnnotationsFileName(file), container, AnnCodecsFormat.Xml, 1, AnnCodecsSavePageMode.Overwrite);
             Assert.Equal(Path.Combine(_dir, "e.ann"), _manager.GetAnnotationsFileName(file));
 
-            _manager.FileOpenRecentDocument(file);
+            Open(file);
             AnnContainer reopened = _manager.ActiveAnnotationsControl.Automation.Container;
             Assert.NotSame(container, reopened);
             Assert.Single(reopened.Objects);
@@ -204,7 +212,7 @@ namespace Lead.Tests
         [Fact]
         public void View_SizeModesZoomAndInteractiveModes()
         {
-            Assert.Null(MessageShownBy(() => _manager.FileOpenRecentDocument(MakeImage("v.png", ImageFormat.Png, 400, 300, 96))));
+            Open(MakeImage("v.png", ImageFormat.Png, 400, 300, 96));
             RasterImageViewer viewer = _manager.ActiveAnnotationsControl.Viewer;
             Assert.Equal(RasterPaintSizeMode.Fit, viewer.SizeMode);   // a new document opens fitted
 
@@ -237,7 +245,7 @@ namespace Lead.Tests
 
             // the mode applies to documents opened later too
             _manager.InteractiveMode("Pan");
-            _manager.FileOpenRecentDocument(MakeImage("w.png", ImageFormat.Png, 20, 20, 96));
+            Open(MakeImage("w.png", ImageFormat.Png, 20, 20, 96));
             Assert.Equal(RasterViewerInteractiveMode.Pan, _manager.ActiveAnnotationsControl.Viewer.InteractiveMode);
         }
     }

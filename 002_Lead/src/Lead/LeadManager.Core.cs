@@ -59,7 +59,7 @@ namespace Lead
         private ImageFileSaver superSaver;
         private AnnotationsControl superSaverAnn;
 
-        private AnnUnit _unit = AnnUnit.Pixel;
+        private AnnUnit _unit;
         private AnnAngularUnit _angularUnit = AnnAngularUnit.Degree;
 
         /// <summary>
@@ -83,6 +83,7 @@ namespace Lead
             _leadManager = this;
             _mainWindow = mainWindow;
             _resourceManager = mainWindow.getResourceManager();
+            _unit = mainWindow.getUnit();
 
             _codecs = new RasterCodecs();
             _annCodecs = new AnnCodecs();
