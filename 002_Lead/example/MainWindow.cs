@@ -20,7 +20,7 @@ namespace LeadExample
     /// progress, the English defaults of the localized strings, and a plain menu whose items call
     /// the library's commands by name. It has no camera, so the camera members do nothing.
     /// </summary>
-    public class MainWindow : Form, IMainWindow
+    public partial class MainWindow : Form, IMainWindow
     {
         static readonly string[] SizeModes = { "Normal", "Fit", "FitAlways", "FitWidth", "Stretch" };
         static readonly string[] InteractiveModes = { "None", "Pan", "MagnifyGlass" };
@@ -96,6 +96,7 @@ namespace LeadExample
                 Command(ann, name, name, delegate { typeof(LeadManager).GetMethod(name).Invoke(_manager, null); });
             Item(ann, "Realize", "Realize", _manager.Realize);
             Item(ann, "Properties", "Properties", _manager.Properties);
+            AddAnnotationMenus(ann);
 
             Controls.Add(_tabs);
             Controls.Add(statusStrip);
@@ -193,15 +194,20 @@ namespace LeadExample
         /// </summary>
         public void UpdateCommands()
         {
-            foreach (ToolStripMenuItem menu in _menu.Items)
-                foreach (ToolStripMenuItem item in menu.DropDownItems)
-                {
-                    if (item.Tag == null)
-                        continue;
-                    bool? state = _manager.CheckEnabled((string)item.Tag);
-                    item.Enabled = state != null;
-                    item.Checked = state == true;
-                }
+            UpdateItems(_menu.Items);
+        }
+
+        void UpdateItems(ToolStripItemCollection items)
+        {
+            foreach (ToolStripMenuItem item in items)
+            {
+                UpdateItems(item.DropDownItems);
+                if (item.Tag == null)
+                    continue;
+                bool? state = _manager.CheckEnabled((string)item.Tag);
+                item.Enabled = state != null;
+                item.Checked = state == true;
+            }
         }
 
         public void UpdateCommandsEx() { UpdateCommands(); }
@@ -253,7 +259,7 @@ namespace LeadExample
         public void setDefaultImageDirectory(string newDefaultFolder) { _defaultFolder = newDefaultFolder; }
         public AnnFont getFont() { return new AnnFont(new FontFamily("Arial"), new AnnLength(10, AnnUnit.Point), FontStyle.Regular); }
         public Color getForeColor() { return Color.Yellow; }
-        public int getDecimals() { return 2; }
+        public int getDecimals() { return _decimals; }
         public AnnUnit getUnit() { return AnnUnit.Micrometer; }
         public void canOpenGalleryFile(ThumbGallery tg, bool canOpen) { }
 

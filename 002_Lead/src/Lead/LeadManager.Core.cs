@@ -95,8 +95,8 @@ namespace Lead
             _defaultFont = new AnnFont(new FontFamily("Arial"), new AnnLength(12, AnnUnit.Point), FontStyle.Regular);
             _defaultPen = new AnnPen(Color.Red, new AnnLength(2, AnnUnit.Pixel));
 
+            // the units that getTagStrUnit can label
             _availableUnits.Clear();
-            _availableUnits.Add(AnnUnit.Pixel, "Pixel (px)");
             _availableUnits.Add(AnnUnit.Micrometer, "Micrometer (µm)");
             _availableUnits.Add(AnnUnit.Millimeter, "Millimeter (mm)");
             _availableUnits.Add(AnnUnit.Centimeter, "Centimeter (cm)");
@@ -174,8 +174,8 @@ namespace Lead
         }
 
         /// <summary>
-        /// The length unit for new points and measurements; setting it also converts the selected
-        /// ruler-type object or polygon label.
+        /// The length unit for new points and measurements. Setting it (again) gives the selected
+        /// measurement or polygon label and the new ones this unit and the host's decimals.
         /// </summary>
         public AnnUnit Unit
         {
@@ -183,26 +183,12 @@ namespace Lead
             set
             {
                 _unit = value;
-                AnnotationsControl tab = ActiveAnnotationsControl;
-                if (tab == null)
-                    return;
-                AnnObject editObject = tab.Automation.CurrentEditObject;
-                if (editObject is IAnnRulerObject)
-                    ((IAnnRulerObject)editObject).MeasurementUnit = value;
-                else if (editObject is JaltatiaCustAnnEllipseObject)
-                    ((JaltatiaCustAnnEllipseObject)editObject).MeasurementUnit = value;
-                else if (editObject is AnnPolylineObject)
-                {
-                    editObject.Tag = setTagUnit(editObject.Tag, (int)value);
-                    updateSemiCustom(editObject);
-                }
-                tab.Viewer.Invalidate();
-                _mainWindow.UpdateCommands();
+                ApplyMeasurementSettings();
             }
         }
 
         /// <summary>
-        /// Protractors pick this up on their next paint (ProtractorEditDesigner).
+        /// The unit of protractor and two-line angles, applied like Unit.
         /// </summary>
         public AnnAngularUnit AngularUnit
         {
@@ -210,10 +196,53 @@ namespace Lead
             set
             {
                 _angularUnit = value;
-                AnnotationsControl tab = ActiveAnnotationsControl;
-                if (tab != null)
-                    tab.Viewer.Invalidate();
-                _mainWindow.UpdateCommands();
+                ApplyMeasurementSettings();
+            }
+        }
+
+        private void ApplyMeasurementSettings()
+        {
+            UpdateAllObjects();
+            AnnotationsControl tab = ActiveAnnotationsControl;
+            if (tab == null)
+                return;
+            AnnObject editObject = tab.Automation.CurrentEditObject;
+            if (editObject is AnnPolylineObject && !(editObject is IAnnRulerObject))
+            {
+                editObject.Tag = setTagDecimals(setTagUnit(editObject.Tag, (int)_unit), DefaultDecimals);
+                updateSemiCustom(editObject);
+            }
+            else if (editObject != null)
+                SetMeasurement(editObject);
+            tab.Viewer.Invalidate();
+            _mainWindow.UpdateCommands();
+        }
+
+        /// <summary>
+        /// Gives a ruler-type object, the area ellipse or an angle object the manager's units and
+        /// the host's decimals.
+        /// </summary>
+        private void SetMeasurement(AnnObject obj)
+        {
+            IAnnRulerObject ruler = obj as IAnnRulerObject;
+            if (ruler != null)
+            {
+                ruler.MeasurementUnit = _unit;
+                ruler.Precision = DefaultDecimals;
+            }
+            JaltatiaCustAnnEllipseObject ellipse = obj as JaltatiaCustAnnEllipseObject;
+            if (ellipse != null)
+            {
+                ellipse.MeasurementUnit = _unit;
+                ellipse.Precision = DefaultDecimals;
+                ellipse.UnitAbbreviation = getTagStrUnit((int)_unit, false);
+            }
+            IAnnProtractorObject protractor = obj as IAnnProtractorObject;
+            if (protractor != null)
+            {
+                protractor.AngularUnit = _angularUnit;
+                protractor.AngularUnitAbbreviation = GetAngularUnit();
+                protractor.AnglePrecision = DefaultDecimals;
             }
         }
 
@@ -228,8 +257,8 @@ namespace Lead
         #endregion
 
         /// <summary>
-        /// Gives the tool templates the current default font, pen, fill and text colour, so the
-        /// next object drawn uses them.
+        /// Gives the tool templates the current default font, pen, fill and text colour, units
+        /// and decimals, so the next object drawn uses them.
         /// </summary>
         private void UpdateAllObjects()
         {
@@ -253,6 +282,7 @@ namespace Lead
                 }
                 if (template.SupportsBrush)
                     template.Brush = (_defaultFillColor == Color.Transparent) ? null : new AnnSolidBrush(_defaultFillColor);
+                SetMeasurement(template);
             }
         }
 
@@ -290,6 +320,7 @@ namespace Lead
 
             documentInfo.Automation.Active = true;
             documentInfo.Viewer.UseDpi = _useDpi;
+            documentInfo.Automation.Container.Objects.ItemAdded += new EventHandler<RasterCollectionEventArgs<AnnObject>>(Objects_ItemAdded);
 
             documentInfo.Viewer.MouseWheel += new MouseEventHandler(onMouseWheel);
             documentInfo.Viewer.MouseDoubleClick += new MouseEventHandler(onMouseDoubleClick);
@@ -302,6 +333,16 @@ namespace Lead
             SizeMode("Fit");
             updateAllSemiCustom();
             _mainWindow.UpdateCommands();
+        }
+
+        /// <summary>
+        /// Of the polylines drawn, only polygons and freehand shapes show the area and perimeter
+        /// label: the others start with its unit and decimals set and the label turned off.
+        /// </summary>
+        private void Objects_ItemAdded(object sender, RasterCollectionEventArgs<AnnObject> e)
+        {
+            if (!isSemiCustomAnnOject && e.Item is AnnPolylineObject && (e.Item.Tag & tagInitDone) == 0)
+                e.Item.Tag = setTagDecimals(setTagUnit(e.Item.Tag | tagInitDone, (int)_unit), DefaultDecimals);
         }
 
         private static ImageSource GetImageSource(RasterImageFormat format)

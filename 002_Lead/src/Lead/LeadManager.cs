@@ -555,9 +555,9 @@ namespace Lead
           AnnProtractorObject protradObj = (AnnProtractorObject)annObject;
 
           float num = protradObj.ProtractorAngle;
-          int precision = protradObj.Precision;
+          int precision = protradObj.AnglePrecision;
           ms_val = num.ToString("F" + precision.ToString());
-          ms_unit = protradObj.UnitAbbreviation;
+          ms_unit = protradObj.AngularUnitAbbreviation;
           found = true;
         }
 
@@ -773,6 +773,7 @@ namespace Lead
 
       if (annObj is AnnPolyRulerObject)
       {
+        return false;
       }
 
 

@@ -64,12 +64,10 @@ namespace Insight.Objects.Lead
                         w = (Int32)(((AnnRectangleObject)annObj).Bounds.Width * scale);
                         h = (Int32)(((AnnRectangleObject)annObj).Bounds.Height * scale);
 
-                        w = (Int32)((AnnRectangleObject)annObj).Bounds.Width;
-                        h = (Int32)((AnnRectangleObject)annObj).Bounds.Height;
-
-                        // The box opens at the click point in viewer coordinates.
-                        x = e.X;
-                        y = e.Y;
+                        // The box opens over the text: the image's place in the viewer plus the
+                        // text's place in the image, scaled.
+                        x = (Int32)(containerRect.Left + rect.X * scale);
+                        y = (Int32)(containerRect.Top + rect.Y * scale);
                         txt.SetBounds(x, y, w, h);
                         txt.Margin = new Padding(0);
                         // Parenting to the viewer makes the box draw over the image, so it must be
