@@ -146,7 +146,7 @@ Partial Public Class Roborun
         End Select
     End Sub
 
-    Private readingFileTaskLock As Object
+    Private readingFileTaskLock As New Object
     Private Sub readingFileTask_TaskPerforming(ByVal task As TreeDesigner.BackgroundTask, ByVal e As System.ComponentModel.DoWorkEventArgs)
         Dim fileName = String.Format("%sread ""{0}""", e.Argument)
         Dim contents As New Text.StringBuilder

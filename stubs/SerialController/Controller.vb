@@ -34,6 +34,7 @@ Module Controller
     Private calibrationSource As Integer
     Private scriptRunning As Boolean = True
     Private downloading As Boolean
+    Private script As New List(Of Byte)   ' the stored script's byte code
     Private lastLine As DateTime
     Private scriptVars(255) As Integer
     Private dfuUntil As DateTime
@@ -335,6 +336,7 @@ Module Controller
                 lastLine = DateTime.Now
                 scriptRunning = False
                 Array.Clear(scriptVars, 0, scriptVars.Length)
+                script.Clear()
                 Return "HLD"
             Case "CLMOD"
                 If Not confirmed Then Return "-"
@@ -368,7 +370,7 @@ Module Controller
 
     ''' <summary>
     ''' One line of a script download (Intel HEX): "+" when stored, "-" on a bad checksum. The end
-    ''' record, or 2 s without a line, ends the download.
+    ''' record, or 2 s without a line, ends the download; the end record reports the stored size.
     ''' </summary>
     Private Function ScriptLine(ByVal line As String) As String
         If line.StartsWith(":") Then
@@ -378,8 +380,21 @@ Module Controller
                 If Not Integer.TryParse(line.Substring(i, 2), Globalization.NumberStyles.HexNumber, Nothing, b) Then Return "-"
                 sum += b
             Next
-            If (sum And &HFF) <> 0 Then Return "-"
-            If line.Length >= 9 AndAlso line.Substring(7, 2) = "01" Then downloading = False
+            If (sum And &HFF) <> 0 OrElse line.Length < 11 Then Return "-"
+            Dim data As Byte() = Enumerable.Range(0, (line.Length - 11) \ 2).Select(Function(i) Convert.ToByte(line.Substring(9 + 2 * i, 2), 16)).ToArray()
+            Select Case line.Substring(7, 2)
+                Case "00"
+                    Dim address As Integer = Convert.ToInt32(line.Substring(3, 4), 16)
+                    Do While script.Count < address + data.Length
+                        script.Add(0)
+                    Loop
+                    For i As Integer = 0 To data.Length - 1
+                        script(address + i) = data(i)
+                    Next
+                Case "01"
+                    downloading = False
+                    Console.WriteLine("Script stored: " & script.Count & " bytes")
+            End Select
         End If
         Return "+"
     End Function

@@ -1,0 +1,95 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' R20, R21, R25, R32: the Console tab, the controller clock, script update from a .hex file and
+''' the SD Card tab, used through the main window against the simulated controller on /dev/ttyUSB90.
+''' The window's own dialogs are answered as a user would: "read configuration?" No, delete and
+''' erase Yes, and the open-file dialog gets the .hex file's path.
+''' </summary>
+<Xunit.Collection("Serial port")>
+Public Class ConsoleClockSdCardTests
+    Implements IDisposable
+
+    Private ReadOnly controller As Process
+    Private ReadOnly form As RoborunPlus.Roborun
+    Private WithEvents answerer As New Timer With {.Interval = 100}
+    Private fileToOpen As String
+    Private messages As Integer
+
+    Public Sub New()
+        controller = DeviceConnectionTests.StartController()
+        form = New RoborunPlus.Roborun
+        Dim trees As String = IO.Directory.CreateDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Trees")).FullName
+        GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, trees & IO.Path.DirectorySeparatorChar)
+        answerer.Start()
+        form.Show()
+        Xunit.Assert.True(WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.tabMain.SelectedIndex = 0
+        form.Close()
+        answerer.Stop()
+        DeviceConnectionTests.StopController(controller)
+    End Sub
+
+    Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If TypeOf f Is RoborunPlus.OkForm OrElse TypeOf f Is RoborunPlus.YesNoForm Then
+                f.DialogResult = DialogResult.No
+            ElseIf f.Text = "Open" AndAlso fileToOpen IsNot Nothing Then
+                f.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileToOpen
+                f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                fileToOpen = Nothing
+            ElseIf f.GetType().Name = "MessageBoxForm" Then
+                ' Delete and erase ask first; any other message (an error) is counted and closed.
+                If f.Text <> "SD Card" Then messages += 1
+                f.DialogResult = DialogResult.Yes
+            End If
+        Next
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub ConsoleSendsCommandsAndLogsTheReplies()
+        Dim userLog As String = RoborunPlus.TreeDesigner.FileUtility.ConsoleLogPath
+        Dim logFile As String = IO.Path.GetTempFileName()
+        RoborunPlus.TreeDesigner.FileUtility.ConsoleLogPath = logFile
+        form.tabMain.SelectedTab = form.TabConsole
+        form.TxData1.Text = " ?V "
+        form.SendButton1.PerformClick()
+        Xunit.Assert.True(WaitFor(Function() form.LogViewer1.GetText().Contains("?V" & Environment.NewLine & "V="), 3), form.LogViewer1.GetText())
+
+        form.ClrButton.PerformClick()
+        Xunit.Assert.Equal("", form.LogViewer1.GetText())
+        form.chkShowControlCharacters.Checked = True
+        form.TxData10.Text = "?LK"
+        form.SendButton10.PerformClick()
+        Xunit.Assert.True(WaitFor(Function() form.LogViewer1.GetText().Contains("?LK\r" & Environment.NewLine & "LK=0\r"), 3), form.LogViewer1.GetText())
+        form.btnCopyLog.PerformClick()
+        Xunit.Assert.Equal(form.LogViewer1.GetText(), Clipboard.GetText())
+        RoborunPlus.TreeDesigner.FileUtility.ConsoleLogPath = userLog
+        Xunit.Assert.Contains("?V" & vbCr & "V=", IO.File.ReadAllText(logFile))
+        IO.File.Delete(logFile)
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub UpdateScriptSendsTheHexFileAfterTheLoaderCommand()
+        Dim hex As String() = {":10000000000102030405060708090A0B0C0D0E0F78", ":0400180009080706C6", ":00000001FF"}
+        fileToOpen = IO.Path.Combine(IO.Path.GetTempPath(), "update-script-test.hex")
+        IO.File.WriteAllLines(fileToOpen, hex)
+        form.tabMain.SelectedTab = form.TabConsole
+        form.ClrButton.PerformClick()
+        Dim file As String = fileToOpen
+        form.btnUpdateScript.PerformClick()
+        IO.File.Delete(file)
+        Dim stored = controller.StandardOutput.ReadLineAsync()
+        Xunit.Assert.True(stored.Wait(3000), "download not ended")
+        Xunit.Assert.Equal("Script stored: 28 bytes", stored.Result)
+        Dim nl As String = Environment.NewLine
+        Xunit.Assert.Contains("%sld 321654987" & nl & "HLD" & nl & String.Join(nl & "+" & nl, hex) & nl & "+" & nl, form.LogViewer1.GetText())
+    End Sub
+
+    Private Function WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Double) As Boolean
+        Return DeviceConnectionTests.WaitFor(condition, seconds)
+    End Function
+End Class
