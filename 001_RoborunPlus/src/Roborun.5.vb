@@ -483,11 +483,11 @@ Partial Public Class Roborun
 
     End Sub
     Private Function HandleLeftTreeCommands(ByVal e As DeviceCommandEventArgs) As Boolean
-        Return leftTreeListener.ProcessCommand(e.Data, False)
+        Return leftTreeListener IsNot Nothing AndAlso leftTreeListener.ProcessCommand(e.Data, False)
     End Function
 
     Private Function HandleRightTreeCommands(ByVal e As DeviceCommandEventArgs) As Boolean
-        Return rightTreeListener.ProcessCommand(e.Data, False)
+        Return rightTreeListener IsNot Nothing AndAlso rightTreeListener.ProcessCommand(e.Data, False)
     End Function
 
     ''' <summary>

@@ -6,14 +6,13 @@
 Module Controller
     Private Const Confirm As String = "321654987"
     Private Trn As String = "RCB200:PWR2460"
-    Private ReadOnly Fid As String = "Controller v1.3 RCB200 PWR2460 01/12/2026"
     Private verbose As Boolean
 
     ' Channels per reading; what the stand-in's control unit and power unit have.
     Private ReadOnly Channels As New Dictionary(Of String, Integer) From {
-        {"AI", 4}, {"AIC", 4}, {"PI", 4}, {"PIC", 4}, {"DI", 8}, {"D", 1}, {"DO", 1}, {"FS", 1}, {"FF", 1},
+        {"AI", 4}, {"AIC", 4}, {"PI", 5}, {"PIC", 5}, {"DI", 9}, {"D", 1}, {"DO", 1}, {"FS", 1}, {"FF", 1},
         {"A", 4}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}}
-    Private Const DigitalOutputs As Integer = 4
+    Private Const DigitalOutputs As Integer = 2
 
     ' Constant lists for the script compiler (code = position; "-" = unused code).
     Private ReadOnly ConfigNames As String = "EE BKD OVL UVL THLD MXMD PWMF CPRI RWD ECHOF RSBR ACS AMS CLIN DFC DINA DINL DOA DOL AMOD AMIN AMAX ACTR ADB ALIN AINA AMINA AMAXA APOL PMOD PMIN PMAX PCTR PDB PLIN PINA PMINA PMAXA PPOL MMOD MXPF MXPR ALIM ATRIG ATGA ATGD KP KI KD PIDM ICAP MAC MDEC MVEL MXRPM MXTRN CLERD BPOL BLSTD BLFB BHOME BLL BHL BLLA BHLA SXC SXM ZAIC ZPAO ZPAC - - EMOD EPPR ELL EHL ELLA EHLA EHOME SKUSE SKMIN SKMAX SKCTR SKDB SKLIN CEN CNOD CBR CHB CAS CLSN CSRT CTPS SCRO BMOD BADJ BADV BZPW BFBK BEE"
@@ -88,10 +87,24 @@ Module Controller
         t.Start()
     End Sub
 
+    ' Factory configuration, "NAME channels defaults": 0 channels is one value without a channel;
+    ' the defaults are given per channel, the last one repeating.
+    Private ReadOnly Defaults As String() = {
+        "CPRI 3 0,1,3", "RWD 0 10", "ACS 0 1", "AMS 2 1", "DINL 9 0", "DINA 9 0", "DOA 2 0",
+        "AINA 4 0", "AMOD 4 0", "AMIN 4 100", "ACTR 4 2500", "AMAX 4 4900", "ALIN 4 0", "ADB 4 5", "AMINA 4 0", "AMAXA 4 0",
+        "PINA 5 0", "PMOD 5 0", "PMIN 5 1000", "PCTR 5 1500", "PMAX 5 2000", "PLIN 5 0", "PDB 5 5", "PMINA 5 0", "PMAXA 5 0",
+        "PWMF 0 160", "OVL 0 50", "THLD 0 1", "ALIM 2 120", "MXPF 2 100", "MMOD 2 0", "CLIN 2 0", "MAC 2 500", "MDEC 2 500",
+        "PIDM 2 0", "KP 2 20", "KI 2 10", "KD 2 0", "SXM 0 5", "SXC 5 0,25,50,75,100", "ZPAC 4 1024"}
+
     Private Sub FactoryDefaults()
         config.Clear()
-        For ch As Integer = 1 To 4
-            config("ZPAC " & ch) = "1024"
+        For Each d As String In Defaults
+            Dim parts As String() = d.Split(" "c)
+            Dim values As String() = parts(2).Split(","c)
+            If parts(1) = "0" Then config(parts(0)) = values(0)
+            For ch As Integer = 1 To CInt(parts(1))
+                config(parts(0) & " " & ch) = values(Math.Min(ch, values.Length) - 1)
+            Next
         Next
         eeprom = New Dictionary(Of String, String)(config)
     End Sub
@@ -211,7 +224,7 @@ Module Controller
             Case "TRN"
                 Return "TRN=" & Trn
             Case "FID"
-                Return "FID=" & Fid
+                Return "FID=Controller v1.3 " & Trn.Replace(":", " ") & " 01/12/2026"
             Case "LK"
                 Return "LK=" & If(lockKey <> "0" AndAlso Not unlocked, "1", "0")
             Case "TM"
