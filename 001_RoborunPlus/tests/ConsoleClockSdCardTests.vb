@@ -89,6 +89,61 @@ Public Class ConsoleClockSdCardTests
         Xunit.Assert.Contains("%sld 321654987" & nl & "HLD" & nl & String.Join(nl & "+" & nl, hex) & nl & "+" & nl, form.LogViewer1.GetText())
     End Sub
 
+    <Xunit.Fact>
+    Public Sub ClockIsReadAndSetToThePcTime()
+        Xunit.Assert.True(WaitFor(Function() form.btnGetTime.Enabled AndAlso form.btnSetTime.Enabled, 5), "clock buttons off")
+        form.tabMain.SelectedTab = form.TabConsole
+        form.TxData1.Text = "%STIME 86400"
+        form.SendButton1.PerformClick()
+        form.btnGetTime.PerformClick()
+        Dim dayTwo As String = New DateTime(2000, 1, 2).ToString("dd/MM/yyyy hh:mm")
+        Xunit.Assert.True(WaitFor(Function() form.txtTime.Text.StartsWith(dayTwo), 3), form.txtTime.Text)
+
+        form.btnSetTime.PerformClick()
+        Xunit.Assert.Equal("TIME SET", form.txtTime.Text)
+        form.btnGetTime.PerformClick()
+        Xunit.Assert.True(WaitFor(Function() form.txtTime.Text <> "TIME SET", 3))
+        Dim shown As DateTime = DateTime.ParseExact(form.txtTime.Text, "dd/MM/yyyy hh:mm:ss tt", Nothing)
+        Xunit.Assert.InRange((DateTime.Now - shown).TotalSeconds, -1, 3)
+    End Sub
+
+    <Xunit.Fact>
+    Public Sub SdCardFilesAreListedViewedSavedDeletedAndErased()
+        Xunit.Assert.True(WaitFor(Function() form.tabMain.TabPages.Contains(form.tpSdCard), 5), "no SD Card tab")
+        Dim files As ListBox = form.fileViewer.Controls.OfType(Of ListBox)().First()
+        form.tabMain.SelectedTab = form.tpSdCard
+        Xunit.Assert.Equal(New String() {"LOG00001.TXT", "LOG00002.TXT"}, files.Items.Cast(Of String)().ToArray())
+
+        files.SetSelected(0, True)
+        Click("View")
+        Dim log1 As String() = {"Time,AI1,AI2", "0,2500,2480", "1,2510,2475", ""}
+        Xunit.Assert.Equal(log1, form.fileViewer.Controls.OfType(Of TextBox)().First().Text.Split({vbCrLf, vbLf}, StringSplitOptions.None))
+
+        ' Save to PC: the viewer hands on the folder it asked for and the chosen files.
+        Dim folder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "sdcard-save-test")).FullName
+        Dim request As New RoborunPlus.TreeDesigner.RequestEventArgs(Of List(Of String))(New List(Of String) From {folder, "LOG00001.TXT", "LOG00002.TXT"})
+        CType(GetType(RoborunPlus.TreeDesigner.SDCardFileViewer).GetField("FilesSaveRequestEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form.fileViewer), [Delegate]).DynamicInvoke(form.fileViewer, request)
+        Xunit.Assert.Equal(String.Join(Environment.NewLine, log1), IO.File.ReadAllText(IO.Path.Combine(folder, "LOG00001.TXT")))
+        Xunit.Assert.StartsWith("Time,Amps1,Amps2" & Environment.NewLine & "0,0,0", IO.File.ReadAllText(IO.Path.Combine(folder, "LOG00002.TXT")))
+        IO.Directory.Delete(folder, True)
+
+        files.ClearSelected()
+        files.SetSelected(1, True)
+        Click("Delete")
+        Xunit.Assert.Equal(New String() {"LOG00001.TXT"}, files.Items.Cast(Of String)().ToArray())
+        Click("Refresh")
+        Xunit.Assert.Equal(New String() {"LOG00001.TXT"}, files.Items.Cast(Of String)().ToArray())
+        Click("Erase Card")
+        Xunit.Assert.Empty(files.Items)
+        Click("Refresh")
+        Xunit.Assert.Empty(files.Items)
+        Xunit.Assert.Equal(0, messages)
+    End Sub
+
+    Private Sub Click(ByVal button As String)
+        form.fileViewer.Controls.OfType(Of FlowLayoutPanel)().First().Controls.OfType(Of Button)().First(Function(b) b.Text = button).PerformClick()
+    End Sub
+
     Private Function WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Double) As Boolean
         Return DeviceConnectionTests.WaitFor(condition, seconds)
     End Function
