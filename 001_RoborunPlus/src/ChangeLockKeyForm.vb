@@ -28,7 +28,7 @@ Public Class ChangeLockKeyForm
     End Sub
 
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
-        If Not IsNumeric(txtLockKey.Text.Trim()) Then
+        If Not IsNumeric(txtLockKey.Text.Trim()) OrElse Math.Abs(Val(txtLockKey.Text.Trim())) > Integer.MaxValue Then
             txtLockKey.Focus()
             txtLockKey.SelectAll()
             MsgBox("Lock key must be numeric value.")

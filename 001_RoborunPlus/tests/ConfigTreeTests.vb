@@ -1,12 +1,14 @@
 Imports System.IO
+Imports Forms = System.Windows.Forms
 Imports LidorSystems.IntegralUI.Lists
 Imports RoborunPlus.TreeHelpers
 Imports RoborunPlus.TreeHelpers.Controls
 Imports Xunit
 
 ''' <summary>
-''' The configuration menus (R3, R4): the shipped tree files give the board configuration that the
-''' main form reads and a node editor for each value.
+''' The configuration menus (R3, R4) and their values (R5-R7): the shipped tree files give the
+''' board configuration that the main form reads and a node editor for each value; the trees' read
+''' and write commands, the replies that fill them, and the profile saved to disk.
 ''' </summary>
 Public Class ConfigTreeTests
 
@@ -47,5 +49,111 @@ Public Class ConfigTreeTests
         Dim action As NodeCheckComboBox = control.Nodes(1).Nodes(0).Nodes(1).Control
         Assert.Equal(1, action.MaximumCheckBoxes)
         Assert.True(CType(LoadShipped("PWR2460").Tag, TreeConfig).PowerBoardConfig.SDCardSupport)
+    End Sub
+
+    <Fact>
+    Public Sub RepliesFillTheRequestedNodesAndChangedNodesAreWritten()
+        Dim tree As TreeView = LoadShipped("PWR2460")
+        Dim listener As New TreeCommandListener
+        TreeHelper.SetupTree(tree, listener)
+        Dim requests As List(Of String) = TreeHelper.GetRequestCommands(tree)
+        Assert.Equal(15, requests.Count)
+        Assert.Equal(1, requests.Where(Function(r) r = "~SXC").Count())
+
+        ' Each of the five curve nodes takes the value at its channel's position.
+        Dim curve As TreeNode = tree.Nodes(2).Nodes(1)
+        Assert.True(listener.ProcessCommand("SXC=0:20:40:60:90", False))
+        Assert.Equal("90", TreeHelper.GetNodeStringValue(curve.Nodes(4)))
+        ' A reply that no read of the tree asked for (a console "~SXC 2") leaves the nodes alone.
+        Assert.False(listener.ProcessCommand("SXC=20", False))
+        Assert.Equal("0", TreeHelper.GetNodeStringValue(curve.Nodes(0)))
+        Assert.False(listener.ProcessCommand("AI=1:2", False))
+
+        Assert.Empty(TreeHelper.GetSetCommands(tree, True, True))
+        TreeHelper.SetNodeText(tree.Nodes(1).Nodes(0), "77", True)
+        CType(curve.Nodes(4).Control, NodeTextBox).Text = "95"
+        Assert.Equal({"^ALIM 1 77", "^SXC 5 95"}, TreeHelper.GetSetCommands(tree, True, True).ToArray())
+        Assert.Empty(TreeHelper.GetSetCommands(tree, True, True))
+        Assert.Contains("^SXC 1 0", TreeHelper.GetSetCommands(tree, False, True))
+
+        ' A check combo's value is the action plus 16 times the bits of the checked channels.
+        Dim action As TreeNode = LoadShipped("RCB200").Nodes(1).Nodes(2).Nodes(1)
+        TreeHelper.SetNodeText(action, "33", False)
+        Dim editor As NodeCheckComboBox = action.Control
+        Assert.Equal("Safety Stop", editor.Controls.OfType(Of NodeComboBox)().Single().Text)
+        Assert.Equal({False, True, False, False}, editor.Controls.OfType(Of Forms.CheckBox)().Select(Function(c) c.Checked).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ProfileOnDiskPutsItsValuesBackAsChanged()
+        Dim tree As TreeView = LoadShipped("RCB200")
+        Dim watchdog As TreeNode = tree.Nodes(0).Nodes(1).Nodes(0).Nodes(0)
+        TreeHelper.SetNodeText(watchdog, "25", False)
+        Dim profile As New RoborunPlus.DeviceProfile With {.ControlBoardTree = TreeHelper.GetDataTree(tree)}
+        Dim file As New StringWriter
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(RoborunPlus.DeviceProfile))
+        serializer.Serialize(file, profile)
+
+        TreeHelper.SetNodeText(watchdog, "3", False)
+        profile = serializer.Deserialize(New StringReader(file.ToString()))
+        TreeHelper.UpdateTreeWithData(tree, profile.ControlBoardTree)
+        Assert.Equal("25", TreeHelper.GetNodeStringValue(watchdog))
+        Assert.Equal({"^CPRI 1 0", "^CPRI 2 1", "^CPRI 3 3", "^RWD 25"}, TreeHelper.GetSetCommands(tree, True, True).Take(4).ToArray())
+    End Sub
+End Class
+
+''' <summary>
+''' R5 and R9 on a locked controller, through the main window against the simulated controller on
+''' /dev/ttyUSB90: Load from Controller asks for the key until the controller takes it, then reads;
+''' Add/Remove Lock removes the lock with the key.
+''' </summary>
+<Collection("Serial port")>
+Public Class LockedConfigurationTests
+    Private WithEvents answerer As New Forms.Timer With {.Interval = 100}
+    Private keys As New Queue(Of String)
+    Private keysAsked As Integer
+
+    Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick
+        For Each f As Forms.Form In Forms.Application.OpenForms.Cast(Of Forms.Form)().ToList()
+            If TypeOf f Is RoborunPlus.YesNoForm Then
+                f.DialogResult = Forms.DialogResult.No
+            ElseIf TypeOf f Is RoborunPlus.ObtainLockKeyForm AndAlso f.Visible AndAlso keys.Count > 0 Then
+                keysAsked += 1
+                CType(f, RoborunPlus.ObtainLockKeyForm).txtUnlockKey.Text = keys.Dequeue()
+                CType(f, RoborunPlus.ObtainLockKeyForm).btnOk.PerformClick()
+            ElseIf f.GetType().Name = "MessageBoxForm" Then
+                f.DialogResult = Forms.DialogResult.Yes
+            End If
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LockedControllerIsReadWithItsKeyAndTheLockIsRemoved()
+        Dim controller As Process = DeviceConnectionTests.StartController()
+        Dim form As New RoborunPlus.Roborun
+        Try
+            GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Trees") & Path.DirectorySeparatorChar)
+            answerer.Start()
+            form.Show()
+            Assert.True(DeviceConnectionTests.WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
+            form.device.SendCommand("^RWD 42")
+            form.device.SendCommand("%lk 4242")
+
+            keys = New Queue(Of String)({"1111", "4242"})
+            form.btnLoadFromController.PerformClick()
+            Dim watchdog As TreeNode = form.treeControlBoard.Nodes(0).Nodes(1).Nodes(0).Nodes(0)
+            Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(watchdog) = "42", 3), "not read")
+            Assert.Equal(2, keysAsked)
+
+            keys = New Queue(Of String)({"4242"})
+            form.btnAddRemoveLock.PerformClick()
+            form.device.SendCommand("~RWD")
+            Assert.True(DeviceConnectionTests.WaitFor(Function() form.device.PopLastCommandAndClear("RWD") = "42", 3), "still locked")
+            Assert.Equal(3, keysAsked)
+        Finally
+            answerer.Stop()
+            form.Close()
+            DeviceConnectionTests.StopController(controller)
+        End Try
     End Sub
 End Class

@@ -23,6 +23,8 @@ Module Controller
     Private lk As New Object()
     Private config As New Dictionary(Of String, String)
     Private eeprom As New Dictionary(Of String, String)
+    ' A lock key (not "0") guards the configuration: "%UK key" unlocks the next command that reads
+    ' or writes it; "?lk" tells whether the controller is locked now.
     Private lockKey As String = "0"
     Private unlocked As Boolean
     Private clockOffset As Double
@@ -192,11 +194,12 @@ Module Controller
                 If remember AndAlso Not history.Contains(command) AndAlso history.Count < 32 Then history.Add(command)
                 Return Query(name, args)
             Case "~"c
-                If lockKey <> "0" AndAlso Not unlocked Then Return "-"
+                If Not UseUnlock() Then Return "-"
                 If args.Length > 0 Then Return name & "=" & Value(name & " " & args(0), Value(name))
                 Dim values = config.Where(Function(p) p.Key.StartsWith(name & " ")).OrderBy(Function(p) Val(p.Key.Substring(name.Length + 1))).Select(Function(p) p.Value).ToArray()
                 Return name & "=" & If(values.Length > 0, String.Join(":", values), Value(name))
             Case "^"c
+                If Not UseUnlock() Then Return "-"
                 If args.Length = 0 OrElse args.Any(Function(a) Not IsNumeric(a)) Then Return "-"
                 config(If(args.Length = 1, name, name & " " & args(0))) = args(args.Length - 1)
                 Return "+"
@@ -214,6 +217,13 @@ Module Controller
                 Return String.Join(vbCr, Enumerable.Range(0, list.Length).Where(Function(i) list(i) <> "-").Select(Function(i) "|" & name & "=" & list(i) & ":" & i))
         End Select
         Return "-"
+    End Function
+
+    ''' <summary>True when no lock key is set or the last "%UK" gave the right key; that unlock is then used up.</summary>
+    Private Function UseUnlock() As Boolean
+        Dim allowed As Boolean = lockKey = "0" OrElse unlocked
+        unlocked = False
+        Return allowed
     End Function
 
     Private Function Value(ByVal key As String, Optional ByVal fallback As String = "0") As String
@@ -331,12 +341,11 @@ Module Controller
                 config = New Dictionary(Of String, String)(eeprom)
                 calibrating = False
             Case "EERST"
-                If Not confirmed Then Return "-"
+                If Not confirmed OrElse Not UseUnlock() Then Return "-"
                 FactoryDefaults()
             Case "LK"
-                If args.Length <> 1 OrElse Not IsNumeric(args(0)) OrElse (lockKey <> "0" AndAlso Not unlocked) Then Return "-"
+                If args.Length <> 1 OrElse Not IsNumeric(args(0)) OrElse Not UseUnlock() Then Return "-"
                 lockKey = CLng(args(0)).ToString()
-                unlocked = False
             Case "UK"
                 unlocked = lockKey = "0" OrElse (args.Length = 1 AndAlso IsNumeric(args(0)) AndAlso CLng(args(0)).ToString() = lockKey)
                 If Not unlocked Then Return "-"

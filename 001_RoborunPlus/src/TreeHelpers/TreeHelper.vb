@@ -175,20 +175,73 @@ Namespace TreeHelpers
             Next
         End Sub
 
+        ''' <summary>
+        ''' The read commands of the tree's values: one "~NAME" per configuration name, whose reply
+        ''' carries every channel. The nodes then wait for that reply (TreeCommandListener).
+        ''' </summary>
         Public Shared Function GetRequestCommands(ByVal tree As TreeView) As List(Of String)
-            Throw New NotImplementedException("R5: request commands of the configuration tree")
+            Dim commands As New List(Of String)
+            For Each node As TreeNode In AllNodes(tree.Nodes)
+                Dim config As NodeConfig = TryCast(node.Tag, NodeConfig)
+                If config Is Nothing OrElse config.Command.CommandText = "" Then Continue For
+                config.IsRequested = True
+                If Not commands.Contains("~" & config.Command.Name) Then commands.Add("~" & config.Command.Name)
+            Next
+            Return commands
         End Function
 
+        ''' <summary>
+        ''' The write commands "^NAME [channel] value" of the nodes that hold a value, only of the
+        ''' changed ones when updatedOnly, of the children too when includeChildren. The nodes are
+        ''' then no longer marked changed.
+        ''' </summary>
         Public Shared Function GetSetCommands(ByVal tree As TreeView, ByVal updatedOnly As Boolean, ByVal includeChildren As Boolean) As List(Of String)
-            Throw New NotImplementedException("R6: set commands of the configuration tree")
+            Dim commands As New List(Of String)
+            Dim nodes As IEnumerable(Of TreeNode) = tree.Nodes
+            If includeChildren Then nodes = AllNodes(tree.Nodes)
+            For Each node As TreeNode In nodes
+                Dim config As NodeConfig = TryCast(node.Tag, NodeConfig)
+                Dim value As String = GetNodeStringValue(node)
+                If config Is Nothing OrElse config.Command.CommandText = "" OrElse value = "" Then Continue For
+                If updatedOnly AndAlso Not CType(node.Control, INodeControl).IsChanged Then Continue For
+                commands.Add("^" & config.Command.CommandText & " " & value)
+                SetNodeChanged(node, False)
+            Next
+            Return commands
         End Function
 
+        ''' <summary>The text and editor value of every node, for a profile file.</summary>
         Public Shared Function GetDataTree(ByVal tree As TreeView) As TextValueTree
-            Throw New NotImplementedException("R7: profile data of the configuration tree")
+            Dim data As New TextValueTree
+            AddData(data, tree.Nodes)
+            Return data
         End Function
 
+        Private Shared Sub AddData(ByVal data As TextValueTree, ByVal nodes As TreeNodeCollection)
+            For Each node As TreeNode In nodes
+                Dim child As New TextValueTree With {.Text = node.Text, .Value = GetNodeStringValue(node)}
+                AddData(child, node.Nodes)
+                data.Nodes.Add(child)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Puts a profile's values into the nodes of the same texts, marked changed so that Save to
+        ''' Controller sends them. Nodes the profile does not have keep their values.
+        ''' </summary>
         Public Shared Sub UpdateTreeWithData(ByVal tree As TreeView, ByVal data As TextValueTree)
-            Throw New NotImplementedException("R7: loading profile data into the configuration tree")
+            If data IsNot Nothing Then UpdateNodes(tree.Nodes, data)
+        End Sub
+
+        Private Shared Sub UpdateNodes(ByVal nodes As TreeNodeCollection, ByVal data As TextValueTree)
+            Dim unused As New List(Of TextValueTree)(data.Nodes)
+            For Each node As TreeNode In nodes
+                Dim item As TextValueTree = unused.FirstOrDefault(Function(d) d.Text = node.Text)
+                If item Is Nothing Then Continue For
+                unused.Remove(item)
+                If item.Value <> "" OrElse GetNodeStringValue(node) <> "" Then SetNodeText(node, item.Value, True)
+                UpdateNodes(node.Nodes, item)
+            Next
         End Sub
 
         ''' <summary>The value of the node's editor; "" for a node without one.</summary>
