@@ -164,9 +164,9 @@ Public Class CalibrationForm
         Next
         Threading.Thread.Sleep(500)
         Dim response As String() = Device.PopAllCommandsAndClear("AI")
-        ' This requires at least 101 entries, although only the first 100 are averaged. Since 110
-        ' queries were sent, a few lost replies still pass.
-        If response.Length - 1 < 100 Then
+        ' Only the first 100 entries are averaged. Since 110 queries were sent, a few lost replies
+        ' still pass.
+        If response.Length < 100 Then
             Throw New Exception("Number of responses returned is " + response.Length.ToString + ", but was expecting to receive 100.")
         End If
         ' Sized NumChannels + 1, but only indexes 0 to NumChannels - 1 are used.
@@ -239,10 +239,10 @@ Public Class CalibrationForm
         Threading.Thread.Sleep(500)
         Dim responseAmps As String() = Device.PopAllCommandsAndClear("AI")
         Dim responseVolts As String() = Device.PopAllCommandsAndClear("V")
-        If responseAmps.Length - 1 < 100 Then
+        If responseAmps.Length < 100 Then
             Throw New Exception("Number of AI responses returned is " + responseAmps.Length.ToString + ", but was expecting to receive 100.")
         End If
-        If responseVolts.Length - 1 < 100 Then
+        If responseVolts.Length < 100 Then
             Throw New Exception("Number of V responses returned is " + responseVolts.Length.ToString + ", but was expecting to receive 100.")
         End If
         Dim amps As Double = 0
@@ -267,7 +267,7 @@ Public Class CalibrationForm
         amps /= 100
         Dim avgVolt As Double = volt / 100
         If avgVolt = 0 Then avgVolt = 1
-        If amps < 4 Then
+        If amps < 4000 Then
             If MsgBoxResult.Yes <> ShowMessage("Analog input is less than 4.0." + vbCrLf + "Continue anyway?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal) Then
                 worker.CancelAsync()
                 CheckCancellation(worker, e)
@@ -335,17 +335,17 @@ Public Class CalibrationForm
     End Sub
     Private Sub workerAmpsCalib_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles workerAmpsCalib.DoWork
         Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
-        Dim values(25) As Double
+        Dim values(24) As Double
         Dim currentCmd As Int32 = 0
         Dim totalCmds As Double = 25 + 2
         Device.SendCommand("# C")
-        ' Clears old ZPAC replies so the pop after ~ZPAC holds only this query's answer. Exactly
-        ' two entries are required, and the value is parsed from the first.
+        ' Clears old ZPAC replies so the pop after ~ZPAC holds only this query's answer, the one
+        ' entry required.
         Device.PopAllCommandsAndClear("ZPAC")
         Device.SendCommand("~ZPAC " + ampsIndex.ToString)
         Threading.Thread.Sleep(50)
         Dim response As String() = Device.PopAllCommandsAndClear("ZPAC")
-        If response.Length - 1 <> 1 Then Throw New Exception("Unable to obtain old ZPAC value. Aborting calibration.")
+        If response.Length <> 1 Then Throw New Exception("Unable to obtain old ZPAC value. Aborting calibration.")
         Dim args As List(Of Int32?) = TreeHelper.SplitIntegerArgs(response(0), ":")
         If args.Count = 0 OrElse args(0) Is Nothing Then Throw New Exception("Null 'ZPAC' command response. Aborting calibration.")
         Dim oldCalib As Int32 = args(0).Value
@@ -360,7 +360,7 @@ Public Class CalibrationForm
         Dim min As Double = Double.MaxValue
         Dim max As Double = Double.MinValue
         ' Clearing A and V first means each per-sample pop below sees only that sample's replies,
-        ' and the check in the loop requires exactly two entries per pop.
+        ' and the check in the loop requires exactly one entry per pop.
         Device.PopAllCommandsAndClear("A")
         Device.PopAllCommandsAndClear("V")
         Device.SendCommand(applyPowerCommand + "1000")
@@ -379,7 +379,7 @@ Public Class CalibrationForm
             ' Every abort path in this loop sets power to 0, writes the old ZPAC back and sends
             ' %EELD before it throws. This keeps a failed run from leaving power applied or the
             ' 1024 reset in place, so keep the same steps in any new failure branch.
-            If ampsResponse.Length - 1 <> 1 OrElse voltsResponse.Length - 1 <> 1 Then
+            If ampsResponse.Length <> 1 OrElse voltsResponse.Length <> 1 Then
                 Device.SendCommand(applyPowerCommand + "0")
                 Device.SendCommand("^ZPAC " & ampsIndex & " " & oldCalib)
                 Threading.Thread.Sleep(10)
@@ -433,11 +433,9 @@ Public Class CalibrationForm
                        ", Max = " + Convert.ToInt32(max).ToString + _
                        ", Average = " + Convert.ToInt32(acc / 25).ToString + _
                        ". Yes to Save to Controller?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal) = MsgBoxResult.Yes Then
-            ' The array has 26 slots but only 0 to 24 are filled, so slot 25 stays 0 and takes
-            ' part in the sort. The saved value averages the entries at sorted positions 14 and
-            ' 15, which leaves out the low and high ends. The min, max and average in the prompt
-            ' come from the 25 samples instead.
-            Device.SendCommand("^ZPAC " & ampsIndex & " " + Convert.ToInt32((values(15) + values(14)) / 2).ToString)
+            ' The saved value is the median of the 25 samples, which leaves out the low and high
+            ' ends. The min, max and average in the prompt come from all of them.
+            Device.SendCommand("^ZPAC " & ampsIndex & " " + Convert.ToInt32(values(12)).ToString)
             Threading.Thread.Sleep(200)
             Device.SendCommand("%CLSAV 1 321654987")
             Threading.Thread.Sleep(500)

@@ -93,26 +93,31 @@ Public Class frmJoystickConfig
         ' Probes ports 0 to 3 in order and keeps the first one that reports connected. When none
         ' does, JoystickID is left at 3. Any exception counts as no joystick.
         Try
-            SetJoystickID(0)
-            ' Detection reads the label text that GetCaps writes, so changing the "Yes" text there
-            ' breaks the port scan.
-            If lblCorrConn.Text = "Yes" Then
-                currentPort = 0
+            If Me.joystick.CorrectlyConnected Then
+                ' A joystick still there keeps its port: probing from 0 again would switch it away.
+                currentPort = Me.joystick.JoystickID
             Else
-                SetJoystickID(1)
+                SetJoystickID(0)
+                ' Detection reads the label text that GetCaps writes, so changing the "Yes" text there
+                ' breaks the port scan.
                 If lblCorrConn.Text = "Yes" Then
-                    currentPort = 1
+                    currentPort = 0
                 Else
-                    SetJoystickID(2)
+                    SetJoystickID(1)
                     If lblCorrConn.Text = "Yes" Then
-                        currentPort = 2
+                        currentPort = 1
                     Else
-                        SetJoystickID(3)
+                        SetJoystickID(2)
                         If lblCorrConn.Text = "Yes" Then
-                            currentPort = 3
+                            currentPort = 2
                         Else
-                            isConnected = False
-                            currentPort = 99
+                            SetJoystickID(3)
+                            If lblCorrConn.Text = "Yes" Then
+                                currentPort = 3
+                            Else
+                                isConnected = False
+                                currentPort = 99
+                            End If
                         End If
                     End If
                 End If
@@ -216,16 +221,16 @@ Public Class frmJoystickConfig
 
 
     ''' <summary>
-    ''' Maps a raw reading on a 0..65534 scale onto minValue..maxvalue. Int floors toward negative
+    ''' Maps a raw reading on the 0..65535 scale onto minValue..maxvalue. Int floors toward negative
     ''' infinity, so negative results round down. Example with a -1000..1000 slider: 32767 gives
-    ''' -1000 + 0.49998 * 2000 = -0.03, floored to -1, then snapped to the middle 0; 65535 gives
-    ''' 1000.03, floored to 1000.
+    ''' -1000 + 0.49999 * 2000 = -0.02, floored to -1, then snapped to the middle 0; 65535 gives
+    ''' 1000.
     ''' </summary>
     Private Function Adjust(ByVal value As Integer, ByVal minValue As Integer, ByVal maxvalue As Integer)
         Dim newVal As Integer = value
         Dim middle As Integer = CInt(Microsoft.VisualBasic.Int(minValue + ((maxvalue - minValue) / 2)))
 
-        newVal = CInt(Microsoft.VisualBasic.Int(minValue + ((value / 65534) * (maxvalue - minValue))))
+        newVal = CInt(Microsoft.VisualBasic.Int(minValue + ((value / MAX_VALUE) * (maxvalue - minValue))))
 
         If newVal < minValue Then
             Return minValue
@@ -234,7 +239,7 @@ Public Class frmJoystickConfig
 
         Else
             ' If within 10 points of the middle, set it on the middle
-            If Math.Abs(Math.Abs(newVal) - Math.Abs(middle)) < 10 Then newVal = middle
+            If Math.Abs(newVal - middle) < 10 Then newVal = middle
             Return newVal
 
         End If

@@ -138,7 +138,8 @@ Namespace AxJKJoystick2
                         If type = 1 Then
                             Post(Sub() RaiseButton(number + 1, value <> 0))
                         ElseIf type = 2 AndAlso number < _axes.Length Then
-                            _axes(number) = If(number < 4, value + 32767, value)
+                            ' Stick axes -32767..32767 become the driver's 0..65535.
+                            _axes(number) = If(number < 4, CInt((Math.Max(value, -32767) + 32767) * 65535L \ 65534), value)
                             If number < 4 Then
                                 Post(Sub() RaisePosChange(_axes(0), _axes(1), _axes(2), _axes(3)))
                             Else

@@ -270,7 +270,9 @@ Module Controller
         Dim din As Integer = (1 << (CInt(Math.Floor(t)) Mod Channels("DI"))) Or If(CInt(Math.Floor(t / 4)) Mod 2 = 1, &H80, 0)
         Select Case name
             Case "AI", "AIC"
-                If calibrating Then Return If(calibrationSource = 1 AndAlso k = 1, 4950, 2500) + noise
+                ' Calibration bench: 2.5 V on every input (5 V on input 1 after "!d 1"); input k reads
+                ' 0.4 % per k low, which "^ZAIC k" corrects in thousandths.
+                If calibrating Then Return (If(calibrationSource = 1 AndAlso k = 1, 5000, 2500) * (250 - k) \ 250 + noise) * (1000 + CInt(Value("ZAIC " & k))) \ 1000
                 Return 2500 + CInt(1500 * Math.Sin(t / 2 + k))
             Case "PI", "PIC"
                 Return 1500 + CInt(500 * Math.Sin(t + k))
@@ -285,6 +287,9 @@ Module Controller
             Case "FF"
                 Return If(emergencyStop, &H10, 0)
             Case "A"
+                ' Calibration bench: full power drives 120 A (24 V at half duty into 0.1 ohm); output k
+                ' reads 2 A per k low, which "^ZPAC k" corrects (1024 = no correction).
+                If calibrating Then Return (Math.Abs(motor(k - 1)) * (120 - 2 * k) \ 100 + Math.Abs(noise)) * CInt(Value("ZPAC " & k, "1024")) \ 1024
                 Return Math.Abs(motor(k - 1)) * 15 \ 100 + Math.Abs(noise)
             Case "S"
                 Return motor(k - 1) * 3
