@@ -103,15 +103,36 @@ Public Class ConfigTreeTests
 End Class
 
 ''' <summary>
-''' R5 and R9 on a locked controller, through the main window against the simulated controller on
-''' /dev/ttyUSB90: Load from Controller asks for the key until the controller takes it, then reads;
-''' Add/Remove Lock removes the lock with the key.
+''' The configuration tab through the main window against the simulated controller on
+''' /dev/ttyUSB90: a locked controller (R5, R9), I/O names (R10) and the range capture (R12). The
+''' window's dialogs are answered as a user would: "read configuration?" No, the unlock key from
+''' the queue, and Yes to the lock removal.
 ''' </summary>
 <Collection("Serial port")>
-Public Class LockedConfigurationTests
+Public Class ConfigurationWindowTests
+    Implements IDisposable
+
+    Private ReadOnly controller As Process
+    Private ReadOnly form As RoborunPlus.Roborun
     Private WithEvents answerer As New Forms.Timer With {.Interval = 100}
     Private keys As New Queue(Of String)
     Private keysAsked As Integer
+
+    Public Sub New()
+        controller = DeviceConnectionTests.StartController()
+        form = New RoborunPlus.Roborun
+        GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Trees") & Path.DirectorySeparatorChar)
+        answerer.Start()
+        form.Show()
+        Assert.True(DeviceConnectionTests.WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
+        form.tabMain.SelectedTab = form.TabConfig
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not form.IsDisposed Then form.Close()
+        answerer.Stop()
+        DeviceConnectionTests.StopController(controller)
+    End Sub
 
     Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick
         For Each f As Forms.Form In Forms.Application.OpenForms.Cast(Of Forms.Form)().ToList()
@@ -129,31 +150,48 @@ Public Class LockedConfigurationTests
 
     <Fact>
     Public Sub LockedControllerIsReadWithItsKeyAndTheLockIsRemoved()
-        Dim controller As Process = DeviceConnectionTests.StartController()
-        Dim form As New RoborunPlus.Roborun
-        Try
-            GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Trees") & Path.DirectorySeparatorChar)
-            answerer.Start()
-            form.Show()
-            Assert.True(DeviceConnectionTests.WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
-            form.device.SendCommand("^RWD 42")
-            form.device.SendCommand("%lk 4242")
+        form.device.SendCommand("^RWD 42")
+        form.device.SendCommand("%lk 4242")
+        keys = New Queue(Of String)({"1111", "4242"})
+        form.btnLoadFromController.PerformClick()
+        Dim watchdog As TreeNode = form.treeControlBoard.Nodes(0).Nodes(1).Nodes(0).Nodes(0)
+        Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(watchdog) = "42", 3), "not read")
+        Assert.Equal(2, keysAsked)
 
-            keys = New Queue(Of String)({"1111", "4242"})
-            form.btnLoadFromController.PerformClick()
-            Dim watchdog As TreeNode = form.treeControlBoard.Nodes(0).Nodes(1).Nodes(0).Nodes(0)
-            Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(watchdog) = "42", 3), "not read")
-            Assert.Equal(2, keysAsked)
+        keys = New Queue(Of String)({"4242"})
+        form.btnAddRemoveLock.PerformClick()
+        form.device.SendCommand("~RWD")
+        Assert.True(DeviceConnectionTests.WaitFor(Function() form.device.PopLastCommandAndClear("RWD") = "42", 3), "still locked")
+        Assert.Equal(3, keysAsked)
+    End Sub
 
-            keys = New Queue(Of String)({"4242"})
-            form.btnAddRemoveLock.PerformClick()
-            form.device.SendCommand("~RWD")
-            Assert.True(DeviceConnectionTests.WaitFor(Function() form.device.PopLastCommandAndClear("RWD") = "42", 3), "still locked")
-            Assert.Equal(3, keysAsked)
-        Finally
-            answerer.Stop()
-            form.Close()
-            DeviceConnectionTests.StopController(controller)
-        End Try
+    <Fact>
+    Public Sub IoNameGivenInTheTreeIsTheRunTabCaptionAndIsKept()
+        Dim dout1 As TreeNode = form.treeControlBoard.Nodes(2).Nodes(0)
+        CType(dout1.Control, NodeStringTextBox).Text = "Horn"
+        form.btnSaveToController.PerformClick()
+        Assert.Equal("Horn", form.lstDigitalOutputs.Items(0).Caption)
+        form.Close()
+        Assert.Contains("rcb200/dout1=Horn", Global.RoborunPlus.My.MySettings.Default.TreeAliasesString)
+    End Sub
+
+    <Fact>
+    Public Sub RangeCaptureFillsTheThreeNamedNodes()
+        Dim ain1 As TreeNode = form.treeControlBoard.Nodes(3).Nodes(0)
+        form.treeControlBoard.Nodes(3).Expand()
+        ain1.Expand()
+        Dim range As TreeNode = ain1.Nodes(2)
+        Dim minMax As Forms.Button = range.Control.Controls.OfType(Of Forms.Button)().First(Function(b) b.Text = "Min/Max")
+        minMax.PerformClick()
+        Dim until As DateTime = DateTime.Now.AddSeconds(2)
+        DeviceConnectionTests.WaitFor(Function() DateTime.Now > until, 3)
+        minMax.PerformClick()
+
+        Dim values() As Integer = range.Nodes.Select(Function(n) CInt(TreeHelper.GetNodeStringValue(n))).ToArray()
+        Assert.InRange(values(0), 1000, values(2) - 1)
+        Assert.Equal((values(0) + values(2)) \ 2, values(1))
+        Assert.InRange(values(2), values(0) + 1, 4000)
+        Assert.Equal({"^AMIN 1 " & values(0), "^ACTR 1 " & values(1), "^AMAX 1 " & values(2)},
+                     TreeHelper.GetSetCommands(form.treeControlBoard, True, True).ToArray())
     End Sub
 End Class
