@@ -18,9 +18,9 @@ namespace LeadExample
     /// <summary>
     /// The host window the library expects: documents in tabs, a status bar with the pointer and
     /// progress, the English defaults of the localized strings, and a plain menu whose items call
-    /// the library's commands by name. It has no camera, so the camera members do nothing.
+    /// the library's commands by name. Galleries, camera and counting: MainWindow.Gallery.cs.
     /// </summary>
-    public class MainWindow : Form, IMainWindow
+    public partial class MainWindow : Form, IMainWindow
     {
         static readonly string[] SizeModes = { "Normal", "Fit", "FitAlways", "FitWidth", "Stretch" };
         static readonly string[] InteractiveModes = { "None", "Pan", "MagnifyGlass" };
@@ -101,6 +101,7 @@ namespace LeadExample
             Controls.Add(statusStrip);
             Controls.Add(_menu);
             MainMenuStrip = _menu;
+            InitGalleryCameraCount();
             UpdateCommands();
         }
 
@@ -240,12 +241,17 @@ namespace LeadExample
 
         public void progress(string caption, int percentageCompleted, eProgressItemType progressType)
         {
+            if (InvokeRequired)
+            {
+                BeginInvoke((MethodInvoker)delegate { progress(caption, percentageCompleted, progressType); });
+                return;
+            }
             _status.Text = caption;
             _progress.Style = progressType == eProgressItemType.Marquee ? ProgressBarStyle.Marquee : ProgressBarStyle.Continuous;
             _progress.Value = Math.Max(0, Math.Min(100, percentageCompleted));
         }
 
-        public string localizedString2(string strId, string strUs) { return strUs; }
+        public string localizedString2(string strId, string strUs) { return _strings.GetString(strId) ?? strUs; }
         public string localizedString1(string strId) { return _strings.GetString(strId) ?? strId; }
         public ResourceManager getResourceManager() { return _strings; }
         public Image getImage(string desc) { return null; }
@@ -255,7 +261,7 @@ namespace LeadExample
         public Color getForeColor() { return Color.Yellow; }
         public int getDecimals() { return 2; }
         public AnnUnit getUnit() { return AnnUnit.Micrometer; }
-        public void canOpenGalleryFile(ThumbGallery tg, bool canOpen) { }
+        public void canOpenGalleryFile(ThumbGallery tg, bool canOpen) { _openSelected.Enabled = canOpen; }
 
         public void saveThere(string fileName, RasterImageFormat format, int qualityFactor, bool saveAnnotations, bool saveExtraInfo)
         {
@@ -272,11 +278,6 @@ namespace LeadExample
             Invoke((MethodInvoker)delegate { _manager.createStillAnnotationForm(width, height, captionName, bitsPerPixel, byteRow, dpi, extraInfo, imgSrc, showBehind); });
         }
 
-        public void invokeAddTextObject(int x, int y, int width, int height, bool border, string textString, Color brush)
-        {
-            throw new NotImplementedException("L20: add the count label");
-        }
-
         public bool updateGuiDpiFromFile(int dpi) { return true; }
 
         public string compactPath(string fullPath)
@@ -288,15 +289,12 @@ namespace LeadExample
         public void imageEmail() { _manager.SendImage(); }
         public void imagePrint() { _manager.Print(); }
 
-        // No camera, no extended focus/exposure, no calibration bar in this host.
+        // No extended focus/exposure, no camera settings, no fast save, no calibration bar in this host.
         public void ExtendedFocus(string[] srcFiles, string dstFile) { }
         public void ExtendedExposure(string[] srcFiles, string dstFile) { }
         public string settingsTagToHuman(string settingsTag) { return settingsTag; }
         public bool settingsTagToCamera(string settingsTag) { return false; }
-        public uint connectedCameraId() { return 0; }
         public uint settingsTagToCameraId(string settingsTag) { return 0; }
-        public void LiveWindowIsClosing() { }
-        public void doneImageAcquisition(ImageSource imgSrc) { }
         public void imageFastSave() { }
         public void insertCalibrationBar() { }
 
@@ -307,7 +305,17 @@ namespace LeadExample
         {
             Application.EnableVisualStyles();
             MainWindow window = new MainWindow();
-            window.Load += delegate { foreach (string file in args) window.getLeadManager().FileOpenRecentDocument(file); };
+            window.Load += delegate
+            {
+                List<string> folders = new List<string>();
+                foreach (string file in args)
+                    if (System.IO.Directory.Exists(file))
+                        folders.Add(file);
+                    else
+                        window.getLeadManager().FileOpenRecentDocument(file);
+                if (folders.Count > 0)
+                    window.ShowGalleries(folders[0], folders[folders.Count - 1]);
+            };
             Application.Run(window);
         }
     }

@@ -475,7 +475,7 @@ namespace Leadtools.WinForms
         }
         protected override void ClearItems()
         {
-            foreach (RasterImageListItem i in this) { i.ImageList = null; i.Selected = false; }
+            if (_owner != null) foreach (RasterImageListItem i in this) { i.ImageList = null; i.Selected = false; }
             base.ClearItems();
             if (_owner != null) _owner.ItemsChanged();
         }

@@ -870,6 +870,19 @@ namespace Insight
                 int ppi;
                 ppi = (actImage.XResolution + actImage.YResolution) / 2;
 
+                // The new document is bottom-left like a camera frame, so a top-left image hands
+                // it its rows bottom first.
+                if (actImage.ViewPerspective == RasterViewPerspective.TopLeft)
+                {
+                    byte[] row = new byte[3 * width];
+                    for (int top = 0, bottom = height - 1; top < bottom; top++, bottom--)
+                    {
+                        Buffer.BlockCopy(img24, 3 * width * top, row, 0, row.Length);
+                        Buffer.BlockCopy(img24, 3 * width * bottom, img24, 3 * width * top, row.Length);
+                        Buffer.BlockCopy(row, 0, img24, 3 * width * bottom, row.Length);
+                    }
+                }
+
                 unsafe
                 {
                     // img24 is pinned only for this call, so the pointer is valid only while the
@@ -897,9 +910,9 @@ namespace Insight
             foreach (TBlob curBlob in blobs)
             {
                 xC = (int)curBlob.xc;
-                // The label's y is flipped against the row index: a centre in row 10 of a 480-row
-                // image gives 470.
-                yC = height - (int)curBlob.yc;
+                // In bottom-left images such as camera frames the label's y is flipped against the
+                // row index: a centre in row 10 of a 480-row image gives 470.
+                yC = (actImage.ViewPerspective == RasterViewPerspective.BottomLeft) ? height - (int)curBlob.yc : (int)curBlob.yc;
                 blobStrId = "#" + blobIdx.ToString();
                 if (countData.showExtraInfo == true)
                 {

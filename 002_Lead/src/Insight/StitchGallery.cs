@@ -426,6 +426,9 @@ namespace Insight {
 					string[] fileNames = new string[thisBrowser.SelectedItems.Count];
 					if (thisBrowser.SelectedItems.Count > 0) {
 						thisBrowser.DoDragDrop(items[0].FileName, DragDropEffects.Copy);
+						// Moved out by the gallery it was dropped on: this gallery has no watcher.
+						if (!File.Exists(items[0].FileName))
+							thisBrowser.Items.RemoveAt(thisBrowser.Items.IndexOf(items[0]));
 					}
 				}
 				catch (Exception ex) {
@@ -481,6 +484,7 @@ namespace Insight {
 				// copy, so the source file leaves its folder.
 				if (File.Exists(fileName) && !File.Exists(destFileName)) {
 					transferFile(fileName, destFileName, false);
+					Add(destFileName, ThumbGallery.ImageTag.None);
 				}
 			}
 		}

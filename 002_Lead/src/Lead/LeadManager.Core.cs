@@ -5,6 +5,7 @@ using System.Drawing.Printing;
 using System.IO;
 using System.Resources;
 using System.Windows.Forms;
+using System.Xml;
 
 using Leadtools;
 using Leadtools.Annotations;
@@ -490,15 +491,36 @@ namespace Lead
         }
 
         /// <summary>
-        /// Camera facts kept beside the image in image.cam.xml; false when there are none.
+        /// Camera facts kept beside the image in image.cam.xml:
+        /// &lt;CameraInfo&gt;&lt;CameraName/&gt;&lt;CameraId/&gt;&lt;SettingsTag/&gt;&lt;/CameraInfo&gt;.
+        /// False when there is no such file or it cannot be read; a missing element stays empty.
         /// </summary>
         public bool readCameraInfo(string fileName, out string cameraName, out uint cameraId, out string settingsTag)
         {
             cameraName = settingsTag = string.Empty;
             cameraId = 0;
-            if (!File.Exists(fileName + ApplicationEnvironment.fileExtCameraSettings))
+            string infoFileName = fileName + ApplicationEnvironment.fileExtCameraSettings;
+            if (!File.Exists(infoFileName))
                 return false;
-            throw new NotImplementedException("L18: read the camera info file");
+            try
+            {
+                XmlDocument doc = new XmlDocument();
+                doc.Load(infoFileName);
+                XmlNode node = doc.SelectSingleNode("/CameraInfo/CameraName");
+                if (node != null)
+                    cameraName = node.InnerText.Trim();
+                node = doc.SelectSingleNode("/CameraInfo/CameraId");
+                if (node != null)
+                    cameraId = uint.Parse(node.InnerText.Trim());
+                node = doc.SelectSingleNode("/CameraInfo/SettingsTag");
+                if (node != null)
+                    settingsTag = node.InnerText.Trim();
+                return true;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
         }
 
         #endregion

@@ -446,13 +446,13 @@ namespace Lead.UI
                 {
                     // Cleanup
                     _leadManager.AutomationManager.Automations.Remove(automation);
-                    // The pan viewer is disposed and cleared, so a later close does not dispose it
-                    // again.
-                    if (_leadManager.PanViewer.PanViewer.Viewer != null)
+                    // This control's viewer is disposed; the pan viewer lets go of it when it
+                    // showed it, and keeps showing another document's viewer.
+                    if (_leadManager.PanViewer.PanViewer.Viewer == _viewer)
                     {
-                        _leadManager.PanViewer.PanViewer.Viewer.Dispose();
+                        _leadManager.PanViewer.PanViewer.Viewer = null;
                     }
-                    _leadManager.PanViewer.PanViewer.Viewer = null;
+                    _viewer.Dispose();
                     automation.Container.Dispose();
                 }
             }
