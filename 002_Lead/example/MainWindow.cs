@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Globalization;
+using System.Reflection;
 using System.Resources;
 using System.Windows.Forms;
 
@@ -62,6 +63,7 @@ namespace LeadExample
             Item(file, "Print", "Print", _manager.Print);
             Item(file, "Print preview", "PrintPreview", _manager.PrintPreview);
             Item(file, "Image info", "Info", _manager.Info);
+            AddSaveAndPrintItems(file);
             Item(file, "Close", null, CloseActive);
             ToolStripMenuItem view = Menu("View");
             foreach (string mode in SizeModes)
@@ -146,9 +148,73 @@ namespace LeadExample
         {
             TabPage page = _tabs.SelectedTab;
             if (page != null && !((AnnotationsControl)page.Controls[0]).Close(this, new CancelEventArgs()))
-                _tabs.TabPages.Remove(page);
+                RemovePage(page);
             UpdateCommands();
         }
+
+        /// <summary>
+        /// Removes a document's tab. Mono's TabControl fails, or leaves the next page hidden and
+        /// inactive, when the selected page is removed; so a neighbour is selected first.
+        /// </summary>
+        void RemovePage(TabPage page)
+        {
+            int index = _tabs.TabPages.IndexOf(page);
+            if (_tabs.SelectedTab == page)
+                _tabs.SelectedIndex = _tabs.TabCount == 1 ? -1 : (index == 0 ? 1 : index - 1);
+            _tabs.TabPages.Remove(page);
+        }
+
+        #region Save, extra info, realize, e-mail and print
+
+        void AddSaveAndPrintItems(ToolStripMenuItem file)
+        {
+            Item(file, "Annotations save format...", "SaveFormat", _manager.SaveFormat);
+            Item(file, "Extra info...", "SaveAs", EditExtraInfo);
+            Item(file, "Realize to file...", "Realize", RealizeToFile);
+            Item(file, "Send as e-mail", "SaveAs", imageEmail);
+            Item(file, "Print with printer choice...", "Print", _manager.PrintWithPrinterSelecting);
+        }
+
+        /// <summary>
+        /// Shows the active document's extra info to be changed; it is written with the next save.
+        /// </summary>
+        void EditExtraInfo()
+        {
+            AnnotationsControl doc = _manager.ActiveAnnotationsControl;
+            object info = doc.ExtraInfo;
+            using (Form form = new Form { Text = "Extra info", Size = new Size(440, 460), StartPosition = FormStartPosition.CenterParent })
+            using (DataGridView grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = false, RowHeadersVisible = false })
+            {
+                grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill;
+                grid.Columns.Add("Field", "Field");
+                grid.Columns.Add("Value", "Value");
+                grid.Columns[0].ReadOnly = true;
+                foreach (FieldInfo field in typeof(ExtraInfo).GetFields())
+                    if (field.FieldType == typeof(string))
+                        grid.Rows.Add(field.Name, field.GetValue(info));
+                form.Controls.Add(grid);
+                form.Controls.Add(new Button { Text = "OK", Dock = DockStyle.Bottom, DialogResult = DialogResult.OK });
+                if (form.ShowDialog(this) != DialogResult.OK)
+                    return;
+                grid.EndEdit();
+                foreach (DataGridViewRow row in grid.Rows)
+                    typeof(ExtraInfo).GetField((string)row.Cells[0].Value).SetValue(info, row.Cells[1].Value as string);
+                doc.ExtraInfo = (ExtraInfo)info;
+            }
+        }
+
+        void RealizeToFile()
+        {
+            using (SaveFileDialog dlg = new SaveFileDialog())
+            {
+                dlg.Filter = "JPEG (*.jpg)|*.jpg|TIFF (*.tif)|*.tif|BMP (*.bmp)|*.bmp";
+                dlg.InitialDirectory = _defaultFolder;
+                if (dlg.ShowDialog(this) == DialogResult.OK)
+                    _manager.RealizeToFile(dlg.FileName, new[] { RasterImageFormat.Jpeg, RasterImageFormat.Tif, RasterImageFormat.Bmp }[dlg.FilterIndex - 1]);
+            }
+        }
+
+        #endregion
 
         void ShowPanWindow()
         {
@@ -218,7 +284,7 @@ namespace LeadExample
                 AnnotationsControl ctrl = (AnnotationsControl)page.Controls[0];
                 if ((ctrl.ImageSource & imgSource) != 0 && !ctrl.Close(this, new CancelEventArgs()))
                 {
-                    _tabs.TabPages.Remove(page);
+                    RemovePage(page);
                     closed++;
                 }
             }
@@ -338,6 +404,7 @@ namespace LeadExample
             { "LeadManager_ResizeTrimError", "The trim rectangle is outside the image." },
             { "LeadManager_SaveAnnotationsSaveAsTagsWarning", "The annotations could not be saved as a TIFF tag." },
             { "LeadManager_SendMailSubject", "Image" },
+            { "MAPI_SendMailError", "The mail program could not take the message (MAPI error {0})." },
             { "LeadManager_UnitMicrometer", " µm" }, { "LeadManager_UnitMillimeter", " mm" },
             { "LeadManager_UnitCentimeter", " cm" }, { "LeadManager_UnitInch", " in" },
             { "MeasurementSquare", "²" },

@@ -1,6 +1,7 @@
 // Stand-in for the LEADTOOLS imaging SDK (Leadtools.Codecs), which can't be had here: a plain
 // replacement that loads and saves real image files through System.Drawing (BMP, JPEG, PNG, GIF,
-// TIFF; the JPEG 2000 formats are written as PNG). Tags go to a side file "<file>.tag<id>".
+// TIFF; the JPEG 2000 formats are written as PNG). Tags are written into TIFF files and into the
+// Exif segment of JPEG files.
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;
@@ -10,7 +11,8 @@ using System.Text;
 
 namespace Leadtools.Codecs
 {
-    public class CodecsJpegSaveOptions { public int QualityFactor { get; set; } = 90; }
+    /// <summary>QualityFactor runs from 2 (best quality) to 255 (smallest file).</summary>
+    public class CodecsJpegSaveOptions { public int QualityFactor { get; set; } = 20; }
     public class CodecsJpegOptions { public CodecsJpegSaveOptions Save { get; } = new CodecsJpegSaveOptions(); }
     public class CodecsJpeg2000SaveOptions { public float CompressionRatio { get; set; } = 20; }
     public class CodecsJpeg2000Options { public CodecsJpeg2000SaveOptions Save { get; } = new CodecsJpeg2000SaveOptions(); }
@@ -28,15 +30,21 @@ namespace Leadtools.Codecs
         public static void Shutdown() { }
         public void Dispose() { }
 
-        /// <summary>Loads an image file; throws when it is missing or not an image.</summary>
+        /// <summary>
+        /// Loads an image file at the file's bits per pixel (1, 4, 8, 24 or 32; other depths as 24,
+        /// or 32 with alpha); throws when it is missing or not an image.
+        /// </summary>
         public RasterImage Load(string fileName)
         {
             byte[] bytes = File.ReadAllBytes(fileName);
             using (MemoryStream ms = new MemoryStream(bytes))
             using (Bitmap bmp = new Bitmap(ms))
             {
-                RasterImage img = new RasterImage(bmp);
+                RasterImage img = new RasterImage(bmp, true);
                 img.OriginalFormat = FormatOf(bmp.RawFormat, fileName);
+                int bpp = BitsPerPixelOf(bytes, img.OriginalFormat);
+                if (bpp <= 8) img.ReduceTo(bpp == 8 ? 8 : (bpp > 1 ? 4 : 1));
+                else img.ConvertTo(bpp == 32 || bpp == 64 ? 32 : 24, false);
                 if (img.XResolution <= 0 || img.YResolution <= 0)
                 {
                     // libgdiplus gives no resolution for BMP: read the header's pixels per metre; else 96
@@ -56,6 +64,25 @@ namespace Leadtools.Codecs
         public RasterImage Load(string fileName, int bitsPerPixel, int order, int firstPage, int lastPage)
         {
             return Load(fileName);
+        }
+
+        // The depth the file's header gives: PNG IHDR, BMP biBitCount, GIF colour table size, JPEG
+        // frame components, TIFF BitsPerSample x SamplesPerPixel; 24 when unknown.
+        private static int BitsPerPixelOf(byte[] b, RasterImageFormat format)
+        {
+            if (format == RasterImageFormat.Png && b.Length > 25)
+                return b[24] * new[] { 1, 0, 3, 1, 2, 0, 4 }[Math.Min(6, (int)b[25])];
+            if (format == RasterImageFormat.Bmp && b.Length > 29) return BitConverter.ToUInt16(b, 28);
+            if (format == RasterImageFormat.Gif && b.Length > 10) return (b[10] & 7) + 1;
+            if (format == RasterImageFormat.Jpeg)
+                for (int i = 2; i + 9 < b.Length && b[i] == 0xFF; i += 2 + (b[i + 2] << 8 | b[i + 3]))
+                    if (b[i + 1] >= 0xC0 && b[i + 1] <= 0xC2) return 8 * b[i + 9];
+            if (format == RasterImageFormat.Tif)
+            {
+                Tiff tiff = new Tiff(b, 0);
+                return tiff.Value(258, 1) * tiff.Value(277, 1);
+            }
+            return 24;
         }
 
         private static RasterImageFormat FormatOf(ImageFormat f, string fileName)
@@ -88,7 +115,7 @@ namespace Leadtools.Codecs
                     ImageCodecInfo ci = ImageCodecInfo.GetImageEncoders().First(c => c.FormatID == ImageFormat.Jpeg.Guid);
                     using (EncoderParameters ep = new EncoderParameters(1))
                     {
-                        ep.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.Quality, (long)Math.Max(1, Math.Min(100, Options.Jpeg.Save.QualityFactor)));
+                        ep.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.Quality, (long)Math.Max(1, Math.Min(100, 101 - Options.Jpeg.Save.QualityFactor * 2 / 5)));
                         b.Save(ms, ci, ep);
                     }
                 }
@@ -127,41 +154,156 @@ namespace Leadtools.Codecs
             }
             else if (f.Equals(ImageFormat.Tiff) && b.Length > 8 && b[0] == (byte)'I')
             {
-                // a new first directory: the old entries plus X/Y resolution (rationals appended) and unit inch
-                int ifd = BitConverter.ToInt32(b, 4), n = BitConverter.ToUInt16(b, ifd), at = b.Length + (b.Length & 1);
-                var entries = Enumerable.Range(0, n).Select(i => b.Skip(ifd + 2 + 12 * i).Take(12).ToArray())
-                    .Where(e => BitConverter.ToUInt16(e, 0) != 282 && BitConverter.ToUInt16(e, 0) != 283 && BitConverter.ToUInt16(e, 0) != 296).ToList();
-                entries.Add(Entry(282, 5, at)); entries.Add(Entry(283, 5, at + 8)); entries.Add(Entry(296, 3, 2));
-                entries.Sort((x, y) => BitConverter.ToUInt16(x, 0).CompareTo(BitConverter.ToUInt16(y, 0)));
-                MemoryStream o = new MemoryStream();
-                o.Write(b, 0, b.Length); if ((b.Length & 1) == 1) o.WriteByte(0);
-                foreach (int v in new[] { dpiX, 1, dpiY, 1 }) o.Write(BitConverter.GetBytes(v), 0, 4);
-                int newIfd = (int)o.Length;
-                o.Write(BitConverter.GetBytes((short)entries.Count), 0, 2);
-                foreach (byte[] e in entries) o.Write(e, 0, 12);
-                o.Write(BitConverter.GetBytes(BitConverter.ToInt32(b, ifd + 2 + 12 * n)), 0, 4);
-                b = o.ToArray();
-                BitConverter.GetBytes(newIfd).CopyTo(b, 4);
+                byte[] rx = BitConverter.GetBytes(dpiX).Concat(BitConverter.GetBytes(1)).ToArray();
+                byte[] ry = BitConverter.GetBytes(dpiY).Concat(BitConverter.GetBytes(1)).ToArray();
+                b = Tiff.With(b, 0, (282, 5, rx), (283, 5, ry), (296, 3, new byte[] { 2, 0 }));
             }
             return b;
         }
         private static byte[] BigEndian(int v) { return new[] { (byte)(v >> 24), (byte)(v >> 16), (byte)(v >> 8), (byte)v }; }
-        private static byte[] Entry(int tag, int type, int value)
+
+        private static readonly byte[] ExifHeader = Encoding.ASCII.GetBytes("Exif\0\0");
+
+        // Where the TIFF inside a JPEG's Exif segment starts (-1: none), and where the segment
+        // starts and ends; without one, 'at' is where a new one goes (after SOI and JFIF APP0).
+        private static int ExifStart(byte[] b, out int at, out int end)
         {
-            return BitConverter.GetBytes((short)tag).Concat(BitConverter.GetBytes((short)type)).Concat(BitConverter.GetBytes(1)).Concat(BitConverter.GetBytes(value)).ToArray();
+            at = end = 2;
+            for (int i = 2; i + 4 < b.Length && b[i] == 0xFF && b[i + 1] != 0xDA; i += 2 + (b[i + 2] << 8 | b[i + 3]))
+            {
+                int next = i + 2 + (b[i + 2] << 8 | b[i + 3]);
+                if (b[i + 1] == 0xE1 && b.Skip(i + 4).Take(6).SequenceEqual(ExifHeader)) { at = i; end = next; return i + 10; }
+                if (b[i + 1] == 0xE0) at = end = next;
+            }
+            return -1;
         }
 
-        private static string TagFile(string fileName, int id) { return fileName + ".tag" + id; }
-
+        /// <summary>
+        /// Writes the tag into the file: into the first directory of a TIFF, or of the Exif segment
+        /// of a JPEG (made when there is none). Other formats hold no tags.
+        /// </summary>
         public void WriteTag(string fileName, int pageNumber, RasterTagMetadata tag)
         {
-            File.WriteAllBytes(TagFile(fileName, tag.Id), tag.Data ?? new byte[0]);
+            byte[] b = File.ReadAllBytes(fileName), data = tag.Data ?? new byte[0];
+            var entry = (tag.Id, (int)tag.DataType, data);
+            if (b.Length > 8 && (b[0] == (byte)'I' || b[0] == (byte)'M') && b[1] == b[0])
+                b = Tiff.With(b, 0, entry);
+            else if (b.Length > 2 && b[0] == 0xFF && b[1] == 0xD8)
+            {
+                int at, end, exif = ExifStart(b, out at, out end);
+                byte[] tiff = exif < 0 ? new byte[] { (byte)'I', (byte)'I', 42, 0, 8, 0, 0, 0, 0, 0, 0, 0, 0, 0 } : b.Skip(exif).Take(end - exif).ToArray();
+                tiff = Tiff.With(tiff, 0, entry);
+                if (tiff.Length + 8 > 0xFFFF) throw new InvalidOperationException("The tags do not fit into the Exif segment");
+                byte[] segment = new byte[] { 0xFF, 0xE1, (byte)((tiff.Length + 8) >> 8), (byte)(tiff.Length + 8) }.Concat(ExifHeader).Concat(tiff).ToArray();
+                b = b.Take(at).Concat(segment).Concat(b.Skip(end)).ToArray();
+            }
+            else
+                throw new NotSupportedException("The file format holds no tags: " + fileName);
+            File.WriteAllBytes(fileName, b);
         }
 
+        /// <summary>The tag from the file's first directory (or its Exif directory); null when absent.</summary>
         public RasterTagMetadata ReadTag(string fileName, int pageNumber, int id)
         {
-            string f = TagFile(fileName, id);
-            return File.Exists(f) ? new RasterTagMetadata(id, File.ReadAllBytes(f)) : null;
+            byte[] b = File.ReadAllBytes(fileName);
+            int at, end, start = b.Length > 2 && b[0] == 0xFF && b[1] == 0xD8 ? ExifStart(b, out at, out end) : 0;
+            if (start < 0 || b.Length < start + 8 || (b[start] != (byte)'I' && b[start] != (byte)'M')) return null;
+            int type;
+            byte[] data = new Tiff(b, start).Data(id, out type);
+            return data == null ? null : new RasterTagMetadata(id, (RasterTagMetadataDataType)type, data);
+        }
+    }
+
+    /// <summary>
+    /// The first directory of a TIFF (also the TIFF inside a JPEG's Exif segment): reads entries in
+    /// either byte order, and writes copies with entries added or replaced.
+    /// </summary>
+    internal class Tiff
+    {
+        private static readonly int[] TypeSizes = { 1, 1, 1, 2, 4, 8, 1, 1, 2, 4, 8, 4, 8 };
+        private readonly byte[] _b;
+        private readonly int _start;
+        private readonly bool _bigEndian;
+
+        public Tiff(byte[] b, int start) { _b = b; _start = start; _bigEndian = b[start] == (byte)'M'; }
+
+        private int U16(int o) { o += _start; return _bigEndian ? _b[o] << 8 | _b[o + 1] : _b[o] | _b[o + 1] << 8; }
+        private int U32(int o) { return _bigEndian ? U16(o) << 16 | U16(o + 2) : U16(o) | U16(o + 2) << 16; }
+        private static int Size(int type) { return type < TypeSizes.Length ? TypeSizes[type] : 1; }
+        private byte[] Bytes(int v, int size)
+        {
+            byte[] a = BitConverter.GetBytes(v).Take(size).ToArray();
+            return _bigEndian ? a.Reverse().ToArray() : a;
+        }
+
+        // The entry of the tag in the directory at ifd: its type, count and where its data is.
+        private bool Find(int ifd, int tag, out int type, out int count, out int at)
+        {
+            type = count = at = 0;
+            if (ifd <= 0 || _start + ifd + 2 > _b.Length) return false;
+            for (int i = 0, n = U16(ifd); i < n && _start + ifd + 14 + 12 * i <= _b.Length; i++)
+            {
+                int e = ifd + 2 + 12 * i;
+                if (U16(e) != tag) continue;
+                type = U16(e + 2); count = U32(e + 4);
+                at = count * Size(type) <= 4 ? e + 8 : U32(e + 8);
+                return _start + at + count * Size(type) <= _b.Length;
+            }
+            return false;
+        }
+
+        /// <summary>The first value of a SHORT or LONG tag of the first directory.</summary>
+        public int Value(int tag, int missing)
+        {
+            int type, count, at;
+            if (!Find(U32(4), tag, out type, out count, out at)) return missing;
+            return type == 3 ? U16(at) : U32(at);
+        }
+
+        /// <summary>The bytes of a tag of the first directory, else of the Exif directory; null when absent.</summary>
+        public byte[] Data(int tag, out int type)
+        {
+            int count, at, exifType, exifCount, exif;
+            bool found = Find(U32(4), tag, out type, out count, out at);
+            if (!found && Find(U32(4), 34665, out exifType, out exifCount, out exif))
+                found = Find(U32(exif), tag, out type, out count, out at);
+            return found ? _b.Skip(_start + at).Take(count * Size(type)).ToArray() : null;
+        }
+
+        /// <summary>
+        /// A copy of a TIFF whose first directory is a new one appended at the end: the old entries,
+        /// less those given, plus the given ones (data of more than 4 bytes appended before it;
+        /// values of more than one byte in the file's byte order).
+        /// </summary>
+        public static byte[] With(byte[] b, int start, params (int Tag, int Type, byte[] Data)[] entries)
+        {
+            Tiff tiff = new Tiff(b, start);
+            int ifd = tiff.U32(4), n = tiff.U16(ifd);
+            MemoryStream o = new MemoryStream();
+            o.Write(b, start, b.Length - start);
+            if (o.Length % 2 == 1) o.WriteByte(0);
+            var list = Enumerable.Range(0, n).Where(i => !entries.Any(x => x.Tag == tiff.U16(ifd + 2 + 12 * i)))
+                .Select(i => b.Skip(start + ifd + 2 + 12 * i).Take(12).ToArray()).ToList();
+            foreach (var x in entries)
+            {
+                byte[] e = tiff.Bytes(x.Tag, 2).Concat(tiff.Bytes(x.Type, 2)).Concat(tiff.Bytes(x.Data.Length / Size(x.Type), 4)).Concat(new byte[4]).ToArray();
+                if (x.Data.Length <= 4) x.Data.CopyTo(e, 8);
+                else
+                {
+                    tiff.Bytes((int)o.Length, 4).CopyTo(e, 8);
+                    o.Write(x.Data, 0, x.Data.Length);
+                    if (o.Length % 2 == 1) o.WriteByte(0);
+                }
+                list.Add(e);
+            }
+            list = list.OrderBy(e => tiff._bigEndian ? e[0] << 8 | e[1] : e[0] | e[1] << 8).ToList();
+            int newIfd = (int)o.Length;
+            o.Write(tiff.Bytes(list.Count, 2), 0, 2);
+            foreach (byte[] e in list) o.Write(e, 0, 12);
+            o.Write(tiff.Bytes(tiff.U32(ifd + 2 + 12 * n), 4), 0, 4);
+            byte[] result = b.Take(start).Concat(o.ToArray()).ToArray();
+            tiff.Bytes(newIfd, 4).CopyTo(result, start + 4);
+            return result;
         }
     }
 }

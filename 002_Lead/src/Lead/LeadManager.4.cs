@@ -332,7 +332,7 @@ namespace Lead
             if ((annotationsControl != null) && (annotationsControl.Automation != null))
             {
                 bool fileExists = false;
-                string fileName = annotationsControl.FilePath;
+                string fileName = annotationsControl.ImageFileName;
                 try
                 {
                     // Any exception while checking the path, such as an invalid path string,

@@ -4,6 +4,7 @@ using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
 using System.Resources;
+using System.Text;
 using System.Windows.Forms;
 
 using Leadtools;
@@ -91,6 +92,7 @@ namespace Lead
 
             _panViewer = new AnnPanViewer();
             _panViewer.PanViewer = new RasterImagePanViewer();
+            _printDocument = new Print.ImagePrintDocument();
 
             _defaultFont = new AnnFont(new FontFamily("Arial"), new AnnLength(12, AnnUnit.Point), FontStyle.Regular);
             _defaultPen = new AnnPen(Color.Red, new AnnLength(2, AnnUnit.Pixel));
@@ -285,6 +287,8 @@ namespace Lead
         {
             AnnotationsControl documentInfo = new AnnotationsControl(themeColor);
             documentInfo.ImageFileName = (fileName == null) ? string.Empty : fileName;
+            if (fileName != null)
+                documentInfo.ExtraInfo = ReadExtraInfo(fileName);
             documentInfo.ImageSource = (fileName == null) ? ImageSource.Pasted : GetImageSource(image.OriginalFormat);
             documentInfo.Initialize(_paintProperties, _interactiveMode, image, fileName, true);
 
@@ -358,14 +362,81 @@ namespace Lead
 
         #region Save (L4)
 
+        /// <summary>
+        /// Saves the active document into its own file in the given format, with its annotations
+        /// beside it or in the TIFF tag. A pasted image asks for a name first; cancelling that
+        /// throws, so a closing document stays open. Errors go to the caller.
+        /// </summary>
         public void Save(bool saveImage, bool saveAnnotations, RasterImageFormat format)
         {
-            throw new NotImplementedException("L4: save the image and annotations");
+            AnnotationsControl tab = ActiveAnnotationsControl;
+            string fileName = tab.ImageFileName;
+            if (string.IsNullOrEmpty(fileName))
+            {
+                SaveAsNew(saveImage, saveAnnotations, tab.Text, true);
+                if (tab.Automation.ImageDirty || tab.Automation.ObjectsDirty)
+                    throw new OperationCanceledException();
+                return;
+            }
+            RasterImage image = tab.Viewer.Image;
+            if (saveImage)
+                _codecs.Save(image, fileName, format, image.BitsPerPixel);
+            if (saveAnnotations)
+                SaveAnnotations(format, fileName, image.Page, tab.Automation.Container);
+            tab.Automation.ImageDirty = false;
+            tab.Automation.ObjectsDirty = false;
+            _mainWindow.UpdateCommands();
         }
 
+        // The Windows "XP" tags hold UTF-16 text; the others ASCII.
+        private static bool IsUnicodeTag(Tags tag)
+        {
+            return tag >= Tags.Title && tag <= Tags.Subject;
+        }
+
+        private static bool HoldsTags(string fileName)
+        {
+            string ext = Path.GetExtension(fileName).ToLowerInvariant();
+            return ext == ".tif" || ext == ".tiff" || ext == ".jpg" || ext == ".jpeg";
+        }
+
+        /// <summary>
+        /// Writes each field of the extra info that has a value into the image file as its TIFF/EXIF
+        /// tag (Tags). Files that hold no tags (or do not exist yet) get none.
+        /// </summary>
         public void SaveExtraInfo(string fileName, RasterCodecs codecs, ExtraInfo extraInfo)
         {
-            throw new NotImplementedException("L4: save the extra info");
+            if (!File.Exists(fileName) || !HoldsTags(fileName))
+                return;
+            object info = extraInfo;
+            foreach (Tags tag in Enum.GetValues(typeof(Tags)))
+            {
+                string text = (string)typeof(ExtraInfo).GetField(tag.ToString()).GetValue(info);
+                if (string.IsNullOrEmpty(text))
+                    continue;
+                byte[] data = IsUnicodeTag(tag) ? Encoding.Unicode.GetBytes(text + "\0") : Encoding.ASCII.GetBytes(text + "\0");
+                codecs.WriteTag(fileName, 1, new RasterTagMetadata((int)tag, IsUnicodeTag(tag) ? RasterTagMetadataDataType.Byte : RasterTagMetadataDataType.Ascii, data));
+            }
+        }
+
+        /// <summary>
+        /// The extra info kept in the image file's tags; fields without a tag stay empty.
+        /// </summary>
+        private ExtraInfo ReadExtraInfo(string fileName)
+        {
+            object info = new ExtraInfo();
+            if (!HoldsTags(fileName))
+                return (ExtraInfo)info;
+            foreach (Tags tag in Enum.GetValues(typeof(Tags)))
+            {
+                RasterTagMetadata metadata = _codecs.ReadTag(fileName, 1, (int)tag);
+                if (metadata != null)
+                {
+                    string text = IsUnicodeTag(tag) ? Encoding.Unicode.GetString(metadata.Data) : Encoding.ASCII.GetString(metadata.Data);
+                    typeof(ExtraInfo).GetField(tag.ToString()).SetValue(info, text.TrimEnd('\0'));
+                }
+            }
+            return (ExtraInfo)info;
         }
 
         #endregion
