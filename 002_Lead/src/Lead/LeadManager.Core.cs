@@ -4,7 +4,9 @@ using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
 using System.Resources;
+using System.Text;
 using System.Windows.Forms;
+using System.Xml;
 
 using Leadtools;
 using Leadtools.Annotations;
@@ -91,12 +93,13 @@ namespace Lead
 
             _panViewer = new AnnPanViewer();
             _panViewer.PanViewer = new RasterImagePanViewer();
+            _printDocument = new Print.ImagePrintDocument();
 
             _defaultFont = new AnnFont(new FontFamily("Arial"), new AnnLength(12, AnnUnit.Point), FontStyle.Regular);
             _defaultPen = new AnnPen(Color.Red, new AnnLength(2, AnnUnit.Pixel));
 
+            // the units that getTagStrUnit can label
             _availableUnits.Clear();
-            _availableUnits.Add(AnnUnit.Pixel, "Pixel (px)");
             _availableUnits.Add(AnnUnit.Micrometer, "Micrometer (µm)");
             _availableUnits.Add(AnnUnit.Millimeter, "Millimeter (mm)");
             _availableUnits.Add(AnnUnit.Centimeter, "Centimeter (cm)");
@@ -174,8 +177,8 @@ namespace Lead
         }
 
         /// <summary>
-        /// The length unit for new points and measurements; setting it also converts the selected
-        /// ruler-type object or polygon label.
+        /// The length unit for new points and measurements. Setting it (again) gives the selected
+        /// measurement or polygon label and the new ones this unit and the host's decimals.
         /// </summary>
         public AnnUnit Unit
         {
@@ -183,26 +186,12 @@ namespace Lead
             set
             {
                 _unit = value;
-                AnnotationsControl tab = ActiveAnnotationsControl;
-                if (tab == null)
-                    return;
-                AnnObject editObject = tab.Automation.CurrentEditObject;
-                if (editObject is IAnnRulerObject)
-                    ((IAnnRulerObject)editObject).MeasurementUnit = value;
-                else if (editObject is JaltatiaCustAnnEllipseObject)
-                    ((JaltatiaCustAnnEllipseObject)editObject).MeasurementUnit = value;
-                else if (editObject is AnnPolylineObject)
-                {
-                    editObject.Tag = setTagUnit(editObject.Tag, (int)value);
-                    updateSemiCustom(editObject);
-                }
-                tab.Viewer.Invalidate();
-                _mainWindow.UpdateCommands();
+                ApplyMeasurementSettings();
             }
         }
 
         /// <summary>
-        /// Protractors pick this up on their next paint (ProtractorEditDesigner).
+        /// The unit of protractor and two-line angles, applied like Unit.
         /// </summary>
         public AnnAngularUnit AngularUnit
         {
@@ -210,10 +199,53 @@ namespace Lead
             set
             {
                 _angularUnit = value;
-                AnnotationsControl tab = ActiveAnnotationsControl;
-                if (tab != null)
-                    tab.Viewer.Invalidate();
-                _mainWindow.UpdateCommands();
+                ApplyMeasurementSettings();
+            }
+        }
+
+        private void ApplyMeasurementSettings()
+        {
+            UpdateAllObjects();
+            AnnotationsControl tab = ActiveAnnotationsControl;
+            if (tab == null)
+                return;
+            AnnObject editObject = tab.Automation.CurrentEditObject;
+            if (editObject is AnnPolylineObject && !(editObject is IAnnRulerObject))
+            {
+                editObject.Tag = setTagDecimals(setTagUnit(editObject.Tag, (int)_unit), DefaultDecimals);
+                updateSemiCustom(editObject);
+            }
+            else if (editObject != null)
+                SetMeasurement(editObject);
+            tab.Viewer.Invalidate();
+            _mainWindow.UpdateCommands();
+        }
+
+        /// <summary>
+        /// Gives a ruler-type object, the area ellipse or an angle object the manager's units and
+        /// the host's decimals.
+        /// </summary>
+        private void SetMeasurement(AnnObject obj)
+        {
+            IAnnRulerObject ruler = obj as IAnnRulerObject;
+            if (ruler != null)
+            {
+                ruler.MeasurementUnit = _unit;
+                ruler.Precision = DefaultDecimals;
+            }
+            JaltatiaCustAnnEllipseObject ellipse = obj as JaltatiaCustAnnEllipseObject;
+            if (ellipse != null)
+            {
+                ellipse.MeasurementUnit = _unit;
+                ellipse.Precision = DefaultDecimals;
+                ellipse.UnitAbbreviation = getTagStrUnit((int)_unit, false);
+            }
+            IAnnProtractorObject protractor = obj as IAnnProtractorObject;
+            if (protractor != null)
+            {
+                protractor.AngularUnit = _angularUnit;
+                protractor.AngularUnitAbbreviation = GetAngularUnit();
+                protractor.AnglePrecision = DefaultDecimals;
             }
         }
 
@@ -228,8 +260,8 @@ namespace Lead
         #endregion
 
         /// <summary>
-        /// Gives the tool templates the current default font, pen, fill and text colour, so the
-        /// next object drawn uses them.
+        /// Gives the tool templates the current default font, pen, fill and text colour, units
+        /// and decimals, so the next object drawn uses them.
         /// </summary>
         private void UpdateAllObjects()
         {
@@ -253,6 +285,7 @@ namespace Lead
                 }
                 if (template.SupportsBrush)
                     template.Brush = (_defaultFillColor == Color.Transparent) ? null : new AnnSolidBrush(_defaultFillColor);
+                SetMeasurement(template);
             }
         }
 
@@ -285,11 +318,14 @@ namespace Lead
         {
             AnnotationsControl documentInfo = new AnnotationsControl(themeColor);
             documentInfo.ImageFileName = (fileName == null) ? string.Empty : fileName;
+            if (fileName != null)
+                documentInfo.ExtraInfo = ReadExtraInfo(fileName);
             documentInfo.ImageSource = (fileName == null) ? ImageSource.Pasted : GetImageSource(image.OriginalFormat);
             documentInfo.Initialize(_paintProperties, _interactiveMode, image, fileName, true);
 
             documentInfo.Automation.Active = true;
             documentInfo.Viewer.UseDpi = _useDpi;
+            documentInfo.Automation.Container.Objects.ItemAdded += new EventHandler<RasterCollectionEventArgs<AnnObject>>(Objects_ItemAdded);
 
             documentInfo.Viewer.MouseWheel += new MouseEventHandler(onMouseWheel);
             documentInfo.Viewer.MouseDoubleClick += new MouseEventHandler(onMouseDoubleClick);
@@ -302,6 +338,16 @@ namespace Lead
             SizeMode("Fit");
             updateAllSemiCustom();
             _mainWindow.UpdateCommands();
+        }
+
+        /// <summary>
+        /// Of the polylines drawn, only polygons and freehand shapes show the area and perimeter
+        /// label: the others start with its unit and decimals set and the label turned off.
+        /// </summary>
+        private void Objects_ItemAdded(object sender, RasterCollectionEventArgs<AnnObject> e)
+        {
+            if (!isSemiCustomAnnOject && e.Item is AnnPolylineObject && (e.Item.Tag & tagInitDone) == 0)
+                e.Item.Tag = setTagDecimals(setTagUnit(e.Item.Tag | tagInitDone, (int)_unit), DefaultDecimals);
         }
 
         private static ImageSource GetImageSource(RasterImageFormat format)
@@ -358,14 +404,81 @@ namespace Lead
 
         #region Save (L4)
 
+        /// <summary>
+        /// Saves the active document into its own file in the given format, with its annotations
+        /// beside it or in the TIFF tag. A pasted image asks for a name first; cancelling that
+        /// throws, so a closing document stays open. Errors go to the caller.
+        /// </summary>
         public void Save(bool saveImage, bool saveAnnotations, RasterImageFormat format)
         {
-            throw new NotImplementedException("L4: save the image and annotations");
+            AnnotationsControl tab = ActiveAnnotationsControl;
+            string fileName = tab.ImageFileName;
+            if (string.IsNullOrEmpty(fileName))
+            {
+                SaveAsNew(saveImage, saveAnnotations, tab.Text, true);
+                if (tab.Automation.ImageDirty || tab.Automation.ObjectsDirty)
+                    throw new OperationCanceledException();
+                return;
+            }
+            RasterImage image = tab.Viewer.Image;
+            if (saveImage)
+                _codecs.Save(image, fileName, format, image.BitsPerPixel);
+            if (saveAnnotations)
+                SaveAnnotations(format, fileName, image.Page, tab.Automation.Container);
+            tab.Automation.ImageDirty = false;
+            tab.Automation.ObjectsDirty = false;
+            _mainWindow.UpdateCommands();
         }
 
+        // The Windows "XP" tags hold UTF-16 text; the others ASCII.
+        private static bool IsUnicodeTag(Tags tag)
+        {
+            return tag >= Tags.Title && tag <= Tags.Subject;
+        }
+
+        private static bool HoldsTags(string fileName)
+        {
+            string ext = Path.GetExtension(fileName).ToLowerInvariant();
+            return ext == ".tif" || ext == ".tiff" || ext == ".jpg" || ext == ".jpeg";
+        }
+
+        /// <summary>
+        /// Writes each field of the extra info that has a value into the image file as its TIFF/EXIF
+        /// tag (Tags). Files that hold no tags (or do not exist yet) get none.
+        /// </summary>
         public void SaveExtraInfo(string fileName, RasterCodecs codecs, ExtraInfo extraInfo)
         {
-            throw new NotImplementedException("L4: save the extra info");
+            if (!File.Exists(fileName) || !HoldsTags(fileName))
+                return;
+            object info = extraInfo;
+            foreach (Tags tag in Enum.GetValues(typeof(Tags)))
+            {
+                string text = (string)typeof(ExtraInfo).GetField(tag.ToString()).GetValue(info);
+                if (string.IsNullOrEmpty(text))
+                    continue;
+                byte[] data = IsUnicodeTag(tag) ? Encoding.Unicode.GetBytes(text + "\0") : Encoding.ASCII.GetBytes(text + "\0");
+                codecs.WriteTag(fileName, 1, new RasterTagMetadata((int)tag, IsUnicodeTag(tag) ? RasterTagMetadataDataType.Byte : RasterTagMetadataDataType.Ascii, data));
+            }
+        }
+
+        /// <summary>
+        /// The extra info kept in the image file's tags; fields without a tag stay empty.
+        /// </summary>
+        private ExtraInfo ReadExtraInfo(string fileName)
+        {
+            object info = new ExtraInfo();
+            if (!HoldsTags(fileName))
+                return (ExtraInfo)info;
+            foreach (Tags tag in Enum.GetValues(typeof(Tags)))
+            {
+                RasterTagMetadata metadata = _codecs.ReadTag(fileName, 1, (int)tag);
+                if (metadata != null)
+                {
+                    string text = IsUnicodeTag(tag) ? Encoding.Unicode.GetString(metadata.Data) : Encoding.ASCII.GetString(metadata.Data);
+                    typeof(ExtraInfo).GetField(tag.ToString()).SetValue(info, text.TrimEnd('\0'));
+                }
+            }
+            return (ExtraInfo)info;
         }
 
         #endregion
@@ -490,15 +603,36 @@ namespace Lead
         }
 
         /// <summary>
-        /// Camera facts kept beside the image in image.cam.xml; false when there are none.
+        /// Camera facts kept beside the image in image.cam.xml:
+        /// &lt;CameraInfo&gt;&lt;CameraName/&gt;&lt;CameraId/&gt;&lt;SettingsTag/&gt;&lt;/CameraInfo&gt;.
+        /// False when there is no such file or it cannot be read; a missing element stays empty.
         /// </summary>
         public bool readCameraInfo(string fileName, out string cameraName, out uint cameraId, out string settingsTag)
         {
             cameraName = settingsTag = string.Empty;
             cameraId = 0;
-            if (!File.Exists(fileName + ApplicationEnvironment.fileExtCameraSettings))
+            string infoFileName = fileName + ApplicationEnvironment.fileExtCameraSettings;
+            if (!File.Exists(infoFileName))
                 return false;
-            throw new NotImplementedException("L18: read the camera info file");
+            try
+            {
+                XmlDocument doc = new XmlDocument();
+                doc.Load(infoFileName);
+                XmlNode node = doc.SelectSingleNode("/CameraInfo/CameraName");
+                if (node != null)
+                    cameraName = node.InnerText.Trim();
+                node = doc.SelectSingleNode("/CameraInfo/CameraId");
+                if (node != null)
+                    cameraId = uint.Parse(node.InnerText.Trim());
+                node = doc.SelectSingleNode("/CameraInfo/SettingsTag");
+                if (node != null)
+                    settingsTag = node.InnerText.Trim();
+                return true;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
         }
 
         #endregion
