@@ -91,6 +91,7 @@ Public Class RunTabTests
 
     <Xunit.Fact>
     Public Sub SlidersSendOneValuePerMotorChannel()
+        form.chkR2S1Mute.Checked = False
         form.btnR2S1PlusPlus.PerformClick()
         form.btnR2S2Minus.PerformClick()
         Dim command As String = "!M " & form.trkR2S1.LargeChange & " -" & form.trkR2S2.SmallChange
@@ -107,6 +108,7 @@ Public Class RunTabTests
         sent.Clear()
         WaitFor(Function() False, 0.5)
         Xunit.Assert.DoesNotContain(sent, Function(s) s.StartsWith("!M"))
+        form.chkR2S1Mute.Checked = False
     End Sub
 
     <Xunit.Fact>
@@ -114,7 +116,7 @@ Public Class RunTabTests
         Dim led As LedIndicator = form.lstDigitalOutputs.Items(1)
         Dim click As Reflection.MethodInfo = GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         click.Invoke(led.picIndicator, {EventArgs.Empty})
-        Xunit.Assert.True(WaitFor(Function() sent.Contains("!D1 2") AndAlso Reply("DO") = "2", 2))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains("!D1 2") AndAlso Reply("DO") = "2" AndAlso led.State = LedStates.On, 2))
         click.Invoke(led.picIndicator, {EventArgs.Empty})
         Xunit.Assert.True(WaitFor(Function() sent.Contains("!D0 2") AndAlso Reply("DO") = "0" AndAlso led.State = LedStates.Off, 2))
     End Sub
