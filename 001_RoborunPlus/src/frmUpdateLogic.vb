@@ -144,9 +144,9 @@ Public Class frmUpdateLogic
         If String.IsNullOrEmpty(txtFilePath.Text.Trim()) AndAlso Not SelectFile() Then Exit Sub
         If MsgBox("This operation can't be undone. Do you wish to continue?", MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
 
-        ' Drops the first three characters of the port name, so "COM4" gives "4". A name shorter
-        ' than three characters makes Substring throw.
-        Dim portStr As String = DevicePortName.Substring(3)
+        ' "COM4" gives "4"; a name without "COM" (such as /dev/ttyUSB0) is passed whole.
+        Dim portStr As String = DevicePortName
+        If portStr.StartsWith("COM") Then portStr = portStr.Substring(3)
         utilityArgs = My.Settings.LogicUtilityArgs.Replace("%Port%", portStr)
         utilityArgs = utilityArgs.Replace("%Num%", Num.ToString())
         ' %File% is substituted last, so placeholder text inside the chosen path is left as it is.
@@ -219,12 +219,17 @@ Public Class frmUpdateLogic
                 myProcess.Kill()
                 ReportLog(0, vbCrLf & "Utility terminated by user." & vbCrLf)
                 myProcess.Close()
+                e.Cancel = True
                 Exit Sub
             End If
             System.Threading.Thread.Sleep(50)
         Loop
 
+        ' WaitForExit also waits for the last lines of output.
+        myProcess.WaitForExit()
+        Dim exitCode As Integer = myProcess.ExitCode
         myProcess.Close()
+        If exitCode <> 0 Then Throw New Exception("The utility failed (exit code " & exitCode & ").")
 
         System.Threading.Thread.Sleep(100)
     End Sub

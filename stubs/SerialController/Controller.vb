@@ -6,7 +6,7 @@
 Module Controller
     Private Const Confirm As String = "321654987"
     Private Trn As String = "RCB200:PWR2460"
-    Private ReadOnly Fid As String = "Controller v1.3 RCB200 PWR2460 01/12/2026"
+    Private Fid As String = "Controller v1.3 RCB200 PWR2460 01/12/2026"
     Private verbose As Boolean
 
     ' Channels per reading; what the stand-in's control unit and power unit have.
@@ -102,7 +102,14 @@ Module Controller
     Private Sub ReadLoop()
         Dim line As New StringBuilder()
         Do
-            For Each b As Byte In PseudoTerminal.Receive(100)
+            Dim received As Byte() = PseudoTerminal.Receive(100)
+            ' In its loader the controller takes the bytes as a firmware transfer.
+            If Loader.Active Then
+                Dim newFid As String = Loader.Feed(received)
+                If newFid IsNot Nothing Then Fid = newFid
+                Continue Do
+            End If
+            For Each b As Byte In received
                 Select Case b
                     Case 5
                         If DateTime.Now >= dfuUntil Then PseudoTerminal.Send(Chr(6))
@@ -344,11 +351,19 @@ Module Controller
                 calibrating = False
                 eeprom = New Dictionary(Of String, String)(config)
             Case "DFU"
-                ' The controller restarts into its USB loader: the serial link is silent for a while.
+                ' The controller restarts into its USB loader: the serial link is silent for a while,
+                ' and the loader shows as /dev/dfu<n> (stubs/DFULoader looks for it).
                 If Not confirmed Then Return "-"
                 dfuUntil = DateTime.Now.AddSeconds(5)
+                PseudoTerminal.LinkFor(PseudoTerminal.LinkPath.Replace("ttyUSB", "dfu"), 5000)
                 streamInterval = 0
                 Array.Clear(motor, 0, motor.Length)
+            Case "FLD"
+                ' The controller restarts into its serial loader (Loader.vb) to receive new firmware.
+                If Not confirmed Then Return "-"
+                streamInterval = 0
+                Array.Clear(motor, 0, motor.Length)
+                Loader.Start(Fid)
             Case "SDIR"
                 Return String.Join(vbCr, sdFiles.Keys.Concat({"+"}))
             Case "SREAD"

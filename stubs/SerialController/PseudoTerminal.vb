@@ -72,7 +72,25 @@ Module PseudoTerminal
 
     Public Sub Close()
         If LinkPath <> "" Then unlink(LinkPath)
+        If extraLink <> "" Then unlink(extraLink)
         LinkPath = ""
+    End Sub
+
+    Private extraLink As String = ""
+
+    ''' <summary>
+    ''' Links the terminal as link too, for ms milliseconds.
+    ''' </summary>
+    Public Sub LinkFor(ByVal link As String, ByVal ms As Integer)
+        extraLink = link
+        unlink(link)
+        symlink(SlaveName, link)
+        Dim t As New Thread(Sub()
+                                Thread.Sleep(ms)
+                                If extraLink = link Then unlink(link)
+                            End Sub)
+        t.IsBackground = True
+        t.Start()
     End Sub
 
     ''' <summary>
