@@ -6,14 +6,14 @@
 Module Controller
     Private Const Confirm As String = "321654987"
     Private Trn As String = "RCB200:PWR2460"
-    Private Fid As String = "Controller v1.3 RCB200 PWR2460 01/12/2026"
+    Private Fid As String   ' ID of the firmware loaded through the serial loader (Loader.vb), else Nothing
     Private verbose As Boolean
 
     ' Channels per reading; what the stand-in's control unit and power unit have.
     Private ReadOnly Channels As New Dictionary(Of String, Integer) From {
-        {"AI", 4}, {"AIC", 4}, {"PI", 4}, {"PIC", 4}, {"DI", 8}, {"D", 1}, {"DO", 1}, {"FS", 1}, {"FF", 1},
+        {"AI", 4}, {"AIC", 4}, {"PI", 5}, {"PIC", 5}, {"DI", 9}, {"D", 1}, {"DO", 1}, {"FS", 1}, {"FF", 1},
         {"A", 4}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}}
-    Private Const DigitalOutputs As Integer = 4
+    Private Const DigitalOutputs As Integer = 2
 
     ' Constant lists for the script compiler (code = position; "-" = unused code).
     Private ReadOnly ConfigNames As String = "EE BKD OVL UVL THLD MXMD PWMF CPRI RWD ECHOF RSBR ACS AMS CLIN DFC DINA DINL DOA DOL AMOD AMIN AMAX ACTR ADB ALIN AINA AMINA AMAXA APOL PMOD PMIN PMAX PCTR PDB PLIN PINA PMINA PMAXA PPOL MMOD MXPF MXPR ALIM ATRIG ATGA ATGD KP KI KD PIDM ICAP MAC MDEC MVEL MXRPM MXTRN CLERD BPOL BLSTD BLFB BHOME BLL BHL BLLA BHLA SXC SXM ZAIC ZPAO ZPAC - - EMOD EPPR ELL EHL ELLA EHLA EHOME SKUSE SKMIN SKMAX SKCTR SKDB SKLIN CEN CNOD CBR CHB CAS CLSN CSRT CTPS SCRO BMOD BADJ BADV BZPW BFBK BEE"
@@ -24,6 +24,8 @@ Module Controller
     Private lk As New Object()
     Private config As New Dictionary(Of String, String)
     Private eeprom As New Dictionary(Of String, String)
+    ' A lock key (not "0") guards the configuration: "%UK key" unlocks the next command that reads
+    ' or writes it; "?lk" tells whether the controller is locked now.
     Private lockKey As String = "0"
     Private unlocked As Boolean
     Private clockOffset As Double
@@ -34,6 +36,7 @@ Module Controller
     Private calibrationSource As Integer
     Private scriptRunning As Boolean = True
     Private downloading As Boolean
+    Private script As New List(Of Byte)   ' the stored script's byte code
     Private lastLine As DateTime
     Private scriptVars(255) As Integer
     Private dfuUntil As DateTime
@@ -88,10 +91,24 @@ Module Controller
         t.Start()
     End Sub
 
+    ' Factory configuration, "NAME channels defaults": 0 channels is one value without a channel;
+    ' the defaults are given per channel, the last one repeating.
+    Private ReadOnly Defaults As String() = {
+        "CPRI 3 0,1,3", "RWD 0 10", "ACS 0 1", "AMS 2 1", "DINL 9 0", "DINA 9 0", "DOA 2 0",
+        "AINA 4 0", "AMOD 4 0", "AMIN 4 100", "ACTR 4 2500", "AMAX 4 4900", "ALIN 4 0", "ADB 4 5", "AMINA 4 0", "AMAXA 4 0",
+        "PINA 5 0", "PMOD 5 0", "PMIN 5 1000", "PCTR 5 1500", "PMAX 5 2000", "PLIN 5 0", "PDB 5 5", "PMINA 5 0", "PMAXA 5 0",
+        "PWMF 0 160", "OVL 0 50", "THLD 0 1", "ALIM 2 120", "MXPF 2 100", "MMOD 2 0", "CLIN 2 0", "MAC 2 500", "MDEC 2 500",
+        "PIDM 2 0", "KP 2 20", "KI 2 10", "KD 2 0", "SXM 0 5", "SXC 5 0,25,50,75,100", "ZPAC 4 1024"}
+
     Private Sub FactoryDefaults()
         config.Clear()
-        For ch As Integer = 1 To 4
-            config("ZPAC " & ch) = "1024"
+        For Each d As String In Defaults
+            Dim parts As String() = d.Split(" "c)
+            Dim values As String() = parts(2).Split(","c)
+            If parts(1) = "0" Then config(parts(0)) = values(0)
+            For ch As Integer = 1 To CInt(parts(1))
+                config(parts(0) & " " & ch) = values(Math.Min(ch, values.Length) - 1)
+            Next
         Next
         eeprom = New Dictionary(Of String, String)(config)
     End Sub
@@ -185,11 +202,12 @@ Module Controller
                 If remember AndAlso Not history.Contains(command) AndAlso history.Count < 32 Then history.Add(command)
                 Return Query(name, args)
             Case "~"c
-                If lockKey <> "0" AndAlso Not unlocked Then Return "-"
+                If Not UseUnlock() Then Return "-"
                 If args.Length > 0 Then Return name & "=" & Value(name & " " & args(0), Value(name))
                 Dim values = config.Where(Function(p) p.Key.StartsWith(name & " ")).OrderBy(Function(p) Val(p.Key.Substring(name.Length + 1))).Select(Function(p) p.Value).ToArray()
                 Return name & "=" & If(values.Length > 0, String.Join(":", values), Value(name))
             Case "^"c
+                If Not UseUnlock() Then Return "-"
                 If args.Length = 0 OrElse args.Any(Function(a) Not IsNumeric(a)) Then Return "-"
                 config(If(args.Length = 1, name, name & " " & args(0))) = args(args.Length - 1)
                 Return "+"
@@ -209,6 +227,13 @@ Module Controller
         Return "-"
     End Function
 
+    ''' <summary>True when no lock key is set or the last "%UK" gave the right key; that unlock is then used up.</summary>
+    Private Function UseUnlock() As Boolean
+        Dim allowed As Boolean = lockKey = "0" OrElse unlocked
+        unlocked = False
+        Return allowed
+    End Function
+
     Private Function Value(ByVal key As String, Optional ByVal fallback As String = "0") As String
         Return If(config.ContainsKey(key), config(key), fallback)
     End Function
@@ -218,7 +243,7 @@ Module Controller
             Case "TRN"
                 Return "TRN=" & Trn
             Case "FID"
-                Return "FID=" & Fid
+                Return "FID=" & If(Fid, "Controller v1.3 " & Trn.Replace(":", " ") & " 01/12/2026")
             Case "LK"
                 Return "LK=" & If(lockKey <> "0" AndAlso Not unlocked, "1", "0")
             Case "TM"
@@ -324,12 +349,11 @@ Module Controller
                 config = New Dictionary(Of String, String)(eeprom)
                 calibrating = False
             Case "EERST"
-                If Not confirmed Then Return "-"
+                If Not confirmed OrElse Not UseUnlock() Then Return "-"
                 FactoryDefaults()
             Case "LK"
-                If args.Length <> 1 OrElse Not IsNumeric(args(0)) OrElse (lockKey <> "0" AndAlso Not unlocked) Then Return "-"
+                If args.Length <> 1 OrElse Not IsNumeric(args(0)) OrElse Not UseUnlock() Then Return "-"
                 lockKey = CLng(args(0)).ToString()
-                unlocked = False
             Case "UK"
                 unlocked = lockKey = "0" OrElse (args.Length = 1 AndAlso IsNumeric(args(0)) AndAlso CLng(args(0)).ToString() = lockKey)
                 If Not unlocked Then Return "-"
@@ -342,6 +366,7 @@ Module Controller
                 lastLine = DateTime.Now
                 scriptRunning = False
                 Array.Clear(scriptVars, 0, scriptVars.Length)
+                script.Clear()
                 Return "HLD"
             Case "CLMOD"
                 If Not confirmed Then Return "-"
@@ -363,7 +388,7 @@ Module Controller
                 If Not confirmed Then Return "-"
                 streamInterval = 0
                 Array.Clear(motor, 0, motor.Length)
-                Loader.Start(Fid)
+                Loader.Start(Query("FID", args).Substring(4))
             Case "SDIR"
                 Return String.Join(vbCr, sdFiles.Keys.Concat({"+"}))
             Case "SREAD"
@@ -383,7 +408,7 @@ Module Controller
 
     ''' <summary>
     ''' One line of a script download (Intel HEX): "+" when stored, "-" on a bad checksum. The end
-    ''' record, or 2 s without a line, ends the download.
+    ''' record, or 2 s without a line, ends the download; the end record reports the stored size.
     ''' </summary>
     Private Function ScriptLine(ByVal line As String) As String
         If line.StartsWith(":") Then
@@ -393,8 +418,21 @@ Module Controller
                 If Not Integer.TryParse(line.Substring(i, 2), Globalization.NumberStyles.HexNumber, Nothing, b) Then Return "-"
                 sum += b
             Next
-            If (sum And &HFF) <> 0 Then Return "-"
-            If line.Length >= 9 AndAlso line.Substring(7, 2) = "01" Then downloading = False
+            If (sum And &HFF) <> 0 OrElse line.Length < 11 Then Return "-"
+            Dim data As Byte() = Enumerable.Range(0, (line.Length - 11) \ 2).Select(Function(i) Convert.ToByte(line.Substring(9 + 2 * i, 2), 16)).ToArray()
+            Select Case line.Substring(7, 2)
+                Case "00"
+                    Dim address As Integer = Convert.ToInt32(line.Substring(3, 4), 16)
+                    Do While script.Count < address + data.Length
+                        script.Add(0)
+                    Loop
+                    For i As Integer = 0 To data.Length - 1
+                        script(address + i) = data(i)
+                    Next
+                Case "01"
+                    downloading = False
+                    Console.WriteLine("Script stored: " & script.Count & " bytes")
+            End Select
         End If
         Return "+"
     End Function
