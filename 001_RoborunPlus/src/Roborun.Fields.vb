@@ -217,7 +217,7 @@ Partial Public Class Roborun
     Private isFormClosed As Boolean
     Private _treesPath As String
     Private changingBoard As Boolean
-    Private constantsList As Evrelio.MicroBasic.Compiler.Common.CompilerConstantsList
+    Private constantsList As New Evrelio.MicroBasic.Compiler.Common.CompilerConstantsList("")
     Private controlBoardConfig As TreeHelpers.TreeConfig
     Private powerBoardConfig As TreeHelpers.TreeConfig
     Private dlgKey As Integer?

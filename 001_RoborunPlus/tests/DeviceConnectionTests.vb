@@ -7,7 +7,7 @@
 ''' </summary>
 <Xunit.Collection("Serial port")>
 Public Class DeviceConnectionTests
-    Private Const Link As String = "/dev/ttyUSB90"
+    Friend Const Link As String = "/dev/ttyUSB90"
     Private ReadOnly events As New Concurrent.ConcurrentQueue(Of String)
     Private ReadOnly commands As New Concurrent.ConcurrentQueue(Of RoborunPlus.DeviceHelpers.DeviceCommandEventArgs)
 
@@ -80,7 +80,7 @@ Public Class DeviceConnectionTests
         Return events.Where(Function(e) e = text).Count()
     End Function
 
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Double) As Boolean
+    Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Double) As Boolean
         Dim limit As DateTime = DateTime.Now.AddSeconds(seconds)
         Do Until condition()
             If DateTime.Now > limit Then Return False
@@ -90,7 +90,7 @@ Public Class DeviceConnectionTests
         Return True
     End Function
 
-    Private Shared Function StartController() As Process
+    Friend Shared Function StartController(Optional ByVal options As String = "") As Process
         Xunit.Assert.True(("" & Environment.GetEnvironmentVariable("LD_PRELOAD")).Contains("ptyshim.so"),
                           "SerialPort needs LD_PRELOAD=<repo>/stubs/SerialController/bin/<config>/net48/ptyshim.so")
         Dim dir As New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
@@ -98,7 +98,7 @@ Public Class DeviceConnectionTests
             dir = dir.Parent
         Loop
         Dim exe As String = IO.Directory.GetFiles(IO.Path.Combine(dir.FullName, "stubs", "SerialController", "bin"), "SerialController.exe", IO.SearchOption.AllDirectories).First()
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ 90")
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ 90 " & options)
         info.UseShellExecute = False
         info.RedirectStandardInput = True
         info.RedirectStandardOutput = True
@@ -108,7 +108,7 @@ Public Class DeviceConnectionTests
         Return controller
     End Function
 
-    Private Shared Sub StopController(ByVal controller As Process)
+    Friend Shared Sub StopController(ByVal controller As Process)
         If controller.HasExited Then Return
         controller.StandardInput.WriteLine("q")
         If Not controller.WaitForExit(5000) Then controller.Kill()

@@ -32,7 +32,7 @@ Public Class StartupTests
         End Try
     End Sub
 
-    Private Function StartMainForm() As RoborunPlus.Roborun
+    Friend Shared Function StartMainForm() As RoborunPlus.Roborun
         Dim form As New RoborunPlus.Roborun
         ' Form1_Load lists the tree files in <exe folder>/Trees; here the exe is the test host, so
         ' the form is pointed at the Trees folder beside this test instead.

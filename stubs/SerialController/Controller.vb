@@ -3,7 +3,7 @@
 ' runs, SD card files deleted are gone, and inputs and readings change over time.
 ' Usage: mono SerialController.exe [n] [control:power]   (links /dev/ttyUSB<n>, default 97;
 ' "q" + Enter, Ctrl+C or SIGTERM stops it; -v prints the traffic)
-Module Controller
+Partial Module Controller
     Private Const Confirm As String = "321654987"
     Private Trn As String = "RCB200:PWR2460"
     Private ReadOnly Fid As String = "Controller v1.3 RCB200 PWR2460 01/12/2026"
@@ -12,13 +12,13 @@ Module Controller
     ' Channels per reading; what the stand-in's control unit and power unit have.
     Private ReadOnly Channels As New Dictionary(Of String, Integer) From {
         {"AI", 4}, {"AIC", 4}, {"PI", 4}, {"PIC", 4}, {"DI", 8}, {"D", 1}, {"DO", 1}, {"FS", 1}, {"FF", 1},
-        {"A", 4}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}}
+        {"A", 4}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}, {"UT", 1}}
     Private Const DigitalOutputs As Integer = 4
 
     ' Constant lists for the script compiler (code = position; "-" = unused code).
     Private ReadOnly ConfigNames As String = "EE BKD OVL UVL THLD MXMD PWMF CPRI RWD ECHOF RSBR ACS AMS CLIN DFC DINA DINL DOA DOL AMOD AMIN AMAX ACTR ADB ALIN AINA AMINA AMAXA APOL PMOD PMIN PMAX PCTR PDB PLIN PINA PMINA PMAXA PPOL MMOD MXPF MXPR ALIM ATRIG ATGA ATGD KP KI KD PIDM ICAP MAC MDEC MVEL MXRPM MXTRN CLERD BPOL BLSTD BLFB BHOME BLL BHL BLLA BHLA SXC SXM ZAIC ZPAO ZPAC - - EMOD EPPR ELL EHL ELLA EHLA EHOME SKUSE SKMIN SKMAX SKCTR SKDB SKLIN CEN CNOD CBR CHB CAS CLSN CSRT CTPS SCRO BMOD BADJ BADV BZPW BFBK BEE"
     Private ReadOnly CommandNames As String = "G M P S C CB VAR AC DC DS D1 D0 - H EX MG MS PR PX PRX AX DX B SX CS - RC EES BND"
-    Private ReadOnly ValueNames As String = "A M P S C CB VAR SR CR BCR BS BSR BA V D DI AI PI T F FS FF B DO E CIS CIA CIP TM LK - - TR K DR AIC PIC MA CL CAN CF MGD MGT MGM MGS MGY - - FM HS - AD"
+    Private ReadOnly ValueNames As String = "A M P S C CB VAR SR CR BCR BS BSR BA V D DI AI PI T F FS FF B DO E CIS CIA CIP TM LK UT - TR K DR AIC PIC MA CL CAN CF MGD MGT MGM MGS MGY - - FM HS - AD"
 
     ' State. Configuration is keyed "NAME" (one value) or "NAME ch" (per channel).
     Private lk As New Object()
@@ -35,7 +35,6 @@ Module Controller
     Private scriptRunning As Boolean = True
     Private downloading As Boolean
     Private lastLine As DateTime
-    Private scriptVars(255) As Integer
     Private dfuUntil As DateTime
     Private history As New List(Of String)
     Private streamInterval As Integer
@@ -74,6 +73,7 @@ Module Controller
         StartThread(AddressOf ReadLoop)
         StartThread(AddressOf CommandLoop)
         StartThread(AddressOf StreamLoop)
+        StartThread(AddressOf ScriptLoop)
         Do
             Dim input As String = Console.ReadLine()
             If input Is Nothing Then Thread.Sleep(Timeout.Infinite)
@@ -124,12 +124,13 @@ Module Controller
             If verbose Then Console.WriteLine("<< " & line)
             SyncLock lk
                 If Value("ECHOF") <> "1" Then Reply(line)
-                If downloading AndAlso (DateTime.Now - lastLine).TotalSeconds < 2 Then
+                ' Other lines in a download (the program's keep-alive queries) are commands as usual.
+                If downloading AndAlso line.StartsWith(":") AndAlso (DateTime.Now - lastLine).TotalSeconds < 2 Then
                     lastLine = DateTime.Now
                     Reply(ScriptLine(line))
                     Continue Do
                 End If
-                downloading = False
+                If line.StartsWith(":") Then downloading = False
                 ' Several commands may share a line, separated by "_" outside quotes.
                 For Each command As String In Regex.Split(line, "_(?=(?:[^""]*""[^""]*"")*[^""]*$)")
                     If command.Trim() <> "" Then Reply(Execute(command.Trim()))
@@ -143,8 +144,6 @@ Module Controller
     ''' </summary>
     Private Sub StreamLoop()
         Do
-            ' A running script counts its loops in its first variable.
-            If scriptRunning Then scriptVars(0) += 1
             Dim interval As Integer = streamInterval
             Thread.Sleep(If(interval > 0, interval, 50))
             SyncLock lk
@@ -225,8 +224,9 @@ Module Controller
             Case "MBV", "MBB"
                 If args.Length < 2 Then Return "-"
                 Dim first As Integer = CInt(Val(args(0))), count As Integer = Math.Min(CInt(Val(args(1))), 6)
-                If first < 0 OrElse count < 1 OrElse first + count > scriptVars.Length Then Return "-"
-                Return name & "=" & String.Join(":", scriptVars.Skip(first).Take(count).Select(Function(v) If(name = "MBB", If(v <> 0, 1, 0), v)))
+                If first < 0 OrElse count < 1 OrElse first + count > intVars.Length Then Return "-"
+                Dim values As Integer() = If(name = "MBB", boolVars.Select(Function(v) If(v, 1, 0)).ToArray(), intVars)
+                Return name & "=" & String.Join(":", values.Skip(first).Take(count))
         End Select
         If Not Channels.ContainsKey(name) Then Return "-"
         If args.Length > 0 Then
@@ -270,6 +270,8 @@ Module Controller
                 Return 30 + k + CInt(2 * Math.Sin(t / 20))
             Case "V"
                 Return New Integer() {130, 240, 4950}(k - 1) + noise
+            Case "UT"
+                Return CInt(t)
         End Select
         Return 0
     End Function
@@ -298,7 +300,7 @@ Module Controller
             Case "R"
                 ' !r runs the script, !r 0 stops it, !r 2 restarts it from the beginning.
                 Dim mode As Integer = If(args.Length > 0, args(0), 1)
-                If mode = 2 Then Array.Clear(scriptVars, 0, scriptVars.Length)
+                If mode = 2 Then ResetScript()
                 scriptRunning = mode <> 0
             Case "GO", "HT"
             Case Else
@@ -334,7 +336,8 @@ Module Controller
                 downloading = True
                 lastLine = DateTime.Now
                 scriptRunning = False
-                Array.Clear(scriptVars, 0, scriptVars.Length)
+                loading.Clear()
+                ResetScript()
                 Return "HLD"
             Case "CLMOD"
                 If Not confirmed Then Return "-"
@@ -363,24 +366,6 @@ Module Controller
             Case Else
                 Return "-"
         End Select
-        Return "+"
-    End Function
-
-    ''' <summary>
-    ''' One line of a script download (Intel HEX): "+" when stored, "-" on a bad checksum. The end
-    ''' record, or 2 s without a line, ends the download.
-    ''' </summary>
-    Private Function ScriptLine(ByVal line As String) As String
-        If line.StartsWith(":") Then
-            Dim sum As Integer = 0
-            For i As Integer = 1 To line.Length - 2 Step 2
-                Dim b As Integer
-                If Not Integer.TryParse(line.Substring(i, 2), Globalization.NumberStyles.HexNumber, Nothing, b) Then Return "-"
-                sum += b
-            Next
-            If (sum And &HFF) <> 0 Then Return "-"
-            If line.Length >= 9 AndAlso line.Substring(7, 2) = "01" Then downloading = False
-        End If
         Return "+"
     End Function
 End Module
