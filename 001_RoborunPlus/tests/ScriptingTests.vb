@@ -27,7 +27,7 @@ Public Class ScriptingTests
             Click(form, "Download to Node")
             Xunit.Assert.Contains("<< ?CL", output)
             Xunit.Assert.Contains("<< @03%SLD 321654987", output)
-            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script loaded: 38 bytes"), 2), "not stored")
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script stored: 38 bytes"), 2), "not stored")
             Xunit.Assert.Empty(boxes)
 
             ' Over the controller's 4 KB of script storage.
@@ -51,7 +51,7 @@ Public Class ScriptingTests
         Try
             form.syntaxEditor.Text = Script
             Click(form, "Download")
-            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script loaded: 38 bytes"), 2), "not stored")
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script stored: 38 bytes"), 2), "not stored")
             form.syntaxEditor.IsInspectingVariables = True
             Xunit.Assert.Equal("count VarInteger = 0", Hint(form, "count"))
 

@@ -48,7 +48,7 @@ Partial Module Controller
         If record(3) = 1 Then
             downloading = False
             scriptCode = loading.ToArray()
-            Console.WriteLine("Script loaded: " & scriptCode.Length & " bytes")
+            Console.WriteLine("Script stored: " & scriptCode.Length & " bytes")
         ElseIf address + record(0) > ScriptCapacity Then
             Return "-"
         End If
