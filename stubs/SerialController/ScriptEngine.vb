@@ -34,7 +34,8 @@ Partial Module Controller
 
     ''' <summary>
     ''' One line of a script download (Intel HEX): "+" when stored, "-" on a bad checksum or beyond
-    ''' the script storage. The end record, or 2 s without a line, ends the download.
+    ''' the script storage. The end record, or 2 s without a line, ends the download; the end record
+    ''' reports the stored size.
     ''' </summary>
     Private Function ScriptLine(ByVal line As String) As String
         Dim record As New List(Of Byte)
