@@ -1,8 +1,9 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' R28-R30: the Scripting tab against the simulated controller (started with -v, so its output shows
-''' the lines it received and the scripts it stored): download to a node and a refused download,
+''' R26, R28-R30: the Scripting tab against the simulated controller (started with -v, so its output shows
+''' the lines it received and the scripts it stored): the controller's constants, download to a node
+''' and a refused download,
 ''' inspecting the running script's variables, run / pause / restart. Modal boxes the program shows
 ''' on the way are closed as a user would and counted.
 ''' </summary>
@@ -16,6 +17,33 @@ Public Class ScriptingTests
         "Dim count As Integer" & vbCrLf & "Dim flag As Boolean" & vbCrLf & "Dim table[8] As Integer" & vbCrLf &
         "top:" & vbCrLf & "count = count + 1" & vbCrLf & "flag = count Mod 2 = 0" & vbCrLf &
         "table[count Mod 8] = count * 10" & vbCrLf & "Wait(10)" & vbCrLf & "GoTo top"
+
+    <Xunit.Fact>
+    Public Sub ScriptingTabTakesTheControllersConstants()
+        Dim controller = StartController()
+        Dim form = StartConnected(False)
+        Try
+            ' A constants reply while the Scripting tab was never opened.
+            form.device.SendCommand("|?")
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Any(Function(l) l.EndsWith("|?=AD:51")), 2))
+            Pause(200)
+            form.syntaxEditor.Text = "Dim t As Integer" & vbCrLf & "t = GetValue(_UT, 1) + GetValue(_VOLTS, 1)"
+            Click(form, "Build")
+            Xunit.Assert.Equal("1 error(s)", Status(form))
+
+            form.tabMain.SelectedTab = form.tpSyntax
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() Status(form) = "Constants: v1.3 ", 8), Status(form))
+            Xunit.Assert.Contains("<< |~", output)
+            Click(form, "Build")
+            Xunit.Assert.Equal("Built: 14 bytes", Status(form))
+            Dim values = Evrelio.MicroBasic.Compiler.Common.CompilerHelper.ActiveConstantsList.ValuesList.List
+            Xunit.Assert.Equal(30, values("_UT"))
+            Xunit.Assert.Equal(13, values("_VOLTS"))
+        Finally
+            form.Close()
+            DeviceConnectionTests.StopController(controller)
+        End Try
+    End Sub
 
     <Xunit.Fact>
     Public Sub DownloadsToTheChosenNodeAndReportsARefusal()
@@ -38,7 +66,6 @@ Public Class ScriptingTests
             Xunit.Assert.Contains(">> -", output)
             Xunit.Assert.Single(boxes)
         Finally
-            IO.File.WriteAllLines("/tmp/script-run/test-" & Now.Ticks & ".log", output.Concat(boxes))
             form.Close()
             DeviceConnectionTests.StopController(controller)
         End Try
@@ -77,7 +104,6 @@ Public Class ScriptingTests
             Xunit.Assert.Contains("<< !r 2", output)
             Xunit.Assert.True(Value(Hint(form, "count")) < counted, "not restarted")
         Finally
-            IO.File.WriteAllLines("/tmp/script-run/test-" & Now.Ticks & ".log", output.Concat(boxes))
             form.Close()
             DeviceConnectionTests.StopController(controller)
         End Try
@@ -98,10 +124,10 @@ Public Class ScriptingTests
     End Function
 
     ''' <summary>
-    ''' The main window, connected, on the Scripting tab. A timer answers the modal boxes: the node
-    ''' dialog gets nodeChoice, the save prompt "No", the others are closed.
+    ''' The main window, connected, on the Scripting tab if asked. A timer answers the modal boxes:
+    ''' the node dialog gets nodeChoice, the save prompt "No", the others are closed.
     ''' </summary>
-    Private Function StartConnected() As RoborunPlus.Roborun
+    Private Function StartConnected(Optional ByVal scripting As Boolean = True) As RoborunPlus.Roborun
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Dim timer As New Timer With {.Interval = 100, .Enabled = True}
         AddHandler timer.Tick, Sub()
@@ -123,7 +149,7 @@ Public Class ScriptingTests
         AddHandler form.FormClosed, Sub() timer.Dispose()
         Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() form.lblDeviceStatus.Text = "Connected" AndAlso boxes.Count > 0, 15), "not connected")
         boxes.Clear()
-        form.tabMain.SelectedTab = form.tpSyntax
+        If scripting Then form.tabMain.SelectedTab = form.tpSyntax
         Return form
     End Function
 
@@ -144,6 +170,10 @@ Public Class ScriptingTests
         GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New MouseEventArgs(MouseButtons.Left, 1, at.X + 2, at.Y + 2, 0)})
         DeviceConnectionTests.WaitFor(Function() tip.Text <> "", 2)
         Return tip.Text
+    End Function
+
+    Private Shared Function Status(ByVal form As RoborunPlus.Roborun) As String
+        Return form.syntaxEditor.Controls.OfType(Of ToolStrip)().First().Items.Cast(Of ToolStripItem)().Last().Text
     End Function
 
     Private Shared Function Value(ByVal hint As String) As Integer
