@@ -257,7 +257,9 @@ Partial Public Class Roborun
             LoadAliases()
             SetChartConfiguration()
             If controlBoardType <> DeviceHelper.UnknownBoard Then
-                timerDInOut.Enabled = Not chkWorkOffline.Checked
+                ' Only the Run tab polls (as tabMain_SelectedIndexChanged keeps it); elsewhere the
+                ' poll would take the replies that the range editor reads.
+                timerDInOut.Enabled = Not chkWorkOffline.Checked AndAlso tabMain.SelectedTab Is TabRun
                 Application.DoEvents()
                 If Not chkWorkOffline.Checked Then
                     If issueCommands Then
