@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;
+using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
@@ -148,6 +149,40 @@ namespace Lead.Tests
             Assert.True(polygon.NameVisible);
             Assert.Equal("", polyline.Name);
             Assert.Equal("", Automation.Container.Objects[2].Name);
+        }
+
+        [Fact]
+        public void FlipAnn_ReflectsTheAnglesPoints_ItsValueStaysAndItsLabelIsNotMirrored()
+        {
+            Click("TwoLine", false, 100, 300, 200, 300, 100, 300, 170, 230);   // 45 degrees, x 100..200
+            Select(150, 300);
+            _manager.FlipAnn(_window.localizedString1("MainForm_btnFlipAnnHorizontal"));
+            TwoLineObject angle = (TwoLineObject)Automation.Container.Objects[0];
+            AnnUnitConverter converter = Automation.Container.UnitConverter;
+            Assert.Equal(200, angle.FirstLineFirstPoint.ConvertTo(converter, AnnUnit.Pixel).X, 2);
+            Assert.Equal(130, angle.SecondLineSecondPoint.ConvertTo(converter, AnnUnit.Pixel).X, 2);
+            Assert.True(angle.Transform.IsIdentity);
+            Assert.Equal(new[] { "45.00 Degree (º)" }, Rows());
+        }
+
+        [Fact]
+        public void SaveAndReopen_KeepsTheAngleAndEllipseUnitAndPrecision()
+        {
+            typeof(MainWindow).GetField("_decimals", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(_window, 3);
+            _manager.Unit = AnnUnit.Millimeter;
+            Click("TwoLine", false, 100, 300, 250, 300, 100, 300, 200, 230);
+            Drag("Ellipse", 300, 100, 400, 200);
+            Assert.Equal(new[] { "34.992 Degree (º)", "506.708 mm²" }, Rows());
+
+            string dir = Path.Combine(Path.GetTempPath(), "leadfix-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            try
+            {
+                Assert.True(_manager.SaveAsEx(Path.Combine(dir, "a.png"), RasterImageFormat.Png, 0, false, true, false));
+                _manager.FileOpenRecentDocument(Path.Combine(dir, "a.png"));
+                Assert.Equal(new[] { "34.992 Degree (º)", "506.708 mm²" }, Rows());
+            }
+            finally { Directory.Delete(dir, true); }
         }
 
         [Fact]

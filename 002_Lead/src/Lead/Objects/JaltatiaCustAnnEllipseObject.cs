@@ -32,6 +32,17 @@ namespace Lead.Objects
         protected JaltatiaCustAnnEllipseObject(SerializationInfo info, StreamingContext context)
             : base(info, context)
         {
+            _measurementUnit = (AnnUnit)info.GetValue("MeasurementUnitName", typeof(AnnUnit));
+            _precision = info.GetInt32("PrecisionName");
+            _unitAbbrevation = info.GetString("UnitAbbrevationName");
+        }
+
+        public override void GetObjectData(SerializationInfo info, StreamingContext context)
+        {
+            base.GetObjectData(info, context);
+            info.AddValue("MeasurementUnitName", _measurementUnit, typeof(AnnUnit));
+            info.AddValue("PrecisionName", _precision);
+            info.AddValue("UnitAbbrevationName", _unitAbbrevation);
         }
 
         /// <summary>

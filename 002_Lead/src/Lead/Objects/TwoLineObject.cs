@@ -58,6 +58,9 @@ namespace Lead.Objects
          _firstLineSecondPoint = (AnnPoint)info.GetValue("FirstLineSecondPointName", typeof(AnnPoint));
          _secondLineFirstPoint = (AnnPoint)info.GetValue("SecondLineFirstPointName", typeof(AnnPoint));
          _secondLineSecondPoint = (AnnPoint)info.GetValue("SecondLineSecondPointName", typeof(AnnPoint));
+         _anglePrecision = info.GetInt32("AnglePrecisionName");
+         _angularUnit = (AnnAngularUnit)info.GetValue("AngularUnitName", typeof(AnnAngularUnit));
+         _angularUnitAbbreviation = info.GetString("AngularUnitAbbreviationName");
       }
 
       public override void GetObjectData(SerializationInfo info, StreamingContext context)
@@ -70,6 +73,9 @@ namespace Lead.Objects
          info.AddValue("FirstLineSecondPointName", _firstLineSecondPoint, typeof(AnnPoint));
          info.AddValue("SecondLineFirstPointName", _secondLineFirstPoint, typeof(AnnPoint));
          info.AddValue("SecondLineSecondPointName", _secondLineSecondPoint, typeof(AnnPoint));
+         info.AddValue("AnglePrecisionName", _anglePrecision);
+         info.AddValue("AngularUnitName", _angularUnit, typeof(AnnAngularUnit));
+         info.AddValue("AngularUnitAbbreviationName", _angularUnitAbbreviation);
       }
 
       public AnnPoint FirstLineFirstPoint
