@@ -80,13 +80,14 @@ namespace LeadExample
             foreach (string degrees in new[] { "90", "180", "270" })
                 Command(image, degrees, "Rotate", _manager.Rotate);
             foreach (string name in Geometry)
-                Command(image, name, name, _manager.Resize);
+                Command(image, name, "Resize", _manager.Resize);
             foreach (string name in Regions)
                 Command(image, name, "Region" + name, _manager.Region);
             Item(image, "Crop", "Crop", _manager.Crop);
             ToolStripMenuItem effects = Menu("Effects");
             foreach (string name in Effects)
                 Command(effects, name, name == "AntiAlias" ? "AntiAliasE" : name, _manager.Effect);
+            Item(effects, "Tint...", "Fill", TintImage);
             ToolStripMenuItem ann = Menu("Annotations");
             Command(ann, "Design", "UserModeDesign", _manager.UserMode);
             Command(ann, "Run", "UserModeRun", _manager.UserMode);
@@ -148,6 +149,13 @@ namespace LeadExample
             if (page != null && !((AnnotationsControl)page.Controls[0]).Close(this, new CancelEventArgs()))
                 _tabs.TabPages.Remove(page);
             UpdateCommands();
+        }
+
+        void TintImage()
+        {
+            using (ColorDialog dlg = new ColorDialog())
+                if (dlg.ShowDialog(this) == DialogResult.OK)
+                    _manager.forceColor(dlg.Color);
         }
 
         void ShowPanWindow()

@@ -65,9 +65,10 @@ namespace Leadtools.WinForms
         private RasterPaintSizeMode _sizeMode;
         private RasterViewerInteractiveMode _mode;
         private int _updating;
-        private bool _floaterVisible, _dragging;
+        private bool _floaterVisible, _dragging, _useDpi;
         private Point _down, _mouse, _floaterDown;
         private Rectangle _rubber;
+        private readonly System.Collections.Generic.List<Point> _lasso = new System.Collections.Generic.List<Point>();
 
         public RasterImageViewer()
         {
@@ -87,7 +88,11 @@ namespace Leadtools.WinForms
         public RasterPaintAlignMode HorizontalAlignMode { get; set; }
         public RasterPaintAlignMode VerticalAlignMode { get; set; }
         public RasterViewerInteractiveRegionType InteractiveRegionType { get; set; }
-        public bool UseDpi { get; set; }
+        public bool UseDpi
+        {
+            get { return _useDpi; }
+            set { _useDpi = value; UpdateView(); }
+        }
         public bool EnableTimer { get; set; }
         public bool AnimateFloater { get; set; }
         public Point FloaterPosition { get; set; }
@@ -200,37 +205,64 @@ namespace Leadtools.WinForms
             get { return _floater; }
             set
             {
+                if (_floater != null) _floater.Changed -= Floater_Changed;
                 _floater = value;
-                if (_floaterCache != null) { _floaterCache.Dispose(); _floaterCache = null; }
+                if (_floater != null) _floater.Changed += Floater_Changed;
+                Floater_Changed(null, null);
                 if (value == null) FloaterVisible = false;
                 if (FloaterImageChanged != null) FloaterImageChanged(this, EventArgs.Empty);
                 Invalidate();
             }
+        }
+        private void Floater_Changed(object sender, RasterImageChangedEventArgs e)
+        {
+            if (_floaterCache != null) { _floaterCache.Dispose(); _floaterCache = null; }
+            Invalidate();
         }
         public bool FloaterVisible
         {
             get { return _floaterVisible; }
             set { _floaterVisible = value; if (FloaterVisibleChanged != null) FloaterVisibleChanged(this, EventArgs.Empty); Invalidate(); }
         }
-        /// <summary>Copies the image's region into a new floater image at the region's place.</summary>
+        /// <summary>
+        /// Copies the pixels within the image's region into a new 32-bit floater image at the region's
+        /// place; those outside the region (but inside its bounds) are transparent.
+        /// </summary>
         public void RegionToFloater()
         {
             if (_image == null || !_image.HasRegion) return;
             Rectangle r = _image.GetRegionBounds(null);
-            RasterImage f = _image.CloneAll();
-            new CropCommand(r).Run(f);
+            bool[] inside = _image.RegionMask();
+            RasterImage f = new RasterImage(RasterMemoryFlags.Conventional, r.Width, r.Height, 32, RasterByteOrder.Bgr, RasterViewPerspective.TopLeft, null, IntPtr.Zero, 0);
+            f.XResolution = _image.XResolution; f.YResolution = _image.YResolution; f.OriginalFormat = _image.OriginalFormat;
+            for (int y = 0; y < r.Height; y++)
+                for (int x = 0; x < r.Width; x++)
+                {
+                    RasterColor c = _image.GetPixelColor(r.Y + y, r.X + x);
+                    int i = y * f.BytesPerLine + 4 * x;
+                    f.Data[i] = c.B; f.Data[i + 1] = c.G; f.Data[i + 2] = c.R; f.Data[i + 3] = inside[y * r.Width + x] ? (byte)255 : (byte)0;
+                }
             FloaterPosition = r.Location;
             FloaterImage = f;
         }
-        /// <summary>Draws the floater into the image at its position.</summary>
+        /// <summary>Copies the floater's pixels (those not transparent) into the image at its position.</summary>
         public void CombineFloater(bool useRegion, CombineFastCommandFlags flags)
         {
             if (_image == null || _floater == null) return;
-            using (Bitmap b = _image.ToBitmap())
-            {
-                using (Graphics g = Graphics.FromImage(b)) using (Bitmap f = _floater.ToBitmap()) g.DrawImage(f, FloaterPosition.X, FloaterPosition.Y, f.Width, f.Height);
-                _image.Replace(b);
-            }
+            RasterImage f = _floater;
+            if (_image.Palette != null) _image.ConvertTo(24);
+            byte[] d = _image.Data;
+            int px = _image.BitsPerPixel / 8;
+            for (int y = Math.Max(0, -FloaterPosition.Y); y < f.Height && y + FloaterPosition.Y < _image.Height; y++)
+                for (int x = Math.Max(0, -FloaterPosition.X); x < f.Width && x + FloaterPosition.X < _image.Width; x++)
+                {
+                    if (f.BitsPerPixel == 32 && f.Data[y * f.BytesPerLine + 4 * x + 3] < 128) continue;
+                    RasterColor c = f.GetPixelColor(y, x);
+                    int i = (y + FloaterPosition.Y) * _image.BytesPerLine + (x + FloaterPosition.X) * px;
+                    if (px == 1) d[i] = (byte)((c.R * 30 + c.G * 59 + c.B * 11) / 100);
+                    else { d[i] = c.B; d[i + 1] = c.G; d[i + 2] = c.R; }
+                }
+            _image.OnChanged();
         }
 
         // ---- painting ----
@@ -248,10 +280,11 @@ namespace Leadtools.WinForms
                 using (Pen dash = new Pen(Color.Yellow) { DashStyle = DashStyle.Dash })
                 {
                     if (_image.HasRegion)
-                    {
-                        Rectangle r = Rectangle.Round(t.RectangleToPhysical(_image.GetRegionBounds(null)));
-                        if (_image.RegionIsEllipse) g.DrawEllipse(dash, r); else g.DrawRectangle(dash, r);
-                    }
+                        using (GraphicsPath outline = (GraphicsPath)_image.RegionPath.Clone())
+                        {
+                            outline.Transform(Transform);
+                            g.DrawPath(dash, outline);
+                        }
                     if (_floater != null && _floaterVisible)
                     {
                         if (_floaterCache == null) _floaterCache = _floater.ToBitmap();
@@ -261,7 +294,8 @@ namespace Leadtools.WinForms
                     }
                     if (_dragging && _mode == RasterViewerInteractiveMode.Region)
                     {
-                        if (InteractiveRegionType == RasterViewerInteractiveRegionType.Ellipse) g.DrawEllipse(dash, _rubber); else g.DrawRectangle(dash, _rubber);
+                        if (InteractiveRegionType == RasterViewerInteractiveRegionType.Freehand) { if (_lasso.Count > 1) g.DrawLines(dash, _lasso.ToArray()); }
+                        else if (InteractiveRegionType == RasterViewerInteractiveRegionType.Ellipse) g.DrawEllipse(dash, _rubber); else g.DrawRectangle(dash, _rubber);
                     }
                 }
             }
@@ -302,6 +336,7 @@ namespace Leadtools.WinForms
             if (e.Button == MouseButtons.Left && _image != null && _mode != RasterViewerInteractiveMode.None)
             {
                 _dragging = true; _down = _mouse = e.Location; _floaterDown = FloaterPosition;
+                _lasso.Clear(); _lasso.Add(e.Location);
                 if (_mode == RasterViewerInteractiveMode.MagnifyGlass) Invalidate();
             }
             base.OnMouseDown(e);
@@ -319,6 +354,7 @@ namespace Leadtools.WinForms
                         break;
                     case RasterViewerInteractiveMode.Region:
                         _rubber = Rectangle.FromLTRB(Math.Min(_down.X, e.X), Math.Min(_down.Y, e.Y), Math.Max(_down.X, e.X), Math.Max(_down.Y, e.Y));
+                        _lasso.Add(e.Location);
                         break;
                     case RasterViewerInteractiveMode.Floater:
                         SizeF s = Scale2D;
@@ -334,11 +370,14 @@ namespace Leadtools.WinForms
             if (_dragging)
             {
                 _dragging = false;
-                if (_mode == RasterViewerInteractiveMode.Region && _rubber.Width > 1 && _rubber.Height > 1)
+                GraphicsPath outline = new GraphicsPath();
+                if (InteractiveRegionType == RasterViewerInteractiveRegionType.Freehand) { if (_lasso.Count > 2) outline.AddPolygon(_lasso.ToArray()); }
+                else if (InteractiveRegionType == RasterViewerInteractiveRegionType.Ellipse) outline.AddEllipse(_rubber);
+                else outline.AddRectangle(_rubber);
+                if (_mode == RasterViewerInteractiveMode.Region && outline.PointCount > 0 && outline.GetBounds().Width > 1 && outline.GetBounds().Height > 1)
                 {
-                    Transformer t = new Transformer(Transform);
-                    PointF a = t.PointToLogical(_rubber.Location), b = t.PointToLogical(new PointF(_rubber.Right, _rubber.Bottom));
-                    _image.SetRegion(Rectangle.Round(RectangleF.FromLTRB(a.X, a.Y, b.X, b.Y)), InteractiveRegionType == RasterViewerInteractiveRegionType.Ellipse);
+                    using (Matrix toImage = Transform) { toImage.Invert(); outline.Transform(toImage); }
+                    _image.SetRegion(outline);
                 }
                 _rubber = Rectangle.Empty;
                 Invalidate();

@@ -263,7 +263,7 @@ namespace MainDemo
         public UnsharpMaskDialog(ResourceManager resourceManager) : base("Unsharp Mask")
         {
             _amount = AddNumber("Amount", 0, 1000, 200);
-            _radius = AddNumber("Radius", 1, 1000, 15);
+            _radius = AddNumber("Radius", 1, 100, 2);
             _threshold = AddNumber("Threshold", 0, 255, 0);
             _colorSpace = AddEnum("Color space", typeof(UnsharpMaskCommandColorType));
         }
@@ -339,7 +339,7 @@ namespace MainDemo
         public int Gamma { get { return Amount; } }
     }
 
-    /// <summary>Each output channel as weights of red, green and blue; the weights are read when shown and written on OK.</summary>
+    /// <summary>How much of each channel goes to red, green and blue; the weights are read when shown and written on OK.</summary>
     public class BalanceColorsDialog : DemoFormBase
     {
         private readonly NumericUpDown[] _w = new NumericUpDown[9];
@@ -349,7 +349,7 @@ namespace MainDemo
             string[] names = { "Red", "Green", "Blue" };
             for (int i = 0; i < 9; i++)
             {
-                _w[i] = AddNumber(names[i / 3] + " from " + names[i % 3].ToLower(), -10, 10, 0);
+                _w[i] = AddNumber(names[i / 3] + " to " + names[i % 3].ToLower(), -10, 10, 0);
                 _w[i].DecimalPlaces = 2;
                 _w[i].Increment = 0.05m;
             }
