@@ -51,13 +51,19 @@ namespace Leadtools.ImageProcessing
 
         internal delegate void PixelOperation(int[] rgb, int x, int y);
 
+        /// <summary>Makes an image of 1 or 4 bits 8-bit gray, or 24-bit when it has a palette (always with palette).</summary>
+        internal static void ToWholeBytes(RasterImage image, bool palette)
+        {
+            if (image.BitsPerPixel < 8 || (palette && image.Palette != null)) image.ConvertTo(image.Palette == null ? 8 : 24, false);
+        }
+
         /// <summary>
         /// Calls op with the red, green and blue of each pixel and stores what it leaves there; a gray
         /// image keeps the gray of the result; an image with a palette is made 24-bit first.
         /// </summary>
         internal void ForEachPixel(RasterImage image, PixelOperation op)
         {
-            if (image.Palette != null) image.ConvertTo(24);
+            ToWholeBytes(image, true);
             byte[] d = image.Data;
             int px = image.BitsPerPixel / 8;
             int[] c = new int[3];
@@ -78,10 +84,11 @@ namespace Leadtools.ImageProcessing
         /// <summary>
         /// Each colour byte of each pixel becomes filter(the same byte of the pixels at the offsets
         /// around it, with the edge pixels repeated outside the image; its own value). The stored
-        /// values are used as they are: palette indices for an image with a palette.
+        /// values of 8 bits are used as they are: palette indices for an image with a palette.
         /// </summary>
         internal void Neighbourhood(RasterImage image, Point[] offsets, Func<int[], int, int> filter)
         {
+            ToWholeBytes(image, false);
             byte[] d = image.Data, src = (byte[])d.Clone();
             int px = image.BitsPerPixel / 8, w = image.Width, h = image.Height, s = image.BytesPerLine;
             int[] v = new int[offsets.Length];
@@ -118,7 +125,7 @@ namespace Leadtools.ImageProcessing
         internal void ToGray(RasterImage image, int red, int green, int blue)
         {
             ForEachPixel(image, (c, x, y) => c[0] = c[1] = c[2] = (c[0] * red + c[1] * green + c[2] * blue) / 1000);
-            if (image.BitsPerPixel != 32) image.ConvertTo(8);
+            if (image.BitsPerPixel != 32) image.ConvertTo(8, false);
         }
 
         /// <summary>Draws the image anew on a width x height canvas (keeping alpha for 32-bit images).</summary>
@@ -184,7 +191,7 @@ namespace Leadtools.ImageProcessing
         }
         internal override void RunCommand(RasterImage image)
         {
-            if (BitsPerPixel > 8) { image.ConvertTo(BitsPerPixel); return; }
+            if (BitsPerPixel > 8) { image.ConvertTo(BitsPerPixel, false); return; }
             if (BitsPerPixel == 8 && image.BitsPerPixel == 8) return;
             bool gray = Order == RasterByteOrder.Gray || BitsPerPixel < 3;
             int n = gray ? 1 << BitsPerPixel : (int)Math.Floor(Math.Pow(1 << BitsPerPixel, 1 / 3.0) + 1e-9);
@@ -215,7 +222,7 @@ namespace Leadtools.ImageProcessing
                 }
                 index[y * w + x] = (byte)(gray ? q[0] : (q[0] * n + q[1]) * n + q[2]);
             });
-            image.ConvertTo(8);
+            image.ConvertTo(8, false);
             for (int y = 0; y < h; y++) Buffer.BlockCopy(index, y * w, image.Data, y * image.BytesPerLine, w);
             image.Palette = palette;
         }
@@ -832,7 +839,7 @@ namespace Leadtools.ImageProcessing.Effects
         }
         internal override void RunCommand(RasterImage image)
         {
-            if (image.Palette != null) image.ConvertTo(24);
+            ToWholeBytes(image, true);
             byte[] old = (byte[])image.Data.Clone();
             Neighbourhood(image, Square(2 * _radius + 1), (v, own) =>
             {

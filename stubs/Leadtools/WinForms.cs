@@ -250,7 +250,7 @@ namespace Leadtools.WinForms
         {
             if (_image == null || _floater == null) return;
             RasterImage f = _floater;
-            if (_image.Palette != null) _image.ConvertTo(24);
+            if (_image.Palette != null || _image.BitsPerPixel < 8) _image.ConvertTo(_image.Palette == null ? 8 : 24, false);
             byte[] d = _image.Data;
             int px = _image.BitsPerPixel / 8;
             for (int y = Math.Max(0, -FloaterPosition.Y); y < f.Height && y + FloaterPosition.Y < _image.Height; y++)
@@ -514,7 +514,7 @@ namespace Leadtools.WinForms
         }
         protected override void ClearItems()
         {
-            foreach (RasterImageListItem i in this) { i.ImageList = null; i.Selected = false; }
+            if (_owner != null) foreach (RasterImageListItem i in this) { i.ImageList = null; i.Selected = false; }
             base.ClearItems();
             if (_owner != null) _owner.ItemsChanged();
         }

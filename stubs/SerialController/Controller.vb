@@ -3,26 +3,29 @@
 ' runs, SD card files deleted are gone, and inputs and readings change over time.
 ' Usage: mono SerialController.exe [n] [control:power]   (links /dev/ttyUSB<n>, default 97;
 ' "q" + Enter, Ctrl+C or SIGTERM stops it; -v prints the traffic)
-Module Controller
+Partial Module Controller
     Private Const Confirm As String = "321654987"
     Private Trn As String = "RCB200:PWR2460"
+    Private Fid As String   ' ID of the firmware loaded through the serial loader (Loader.vb), else Nothing
     Private verbose As Boolean
 
     ' Channels per reading; what the stand-in's control unit and power unit have.
     Private ReadOnly Channels As New Dictionary(Of String, Integer) From {
         {"AI", 4}, {"AIC", 4}, {"PI", 5}, {"PIC", 5}, {"DI", 9}, {"D", 1}, {"DO", 1}, {"FS", 1}, {"FF", 1},
-        {"A", 4}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}}
+        {"A", 4}, {"M", 2}, {"P", 2}, {"S", 2}, {"F", 2}, {"E", 2}, {"T", 3}, {"V", 3}, {"UT", 1}}
     Private Const DigitalOutputs As Integer = 2
 
     ' Constant lists for the script compiler (code = position; "-" = unused code).
     Private ReadOnly ConfigNames As String = "EE BKD OVL UVL THLD MXMD PWMF CPRI RWD ECHOF RSBR ACS AMS CLIN DFC DINA DINL DOA DOL AMOD AMIN AMAX ACTR ADB ALIN AINA AMINA AMAXA APOL PMOD PMIN PMAX PCTR PDB PLIN PINA PMINA PMAXA PPOL MMOD MXPF MXPR ALIM ATRIG ATGA ATGD KP KI KD PIDM ICAP MAC MDEC MVEL MXRPM MXTRN CLERD BPOL BLSTD BLFB BHOME BLL BHL BLLA BHLA SXC SXM ZAIC ZPAO ZPAC - - EMOD EPPR ELL EHL ELLA EHLA EHOME SKUSE SKMIN SKMAX SKCTR SKDB SKLIN CEN CNOD CBR CHB CAS CLSN CSRT CTPS SCRO BMOD BADJ BADV BZPW BFBK BEE"
     Private ReadOnly CommandNames As String = "G M P S C CB VAR AC DC DS D1 D0 - H EX MG MS PR PX PRX AX DX B SX CS - RC EES BND"
-    Private ReadOnly ValueNames As String = "A M P S C CB VAR SR CR BCR BS BSR BA V D DI AI PI T F FS FF B DO E CIS CIA CIP TM LK - - TR K DR AIC PIC MA CL CAN CF MGD MGT MGM MGS MGY - - FM HS - AD"
+    Private ReadOnly ValueNames As String = "A M P S C CB VAR SR CR BCR BS BSR BA V D DI AI PI T F FS FF B DO E CIS CIA CIP TM LK UT - TR K DR AIC PIC MA CL CAN CF MGD MGT MGM MGS MGY - - FM HS - AD"
 
     ' State. Configuration is keyed "NAME" (one value) or "NAME ch" (per channel).
     Private lk As New Object()
     Private config As New Dictionary(Of String, String)
     Private eeprom As New Dictionary(Of String, String)
+    ' A lock key (not "0") guards the configuration: "%UK key" unlocks the next command that reads
+    ' or writes it; "?lk" tells whether the controller is locked now.
     Private lockKey As String = "0"
     Private unlocked As Boolean
     Private clockOffset As Double
@@ -34,7 +37,6 @@ Module Controller
     Private scriptRunning As Boolean = True
     Private downloading As Boolean
     Private lastLine As DateTime
-    Private scriptVars(255) As Integer
     Private dfuUntil As DateTime
     Private history As New List(Of String)
     Private streamInterval As Integer
@@ -73,6 +75,7 @@ Module Controller
         StartThread(AddressOf ReadLoop)
         StartThread(AddressOf CommandLoop)
         StartThread(AddressOf StreamLoop)
+        StartThread(AddressOf ScriptLoop)
         Do
             Dim input As String = Console.ReadLine()
             If input Is Nothing Then Thread.Sleep(Timeout.Infinite)
@@ -115,7 +118,14 @@ Module Controller
     Private Sub ReadLoop()
         Dim line As New StringBuilder()
         Do
-            For Each b As Byte In PseudoTerminal.Receive(100)
+            Dim received As Byte() = PseudoTerminal.Receive(100)
+            ' In its loader the controller takes the bytes as a firmware transfer.
+            If Loader.Active Then
+                Dim newFid As String = Loader.Feed(received)
+                If newFid IsNot Nothing Then Fid = newFid
+                Continue Do
+            End If
+            For Each b As Byte In received
                 Select Case b
                     Case 5
                         If DateTime.Now >= dfuUntil Then PseudoTerminal.Send(Chr(6))
@@ -137,12 +147,13 @@ Module Controller
             If verbose Then Console.WriteLine("<< " & line)
             SyncLock lk
                 If Value("ECHOF") <> "1" Then Reply(line)
-                If downloading AndAlso (DateTime.Now - lastLine).TotalSeconds < 2 Then
+                ' Other lines in a download (the program's keep-alive queries) are commands as usual.
+                If downloading AndAlso line.StartsWith(":") AndAlso (DateTime.Now - lastLine).TotalSeconds < 2 Then
                     lastLine = DateTime.Now
                     Reply(ScriptLine(line))
                     Continue Do
                 End If
-                downloading = False
+                If line.StartsWith(":") Then downloading = False
                 ' Several commands may share a line, separated by "_" outside quotes.
                 For Each command As String In Regex.Split(line, "_(?=(?:[^""]*""[^""]*"")*[^""]*$)")
                     If command.Trim() <> "" Then Reply(Execute(command.Trim()))
@@ -156,8 +167,6 @@ Module Controller
     ''' </summary>
     Private Sub StreamLoop()
         Do
-            ' A running script counts its loops in its first variable.
-            If scriptRunning Then scriptVars(0) += 1
             Dim interval As Integer = streamInterval
             Thread.Sleep(If(interval > 0, interval, 50))
             SyncLock lk
@@ -191,11 +200,12 @@ Module Controller
                 If remember AndAlso Not history.Contains(command) AndAlso history.Count < 32 Then history.Add(command)
                 Return Query(name, args)
             Case "~"c
-                If lockKey <> "0" AndAlso Not unlocked Then Return "-"
+                If Not UseUnlock() Then Return "-"
                 If args.Length > 0 Then Return name & "=" & Value(name & " " & args(0), Value(name))
                 Dim values = config.Where(Function(p) p.Key.StartsWith(name & " ")).OrderBy(Function(p) Val(p.Key.Substring(name.Length + 1))).Select(Function(p) p.Value).ToArray()
                 Return name & "=" & If(values.Length > 0, String.Join(":", values), Value(name))
             Case "^"c
+                If Not UseUnlock() Then Return "-"
                 If args.Length = 0 OrElse args.Any(Function(a) Not IsNumeric(a)) Then Return "-"
                 config(If(args.Length = 1, name, name & " " & args(0))) = args(args.Length - 1)
                 Return "+"
@@ -215,6 +225,13 @@ Module Controller
         Return "-"
     End Function
 
+    ''' <summary>True when no lock key is set or the last "%UK" gave the right key; that unlock is then used up.</summary>
+    Private Function UseUnlock() As Boolean
+        Dim allowed As Boolean = lockKey = "0" OrElse unlocked
+        unlocked = False
+        Return allowed
+    End Function
+
     Private Function Value(ByVal key As String, Optional ByVal fallback As String = "0") As String
         Return If(config.ContainsKey(key), config(key), fallback)
     End Function
@@ -224,7 +241,7 @@ Module Controller
             Case "TRN"
                 Return "TRN=" & Trn
             Case "FID"
-                Return "FID=Controller v1.3 " & Trn.Replace(":", " ") & " 01/12/2026"
+                Return "FID=" & If(Fid, "Controller v1.3 " & Trn.Replace(":", " ") & " 01/12/2026")
             Case "LK"
                 Return "LK=" & If(lockKey <> "0" AndAlso Not unlocked, "1", "0")
             Case "TM"
@@ -238,8 +255,9 @@ Module Controller
             Case "MBV", "MBB"
                 If args.Length < 2 Then Return "-"
                 Dim first As Integer = CInt(Val(args(0))), count As Integer = Math.Min(CInt(Val(args(1))), 6)
-                If first < 0 OrElse count < 1 OrElse first + count > scriptVars.Length Then Return "-"
-                Return name & "=" & String.Join(":", scriptVars.Skip(first).Take(count).Select(Function(v) If(name = "MBB", If(v <> 0, 1, 0), v)))
+                If first < 0 OrElse count < 1 OrElse first + count > intVars.Length Then Return "-"
+                Dim values As Integer() = If(name = "MBB", boolVars.Select(Function(v) If(v, 1, 0)).ToArray(), intVars)
+                Return name & "=" & String.Join(":", values.Skip(first).Take(count))
         End Select
         If Not Channels.ContainsKey(name) Then Return "-"
         If args.Length > 0 Then
@@ -283,6 +301,8 @@ Module Controller
                 Return 30 + k + CInt(2 * Math.Sin(t / 20))
             Case "V"
                 Return New Integer() {130, 240, 4950}(k - 1) + noise
+            Case "UT"
+                Return CInt(t)
         End Select
         Return 0
     End Function
@@ -311,7 +331,7 @@ Module Controller
             Case "R"
                 ' !r runs the script, !r 0 stops it, !r 2 restarts it from the beginning.
                 Dim mode As Integer = If(args.Length > 0, args(0), 1)
-                If mode = 2 Then Array.Clear(scriptVars, 0, scriptVars.Length)
+                If mode = 2 Then ResetScript()
                 scriptRunning = mode <> 0
             Case "GO", "HT"
             Case Else
@@ -330,12 +350,11 @@ Module Controller
                 config = New Dictionary(Of String, String)(eeprom)
                 calibrating = False
             Case "EERST"
-                If Not confirmed Then Return "-"
+                If Not confirmed OrElse Not UseUnlock() Then Return "-"
                 FactoryDefaults()
             Case "LK"
-                If args.Length <> 1 OrElse Not IsNumeric(args(0)) OrElse (lockKey <> "0" AndAlso Not unlocked) Then Return "-"
+                If args.Length <> 1 OrElse Not IsNumeric(args(0)) OrElse Not UseUnlock() Then Return "-"
                 lockKey = CLng(args(0)).ToString()
-                unlocked = False
             Case "UK"
                 unlocked = lockKey = "0" OrElse (args.Length = 1 AndAlso IsNumeric(args(0)) AndAlso CLng(args(0)).ToString() = lockKey)
                 If Not unlocked Then Return "-"
@@ -347,7 +366,8 @@ Module Controller
                 downloading = True
                 lastLine = DateTime.Now
                 scriptRunning = False
-                Array.Clear(scriptVars, 0, scriptVars.Length)
+                loading.Clear()
+                ResetScript()
                 Return "HLD"
             Case "CLMOD"
                 If Not confirmed Then Return "-"
@@ -357,11 +377,19 @@ Module Controller
                 calibrating = False
                 eeprom = New Dictionary(Of String, String)(config)
             Case "DFU"
-                ' The controller restarts into its USB loader: the serial link is silent for a while.
+                ' The controller restarts into its USB loader: the serial link is silent for a while,
+                ' and the loader shows as /dev/dfu<n> (stubs/DFULoader looks for it).
                 If Not confirmed Then Return "-"
                 dfuUntil = DateTime.Now.AddSeconds(5)
+                PseudoTerminal.LinkFor(PseudoTerminal.LinkPath.Replace("ttyUSB", "dfu"), 5000)
                 streamInterval = 0
                 Array.Clear(motor, 0, motor.Length)
+            Case "FLD"
+                ' The controller restarts into its serial loader (Loader.vb) to receive new firmware.
+                If Not confirmed Then Return "-"
+                streamInterval = 0
+                Array.Clear(motor, 0, motor.Length)
+                Loader.Start(Query("FID", args).Substring(4))
             Case "SDIR"
                 Return String.Join(vbCr, sdFiles.Keys.Concat({"+"}))
             Case "SREAD"
@@ -376,24 +404,6 @@ Module Controller
             Case Else
                 Return "-"
         End Select
-        Return "+"
-    End Function
-
-    ''' <summary>
-    ''' One line of a script download (Intel HEX): "+" when stored, "-" on a bad checksum. The end
-    ''' record, or 2 s without a line, ends the download.
-    ''' </summary>
-    Private Function ScriptLine(ByVal line As String) As String
-        If line.StartsWith(":") Then
-            Dim sum As Integer = 0
-            For i As Integer = 1 To line.Length - 2 Step 2
-                Dim b As Integer
-                If Not Integer.TryParse(line.Substring(i, 2), Globalization.NumberStyles.HexNumber, Nothing, b) Then Return "-"
-                sum += b
-            Next
-            If (sum And &HFF) <> 0 Then Return "-"
-            If line.Length >= 9 AndAlso line.Substring(7, 2) = "01" Then downloading = False
-        End If
         Return "+"
     End Function
 End Module
