@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Globalization;
+using System.Reflection;
 using System.Resources;
 using System.Windows.Forms;
 
@@ -18,7 +19,7 @@ namespace LeadExample
     /// <summary>
     /// The host window the library expects: documents in tabs, a status bar with the pointer and
     /// progress, the English defaults of the localized strings, and a plain menu whose items call
-    /// the library's commands by name. It has no camera, so the camera members do nothing.
+    /// the library's commands by name. Galleries, camera and counting: MainWindow.Gallery.cs.
     /// </summary>
     public partial class MainWindow : Form, IMainWindow
     {
@@ -62,6 +63,7 @@ namespace LeadExample
             Item(file, "Print", "Print", _manager.Print);
             Item(file, "Print preview", "PrintPreview", _manager.PrintPreview);
             Item(file, "Image info", "Info", _manager.Info);
+            AddSaveAndPrintItems(file);
             Item(file, "Close", null, CloseActive);
             ToolStripMenuItem view = Menu("View");
             foreach (string mode in SizeModes)
@@ -80,13 +82,14 @@ namespace LeadExample
             foreach (string degrees in new[] { "90", "180", "270" })
                 Command(image, degrees, "Rotate", _manager.Rotate);
             foreach (string name in Geometry)
-                Command(image, name, name, _manager.Resize);
+                Command(image, name, "Resize", _manager.Resize);
             foreach (string name in Regions)
                 Command(image, name, "Region" + name, _manager.Region);
             Item(image, "Crop", "Crop", _manager.Crop);
             ToolStripMenuItem effects = Menu("Effects");
             foreach (string name in Effects)
                 Command(effects, name, name == "AntiAlias" ? "AntiAliasE" : name, _manager.Effect);
+            Item(effects, "Tint...", "Fill", TintImage);
             ToolStripMenuItem ann = Menu("Annotations");
             Command(ann, "Design", "UserModeDesign", _manager.UserMode);
             Command(ann, "Run", "UserModeRun", _manager.UserMode);
@@ -102,6 +105,7 @@ namespace LeadExample
             Controls.Add(statusStrip);
             Controls.Add(_menu);
             MainMenuStrip = _menu;
+            InitGalleryCameraCount();
             UpdateCommands();
         }
 
@@ -147,9 +151,80 @@ namespace LeadExample
         {
             TabPage page = _tabs.SelectedTab;
             if (page != null && !((AnnotationsControl)page.Controls[0]).Close(this, new CancelEventArgs()))
-                _tabs.TabPages.Remove(page);
+                RemovePage(page);
             UpdateCommands();
         }
+
+        void TintImage()
+        {
+            using (ColorDialog dlg = new ColorDialog())
+                if (dlg.ShowDialog(this) == DialogResult.OK)
+                    _manager.forceColor(dlg.Color);
+        }
+
+        /// <summary>
+        /// Removes a document's tab. Mono's TabControl fails, or leaves the next page hidden and
+        /// inactive, when the selected page is removed; so a neighbour is selected first.
+        /// </summary>
+        void RemovePage(TabPage page)
+        {
+            int index = _tabs.TabPages.IndexOf(page);
+            if (_tabs.SelectedTab == page)
+                _tabs.SelectedIndex = _tabs.TabCount == 1 ? -1 : (index == 0 ? 1 : index - 1);
+            _tabs.TabPages.Remove(page);
+        }
+
+        #region Save, extra info, realize, e-mail and print
+
+        void AddSaveAndPrintItems(ToolStripMenuItem file)
+        {
+            Item(file, "Annotations save format...", "SaveFormat", _manager.SaveFormat);
+            Item(file, "Extra info...", "SaveAs", EditExtraInfo);
+            Item(file, "Realize to file...", "Realize", RealizeToFile);
+            Item(file, "Send as e-mail", "SaveAs", imageEmail);
+            Item(file, "Print with printer choice...", "Print", _manager.PrintWithPrinterSelecting);
+        }
+
+        /// <summary>
+        /// Shows the active document's extra info to be changed; it is written with the next save.
+        /// </summary>
+        void EditExtraInfo()
+        {
+            AnnotationsControl doc = _manager.ActiveAnnotationsControl;
+            object info = doc.ExtraInfo;
+            using (Form form = new Form { Text = "Extra info", Size = new Size(440, 460), StartPosition = FormStartPosition.CenterParent })
+            using (DataGridView grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = false, RowHeadersVisible = false })
+            {
+                grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill;
+                grid.Columns.Add("Field", "Field");
+                grid.Columns.Add("Value", "Value");
+                grid.Columns[0].ReadOnly = true;
+                foreach (FieldInfo field in typeof(ExtraInfo).GetFields())
+                    if (field.FieldType == typeof(string))
+                        grid.Rows.Add(field.Name, field.GetValue(info));
+                form.Controls.Add(grid);
+                form.Controls.Add(new Button { Text = "OK", Dock = DockStyle.Bottom, DialogResult = DialogResult.OK });
+                if (form.ShowDialog(this) != DialogResult.OK)
+                    return;
+                grid.EndEdit();
+                foreach (DataGridViewRow row in grid.Rows)
+                    typeof(ExtraInfo).GetField((string)row.Cells[0].Value).SetValue(info, row.Cells[1].Value as string);
+                doc.ExtraInfo = (ExtraInfo)info;
+            }
+        }
+
+        void RealizeToFile()
+        {
+            using (SaveFileDialog dlg = new SaveFileDialog())
+            {
+                dlg.Filter = "JPEG (*.jpg)|*.jpg|TIFF (*.tif)|*.tif|BMP (*.bmp)|*.bmp";
+                dlg.InitialDirectory = _defaultFolder;
+                if (dlg.ShowDialog(this) == DialogResult.OK)
+                    _manager.RealizeToFile(dlg.FileName, new[] { RasterImageFormat.Jpeg, RasterImageFormat.Tif, RasterImageFormat.Bmp }[dlg.FilterIndex - 1]);
+            }
+        }
+
+        #endregion
 
         void ShowPanWindow()
         {
@@ -224,7 +299,7 @@ namespace LeadExample
                 AnnotationsControl ctrl = (AnnotationsControl)page.Controls[0];
                 if ((ctrl.ImageSource & imgSource) != 0 && !ctrl.Close(this, new CancelEventArgs()))
                 {
-                    _tabs.TabPages.Remove(page);
+                    RemovePage(page);
                     closed++;
                 }
             }
@@ -246,12 +321,17 @@ namespace LeadExample
 
         public void progress(string caption, int percentageCompleted, eProgressItemType progressType)
         {
+            if (InvokeRequired)
+            {
+                BeginInvoke((MethodInvoker)delegate { progress(caption, percentageCompleted, progressType); });
+                return;
+            }
             _status.Text = caption;
             _progress.Style = progressType == eProgressItemType.Marquee ? ProgressBarStyle.Marquee : ProgressBarStyle.Continuous;
             _progress.Value = Math.Max(0, Math.Min(100, percentageCompleted));
         }
 
-        public string localizedString2(string strId, string strUs) { return strUs; }
+        public string localizedString2(string strId, string strUs) { return _strings.GetString(strId) ?? strUs; }
         public string localizedString1(string strId) { return _strings.GetString(strId) ?? strId; }
         public ResourceManager getResourceManager() { return _strings; }
         public Image getImage(string desc) { return null; }
@@ -261,7 +341,7 @@ namespace LeadExample
         public Color getForeColor() { return Color.Yellow; }
         public int getDecimals() { return _decimals; }
         public AnnUnit getUnit() { return AnnUnit.Micrometer; }
-        public void canOpenGalleryFile(ThumbGallery tg, bool canOpen) { }
+        public void canOpenGalleryFile(ThumbGallery tg, bool canOpen) { _openSelected.Enabled = canOpen; }
 
         public void saveThere(string fileName, RasterImageFormat format, int qualityFactor, bool saveAnnotations, bool saveExtraInfo)
         {
@@ -278,11 +358,6 @@ namespace LeadExample
             Invoke((MethodInvoker)delegate { _manager.createStillAnnotationForm(width, height, captionName, bitsPerPixel, byteRow, dpi, extraInfo, imgSrc, showBehind); });
         }
 
-        public void invokeAddTextObject(int x, int y, int width, int height, bool border, string textString, Color brush)
-        {
-            throw new NotImplementedException("L20: add the count label");
-        }
-
         public bool updateGuiDpiFromFile(int dpi) { return true; }
 
         public string compactPath(string fullPath)
@@ -294,15 +369,12 @@ namespace LeadExample
         public void imageEmail() { _manager.SendImage(); }
         public void imagePrint() { _manager.Print(); }
 
-        // No camera, no extended focus/exposure, no calibration bar in this host.
+        // No extended focus/exposure, no camera settings, no fast save, no calibration bar in this host.
         public void ExtendedFocus(string[] srcFiles, string dstFile) { }
         public void ExtendedExposure(string[] srcFiles, string dstFile) { }
         public string settingsTagToHuman(string settingsTag) { return settingsTag; }
         public bool settingsTagToCamera(string settingsTag) { return false; }
-        public uint connectedCameraId() { return 0; }
         public uint settingsTagToCameraId(string settingsTag) { return 0; }
-        public void LiveWindowIsClosing() { }
-        public void doneImageAcquisition(ImageSource imgSrc) { }
         public void imageFastSave() { }
         public void insertCalibrationBar() { }
 
@@ -313,7 +385,17 @@ namespace LeadExample
         {
             Application.EnableVisualStyles();
             MainWindow window = new MainWindow();
-            window.Load += delegate { foreach (string file in args) window.getLeadManager().FileOpenRecentDocument(file); };
+            window.Load += delegate
+            {
+                List<string> folders = new List<string>();
+                foreach (string file in args)
+                    if (System.IO.Directory.Exists(file))
+                        folders.Add(file);
+                    else
+                        window.getLeadManager().FileOpenRecentDocument(file);
+                if (folders.Count > 0)
+                    window.ShowGalleries(folders[0], folders[folders.Count - 1]);
+            };
             Application.Run(window);
         }
     }
@@ -344,6 +426,7 @@ namespace LeadExample
             { "LeadManager_ResizeTrimError", "The trim rectangle is outside the image." },
             { "LeadManager_SaveAnnotationsSaveAsTagsWarning", "The annotations could not be saved as a TIFF tag." },
             { "LeadManager_SendMailSubject", "Image" },
+            { "MAPI_SendMailError", "The mail program could not take the message (MAPI error {0})." },
             { "LeadManager_UnitMicrometer", " µm" }, { "LeadManager_UnitMillimeter", " mm" },
             { "LeadManager_UnitCentimeter", " cm" }, { "LeadManager_UnitInch", " in" },
             { "MeasurementSquare", "²" },
