@@ -48,9 +48,10 @@ Partial Public Class Roborun
         UnlockDevice(key)
         QueryDeviceLocked()
 
-        ' Each pass asks again, because the key just tried did not unlock the device. Leaving the
-        ' loop needs either an unlock or a prompt with no value.
+        ' Each pass says that the key just tried was refused and asks again. Leaving the loop needs
+        ' either an unlock or a prompt with no value.
         While isDeviceLocked
+            Invoke(New MethodInvoker(Sub() MsgBox("The controller refused the lock key.")))
             Dim value = GetDeviceLockKey()
             If Not value.HasValue Then Return Nothing
             key = value.Value

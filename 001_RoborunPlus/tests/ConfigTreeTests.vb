@@ -117,6 +117,7 @@ Public Class ConfigurationWindowTests
     Private WithEvents answerer As New Forms.Timer With {.Interval = 100}
     Private keys As New Queue(Of String)
     Private keysAsked As Integer
+    Private messageShown As Boolean
 
     Public Sub New()
         controller = DeviceConnectionTests.StartController()
@@ -143,6 +144,7 @@ Public Class ConfigurationWindowTests
                 CType(f, RoborunPlus.ObtainLockKeyForm).txtUnlockKey.Text = keys.Dequeue()
                 CType(f, RoborunPlus.ObtainLockKeyForm).btnOk.PerformClick()
             ElseIf f.GetType().Name = "MessageBoxForm" Then
+                messageShown = True
                 f.DialogResult = Forms.DialogResult.Yes
             End If
         Next
@@ -157,6 +159,7 @@ Public Class ConfigurationWindowTests
         Dim watchdog As TreeNode = form.treeControlBoard.Nodes(0).Nodes(1).Nodes(0).Nodes(0)
         Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(watchdog) = "42", 3), "not read")
         Assert.Equal(2, keysAsked)
+        Assert.True(messageShown, "the refused key was not reported")
 
         keys = New Queue(Of String)({"4242"})
         form.btnAddRemoveLock.PerformClick()
