@@ -743,6 +743,7 @@ Partial Public Class Roborun
         btnUpdateFirmware.Click
         Dim frm As New frmUpdateFirmware
         frm.RoborunForm = Me
+        If device.CurrentPort IsNot Nothing Then frm.portName = device.CurrentPort.PortName
 
         ' isUpdatingFirmware is set before the link is closed and cleared before it is reopened.
         ' ShowDialog blocks until the update dialog closes.
