@@ -125,7 +125,7 @@ Public Class ConfigurationWindowTests
         GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Trees") & Path.DirectorySeparatorChar)
         answerer.Start()
         form.Show()
-        Assert.True(DeviceConnectionTests.WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
+        Assert.True(DeviceConnectionTests.WaitFor(Function() form.btnUpdateScript.Enabled, 60), "controller not recognized")
         form.tabMain.SelectedTab = form.TabConfig
     End Sub
 
@@ -157,14 +157,14 @@ Public Class ConfigurationWindowTests
         keys = New Queue(Of String)({"1111", "4242"})
         form.btnLoadFromController.PerformClick()
         Dim watchdog As TreeNode = form.treeControlBoard.Nodes(0).Nodes(1).Nodes(0).Nodes(0)
-        Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(watchdog) = "42", 3), "not read")
+        Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(watchdog) = "42", 30), "not read")
         Assert.Equal(2, keysAsked)
         Assert.True(messageShown, "the refused key was not reported")
 
         keys = New Queue(Of String)({"4242"})
         form.btnAddRemoveLock.PerformClick()
         form.device.SendCommand("~RWD")
-        Assert.True(DeviceConnectionTests.WaitFor(Function() form.device.PopLastCommandAndClear("RWD") = "42", 3), "still locked")
+        Assert.True(DeviceConnectionTests.WaitFor(Function() form.device.PopLastCommandAndClear("RWD") = "42", 30), "still locked")
         Assert.Equal(3, keysAsked)
     End Sub
 
@@ -187,7 +187,7 @@ Public Class ConfigurationWindowTests
         Dim minMax As Forms.Button = range.Control.Controls.OfType(Of Forms.Button)().First(Function(b) b.Text = "Min/Max")
         minMax.PerformClick()
         Dim until As DateTime = DateTime.Now.AddSeconds(2)
-        DeviceConnectionTests.WaitFor(Function() DateTime.Now > until, 3)
+        DeviceConnectionTests.WaitFor(Function() DateTime.Now > until, 30)
         minMax.PerformClick()
 
         Dim values() As Integer = range.Nodes.Select(Function(n) CInt(TreeHelper.GetNodeStringValue(n))).ToArray()

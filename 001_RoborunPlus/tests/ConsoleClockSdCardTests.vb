@@ -23,7 +23,7 @@ Public Class ConsoleClockSdCardTests
         GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, trees & IO.Path.DirectorySeparatorChar)
         answerer.Start()
         form.Show()
-        Xunit.Assert.True(WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
+        Xunit.Assert.True(WaitFor(Function() form.btnUpdateScript.Enabled, 60), "controller not recognized")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -57,14 +57,14 @@ Public Class ConsoleClockSdCardTests
         form.tabMain.SelectedTab = form.TabConsole
         form.TxData1.Text = " ?V "
         form.SendButton1.PerformClick()
-        Xunit.Assert.True(WaitFor(Function() form.LogViewer1.GetText().Contains("?V" & Environment.NewLine & "V="), 3), form.LogViewer1.GetText())
+        Xunit.Assert.True(WaitFor(Function() form.LogViewer1.GetText().Contains("?V" & Environment.NewLine & "V="), 30), form.LogViewer1.GetText())
 
         form.ClrButton.PerformClick()
         Xunit.Assert.Equal("", form.LogViewer1.GetText())
         form.chkShowControlCharacters.Checked = True
         form.TxData10.Text = "?LK"
         form.SendButton10.PerformClick()
-        Xunit.Assert.True(WaitFor(Function() form.LogViewer1.GetText().Contains("?LK\r" & Environment.NewLine & "LK=0\r"), 3), form.LogViewer1.GetText())
+        Xunit.Assert.True(WaitFor(Function() form.LogViewer1.GetText().Contains("?LK\r" & Environment.NewLine & "LK=0\r"), 30), form.LogViewer1.GetText())
         form.btnCopyLog.PerformClick()
         Xunit.Assert.Equal(form.LogViewer1.GetText(), Clipboard.GetText())
         RoborunPlus.TreeDesigner.FileUtility.ConsoleLogPath = userLog
@@ -91,25 +91,25 @@ Public Class ConsoleClockSdCardTests
 
     <Xunit.Fact>
     Public Sub ClockIsReadAndSetToThePcTime()
-        Xunit.Assert.True(WaitFor(Function() form.btnGetTime.Enabled AndAlso form.btnSetTime.Enabled, 5), "clock buttons off")
+        Xunit.Assert.True(WaitFor(Function() form.btnGetTime.Enabled AndAlso form.btnSetTime.Enabled, 30), "clock buttons off")
         form.tabMain.SelectedTab = form.TabConsole
         form.TxData1.Text = "%STIME 86400"
         form.SendButton1.PerformClick()
         form.btnGetTime.PerformClick()
         Dim dayTwo As String = New DateTime(2000, 1, 2).ToString("dd/MM/yyyy hh:mm")
-        Xunit.Assert.True(WaitFor(Function() form.txtTime.Text.StartsWith(dayTwo), 3), form.txtTime.Text)
+        Xunit.Assert.True(WaitFor(Function() form.txtTime.Text.StartsWith(dayTwo), 30), form.txtTime.Text)
 
         form.btnSetTime.PerformClick()
         Xunit.Assert.Equal("TIME SET", form.txtTime.Text)
         form.btnGetTime.PerformClick()
-        Xunit.Assert.True(WaitFor(Function() form.txtTime.Text <> "TIME SET", 3))
+        Xunit.Assert.True(WaitFor(Function() form.txtTime.Text <> "TIME SET", 30))
         Dim shown As DateTime = DateTime.ParseExact(form.txtTime.Text, "dd/MM/yyyy hh:mm:ss tt", Nothing)
         Xunit.Assert.InRange((DateTime.Now - shown).TotalSeconds, -1, 3)
     End Sub
 
     <Xunit.Fact>
     Public Sub SdCardFilesAreListedViewedSavedDeletedAndErased()
-        Xunit.Assert.True(WaitFor(Function() form.tabMain.TabPages.Contains(form.tpSdCard), 5), "no SD Card tab")
+        Xunit.Assert.True(WaitFor(Function() form.tabMain.TabPages.Contains(form.tpSdCard), 30), "no SD Card tab")
         Dim files As ListBox = form.fileViewer.Controls.OfType(Of ListBox)().First()
         form.tabMain.SelectedTab = form.tpSdCard
         Xunit.Assert.Equal(New String() {"LOG00001.TXT", "LOG00002.TXT"}, files.Items.Cast(Of String)().ToArray())

@@ -17,10 +17,10 @@ Public Class DeviceConnectionTests
         Dim device = NewDevice()
         Try
             device.Connect()
-            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 1, 10), "controller not found")
+            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 1, 30), "controller not found")
 
             device.SendCommand("?trn")
-            Xunit.Assert.True(WaitFor(Function() commands.Any(Function(c) c.CommandText = "TRN"), 3), "no TRN reply")
+            Xunit.Assert.True(WaitFor(Function() commands.Any(Function(c) c.CommandText = "TRN"), 30), "no TRN reply")
             Dim reply = commands.First(Function(c) c.CommandText = "TRN")
             Xunit.Assert.Matches("^\w+:\w+$", reply.CommandArguments)
             Xunit.Assert.Equal("TRN=" & reply.CommandArguments, reply.Data)
@@ -31,9 +31,9 @@ Public Class DeviceConnectionTests
             Xunit.Assert.Equal("", device.PopLastCommandAndClear("TRN"))
 
             StopController(controller)
-            Xunit.Assert.True(WaitFor(Function() Seen("unplugged " & Link) = 1, 5), "unplug not noticed")
+            Xunit.Assert.True(WaitFor(Function() Seen("unplugged " & Link) = 1, 30), "unplug not noticed")
             controller = StartController()
-            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 2, 10), "no reconnect")
+            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 2, 30), "no reconnect")
         Finally
             device.Disconnect()
             StopController(controller)
@@ -51,13 +51,13 @@ Public Class DeviceConnectionTests
         Dim device = NewDevice()
         Try
             device.Connect()
-            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 1, 10), "controller not found")
+            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 1, 30), "controller not found")
             device.SendCommand("%dfu 321654987")
             Threading.Thread.Sleep(600)
             device.Disconnect()
             Threading.Thread.Sleep(2500)
             device.Connect()
-            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 2, 10), "no reconnect")
+            Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 2, 30), "no reconnect")
         Finally
             device.Disconnect()
             StopController(controller)

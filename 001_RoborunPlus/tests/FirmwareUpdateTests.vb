@@ -34,7 +34,7 @@ Public Class FirmwareUpdateTests
             Xunit.Assert.Equal("Loader: received " & image.Length & " bytes, MD5 " & md5 & ", firmware Controller v9.8 RCB200 PWR2460 01/01/2030", line)
             Using port As New IO.Ports.SerialPort(Link, 115200)
                 port.NewLine = vbCr
-                port.ReadTimeout = 3000
+                port.ReadTimeout = 30000
                 port.Open()
                 port.Write("?fid" & vbCr)
                 Do

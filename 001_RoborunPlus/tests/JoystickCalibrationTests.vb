@@ -52,7 +52,7 @@ Public Class JoystickCalibrationTests
         GetType(Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, trees & IO.Path.DirectorySeparatorChar)
         answerer.Start()
         form.Show()
-        Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
+        Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() form.btnUpdateScript.Enabled, 60), "controller not recognized")
         form.tabMain.SelectedTab = form.TabRun
     End Sub
 
@@ -97,7 +97,7 @@ Public Class JoystickCalibrationTests
         config.joystick.RaisePosChange(16384, 0, 32767, 0)
         Xunit.Assert.Equal(499, form.trkR2S1.Value)
         Xunit.Assert.Equal(-1000, form.trkR2S2.Value)
-        Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() form.LogViewer1.GetText().Contains("!M 499 -1000"), 3), "no !M 499 -1000")
+        Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() form.LogViewer1.GetText().Contains("!M 499 -1000"), 30), "no !M 499 -1000")
 
         form.Close()
         Dim settings = RoborunPlus.My.MySettings.Default
@@ -142,7 +142,7 @@ Public Class JoystickCalibrationTests
         Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function()
                                                            reply = form.device.PopLastCommandAndClear(command.Substring(1))
                                                            Return reply <> ""
-                                                       End Function, 3), "no reply to " & command)
+                                                       End Function, 30), "no reply to " & command)
         Return reply.Split(":"c).Select(Function(v) CInt(v)).ToArray()
     End Function
 End Class

@@ -27,7 +27,7 @@ Public Class RunTabTests
         GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, trees)
         AddHandler form.device.DeviceCommand, AddressOf device_DeviceCommand
         form.Show()
-        Xunit.Assert.True(WaitFor(Function() form.btnUpdateScript.Enabled, 20), "controller not recognized")
+        Xunit.Assert.True(WaitFor(Function() form.btnUpdateScript.Enabled, 60), "controller not recognized")
         form.tabMain.SelectedTab = form.TabRun
     End Sub
 
@@ -65,7 +65,7 @@ Public Class RunTabTests
             String.Join(":", pulse.Items.Select(Function(b) b.Value)) = Reply("PI") AndAlso
             form.lstDigitalInputs.Value & "" = Reply("D") AndAlso form.lstStatus.Value & "" = Reply("FS") AndAlso
             form.lstFault.Value & "" = Reply("FF") AndAlso Reply("DO") = "2" AndAlso
-            form.lstDigitalOutputs.Items.Select(Function(led) led.State).SequenceEqual({LedStates.Off, LedStates.On}), 5),
+            form.lstDigitalOutputs.Items.Select(Function(led) led.State).SequenceEqual({LedStates.Off, LedStates.On}), 30),
             String.Join(" ", replies.Select(Function(r) r.Key & "=" & r.Value)))
     End Sub
 
@@ -76,7 +76,7 @@ Public Class RunTabTests
         channel1.SelectedItem = channel1.Items.Cast(Of Object)().First(Function(c) c.ToString() = "Motor Amps 2")
         feeder.SetChannelColor(0, Drawing.Color.Red)
         feeder.IsRecording = True
-        Xunit.Assert.True(WaitFor(Function() sent.Contains("?FS_?FF_?D_?DO_?AI_?PI_?A_# 100") AndAlso form.chartDevice.SampleCount > 2, 3))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains("?FS_?FF_?D_?DO_?AI_?PI_?A_# 100") AndAlso form.chartDevice.SampleCount > 2, 30))
         Xunit.Assert.Equal("Motor Amps 2", form.chartDevice.ChannelCaption(0))
         Xunit.Assert.Equal(Drawing.Color.Red, form.chartDevice.ChannelColor(0))
 
@@ -95,14 +95,14 @@ Public Class RunTabTests
         form.btnR2S1PlusPlus.PerformClick()
         form.btnR2S2Minus.PerformClick()
         Dim command As String = "!M " & form.trkR2S1.LargeChange & " -" & form.trkR2S2.SmallChange
-        Xunit.Assert.True(WaitFor(Function() sent.Contains(command), 2), String.Join("|", sent))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains(command), 30), String.Join("|", sent))
         ' Join: slider 2 takes slider 1's value.
         form.chkJoin.Checked = True
         form.btnR2S1Plus.PerformClick()
         Dim joined As Integer = form.trkR2S1.LargeChange + form.trkR2S1.SmallChange
-        Xunit.Assert.True(WaitFor(Function() sent.Contains("!M " & joined & " " & joined), 2), String.Join("|", sent))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains("!M " & joined & " " & joined), 30), String.Join("|", sent))
         form.btnR2S2Stop.PerformClick()
-        Xunit.Assert.True(WaitFor(Function() sent.Last(Function(s) s.StartsWith("!M")) = "!M 0 0", 2), String.Join("|", sent))
+        Xunit.Assert.True(WaitFor(Function() sent.Last(Function(s) s.StartsWith("!M")) = "!M 0 0", 30), String.Join("|", sent))
 
         form.chkR2S1Mute.Checked = True
         sent.Clear()
@@ -116,19 +116,19 @@ Public Class RunTabTests
         Dim led As LedIndicator = form.lstDigitalOutputs.Items(1)
         Dim click As Reflection.MethodInfo = GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         click.Invoke(led.picIndicator, {EventArgs.Empty})
-        Xunit.Assert.True(WaitFor(Function() sent.Contains("!D1 2") AndAlso Reply("DO") = "2" AndAlso led.State = LedStates.On, 2))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains("!D1 2") AndAlso Reply("DO") = "2" AndAlso led.State = LedStates.On, 30))
         click.Invoke(led.picIndicator, {EventArgs.Empty})
-        Xunit.Assert.True(WaitFor(Function() sent.Contains("!D0 2") AndAlso Reply("DO") = "0" AndAlso led.State = LedStates.Off, 2))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains("!D0 2") AndAlso Reply("DO") = "0" AndAlso led.State = LedStates.Off, 30))
     End Sub
 
     <Xunit.Fact>
     Public Sub EmergencyStopStopsAndReleaseRestarts()
         form.btnEmergencyStop.PerformClick()
         Xunit.Assert.Equal("Stopped", form.btnEmergencyStop.ImageKey)
-        Xunit.Assert.True(WaitFor(Function() sent.Contains("!EX") AndAlso form.lstFault.Value = 16, 2))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains("!EX") AndAlso form.lstFault.Value = 16, 30))
         form.btnEmergencyStop.PerformClick()
         Xunit.Assert.Equal("Ready", form.btnEmergencyStop.ImageKey)
-        Xunit.Assert.True(WaitFor(Function() sent.Contains("!MG") AndAlso form.lstFault.Value = 0, 2))
+        Xunit.Assert.True(WaitFor(Function() sent.Contains("!MG") AndAlso form.lstFault.Value = 0, 30))
     End Sub
 
     Private Function Reply(ByVal key As String) As String

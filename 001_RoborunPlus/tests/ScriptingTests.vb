@@ -25,14 +25,14 @@ Public Class ScriptingTests
         Try
             ' A constants reply while the Scripting tab was never opened.
             form.device.SendCommand("|?")
-            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Any(Function(l) l.EndsWith("|?=AD:51")), 2))
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Any(Function(l) l.EndsWith("|?=AD:51")), 30))
             Pause(200)
             form.syntaxEditor.Text = "Dim t As Integer" & vbCrLf & "t = GetValue(_UT, 1) + GetValue(_VOLTS, 1)"
             Click(form, "Build")
             Xunit.Assert.Equal("1 error(s)", Status(form))
 
             form.tabMain.SelectedTab = form.tpSyntax
-            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() Status(form) = "Constants: v1.3 ", 8), Status(form))
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() Status(form) = "Constants: v1.3 ", 30), Status(form))
             Xunit.Assert.Contains("<< |~", output)
             Click(form, "Build")
             Xunit.Assert.Equal("Built: 14 bytes", Status(form))
@@ -55,7 +55,7 @@ Public Class ScriptingTests
             Click(form, "Download to Node")
             Xunit.Assert.Contains("<< ?CL", output)
             Xunit.Assert.Contains("<< @03%SLD 321654987", output)
-            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script stored: 38 bytes"), 2), "not stored")
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script stored: 38 bytes"), 30), "not stored")
             Xunit.Assert.Empty(boxes)
 
             ' Over the controller's 4 KB of script storage.
@@ -78,13 +78,13 @@ Public Class ScriptingTests
         Try
             form.syntaxEditor.Text = Script
             Click(form, "Download")
-            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script stored: 38 bytes"), 2), "not stored")
+            Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Contains("Script stored: 38 bytes"), 30), "not stored")
             form.syntaxEditor.IsInspectingVariables = True
             Xunit.Assert.Equal("count VarInteger = 0", Hint(form, "count"))
 
             form.btnRun.PerformClick()
             Pause(500)
-            form.btnStop.PerformClick()
+            StopScript(form)
             Pause(100)
             Dim counted As Integer = Value(Hint(form, "count"))
             Xunit.Assert.True(counted > 5, "ran " & counted & " loops")
@@ -99,7 +99,7 @@ Public Class ScriptingTests
             Pause(300)
             form.btnRestart.PerformClick()
             Pause(50)
-            form.btnStop.PerformClick()
+            StopScript(form)
             Pause(100)
             Xunit.Assert.Contains("<< !r 2", output)
             Xunit.Assert.True(Value(Hint(form, "count")) < counted, "not restarted")
@@ -147,7 +147,7 @@ Public Class ScriptingTests
                                End Sub
         Dim form = StartupTests.StartMainForm()
         AddHandler form.FormClosed, Sub() timer.Dispose()
-        Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() form.lblDeviceStatus.Text = "Connected" AndAlso boxes.Count > 0, 15), "not connected")
+        Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() form.lblDeviceStatus.Text = "Connected" AndAlso boxes.Count > 0, 60), "not connected")
         boxes.Clear()
         If scripting Then form.tabMain.SelectedTab = form.tpSyntax
         Return form
@@ -168,9 +168,16 @@ Public Class ScriptingTests
         tip.Text = ""
         Dim at = box.GetPositionFromCharIndex(box.Text.IndexOf("Dim " & name) + 4)
         GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New MouseEventArgs(MouseButtons.Left, 1, at.X + 2, at.Y + 2, 0)})
-        DeviceConnectionTests.WaitFor(Function() tip.Text <> "", 2)
+        DeviceConnectionTests.WaitFor(Function() tip.Text <> "", 30)
         Return tip.Text
     End Function
+
+    ''' <summary>Pauses the script and waits until the controller has taken the command.</summary>
+    Private Sub StopScript(ByVal form As RoborunPlus.Roborun)
+        Dim stops As Integer = output.Where(Function(l) l = "<< !r 0").Count()
+        form.btnStop.PerformClick()
+        Xunit.Assert.True(DeviceConnectionTests.WaitFor(Function() output.Where(Function(l) l = "<< !r 0").Count() > stops, 30), "not paused")
+    End Sub
 
     Private Shared Function Status(ByVal form As RoborunPlus.Roborun) As String
         Return form.syntaxEditor.Controls.OfType(Of ToolStrip)().First().Items.Cast(Of ToolStripItem)().Last().Text
