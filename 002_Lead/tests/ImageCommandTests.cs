@@ -112,6 +112,13 @@ namespace Lead.Tests
             // tint: the brightest channel times the colour
             Assert.True(_manager.forceColor(Color.FromArgb(255, 128, 0)));
             Assert.Equal(Color.FromArgb(255, 255, 128, 0), Pixel(image, 5, 5));
+
+            // an 8-bit image (after GrayScale, 8 bits by default) is made 24-bit to take the colour
+            Answer(() => _manager.Effect("GrayScale"), dialog => { });
+            Assert.Equal(8, image.BitsPerPixel);
+            Assert.True(_manager.forceColor(Color.FromArgb(0, 0, 255)));
+            Assert.Equal(24, image.BitsPerPixel);
+            Assert.Equal(Color.FromArgb(255, 0, 0, 152), Pixel(image, 30, 5));     // grey 152 of (255, 128, 0)
         }
 
         [Fact]

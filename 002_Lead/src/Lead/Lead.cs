@@ -942,15 +942,20 @@ namespace Lead
 
             int pixelWidth = image.Width;
             int pixelHeight = image.Height;
-            // Only 48 bpp is turned away. Every depth other than 24 falls through and is still
-            // walked as three-byte pixels.
+            // 48 bpp is turned away; a depth under 24 bits is made 24-bit first so it can take
+            // the colour, and a 32-bit pixel keeps its fourth byte.
             switch (image.BitsPerPixel)
             {
                 case 24:
+                case 32:
                     break;
                 case 48:
                     return false;
+                default:
+                    new ColorResolutionCommand(ColorResolutionCommandMode.InPlace, 24, RasterByteOrder.Bgr, RasterDitheringMethod.None, ColorResolutionCommandPaletteFlags.None, null).Run(image);
+                    break;
             }
+            int pixelBytes = image.BitsPerPixel / 8;
             int length = image.BytesPerLine * pixelHeight;
             byte[] pixelBuffer = new byte[length];
             image.GetRowColumn(0, 0, pixelBuffer, 0, length);
@@ -961,8 +966,8 @@ namespace Lead
             {
                 // Limits each row to its pixel bytes so the stride padding at the end of the row
                 // is never altered. Math.Min keeps the limit inside the row.
-                int rowEnd = Math.Min(row * rowBytes + pixelWidth * 3, (row + 1) * rowBytes);
-                for (int i = row * rowBytes; i + 2 < rowEnd; i += 3)
+                int rowEnd = Math.Min(row * rowBytes + pixelWidth * pixelBytes, (row + 1) * rowBytes);
+                for (int i = row * rowBytes; i + 2 < rowEnd; i += pixelBytes)
                 {
                     B = pixelBuffer[i];
                     G = pixelBuffer[i + 1];
