@@ -134,6 +134,12 @@ namespace Lead.Tests
 
             Drag("Ruler", 0, 300, 200, 300);                  // new rulers measure in the unit chosen
             Assert.Equal("1.000 in", Rows()[2]);
+
+            // a custom measurement stays on the image and reads the new DPI
+            Click("P3Circle", false, 400, 100, 450, 150, 400, 200);   // diameter 100 px
+            Assert.Equal("0.500 in", Rows()[3]);
+            _manager.setDpi(100);
+            Assert.Equal("1.000 in", Rows()[3]);
         }
 
         [Fact]

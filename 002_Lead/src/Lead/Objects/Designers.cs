@@ -48,7 +48,7 @@ namespace Lead.Objects
                     // ObjectTemplate must be a JaltatiaCustAnnTwoP3CircleObject. Otherwise the cast
                     // gives null and the assignments below throw.
                     JaltatiaCustAnnTwoP3CircleObject newObj = ObjectTemplate.Clone() as JaltatiaCustAnnTwoP3CircleObject;
-                    AnnPoint loc = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+                    AnnPoint loc = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
                     // All six points start at the first click, so every point not yet clicked
                     // still holds a defined position while the object is drawn.
                     newObj.FirstPoint = loc;
@@ -67,7 +67,7 @@ namespace Lead.Objects
                     // below.
                     JaltatiaCustAnnTwoP3CircleObject obj = DrawObject as JaltatiaCustAnnTwoP3CircleObject;
 
-                    AnnPoint loc = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+                    AnnPoint loc = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
 
                     // Clicks two to six fill points two to six in order. The sixth click ends the
                     // drawing instead of counting on.
@@ -140,7 +140,7 @@ namespace Lead.Objects
 
                 JaltatiaCustAnnTwoP3CircleObject obj = DrawObject as JaltatiaCustAnnTwoP3CircleObject;
 
-                AnnPoint thirdPoint = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+                AnnPoint thirdPoint = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
                 
                 // Only the third and sixth points follow the mouse, each while it is the next
                 // point to place. The second, fourth and fifth points stay where they are until
@@ -227,20 +227,20 @@ namespace Lead.Objects
             JaltatiaCustAnnPointLineObject obj = EditObject as JaltatiaCustAnnPointLineObject;
 
             // The grip position is converted through the container's unit converter into
-            // LeadManager.Manager.Unit before it is stored. Indices other than 0 to 2 change
+            // image pixels before it is stored. Indices other than 0 to 2 change
             // nothing.
             switch (controlPointIndex)
             {
                 case 0:
-                    obj.FirstLinePoint = pt.ConvertTo(Container.UnitConverter, LeadManager.Manager.Unit); ;
+                    obj.FirstLinePoint = pt.ConvertTo(Container.UnitConverter, AnnUnit.Pixel); ;
                     break;
 
                 case 1:
-                    obj.SecondLinePoint = pt.ConvertTo(Container.UnitConverter, LeadManager.Manager.Unit); ;
+                    obj.SecondLinePoint = pt.ConvertTo(Container.UnitConverter, AnnUnit.Pixel); ;
                     break;
 
                 case 2:
-                    obj.ThePoint = pt.ConvertTo(Container.UnitConverter, LeadManager.Manager.Unit); ;
+                    obj.ThePoint = pt.ConvertTo(Container.UnitConverter, AnnUnit.Pixel); ;
                     break;
             }/*end select*/
         } /*end  MoveControlPoint*/

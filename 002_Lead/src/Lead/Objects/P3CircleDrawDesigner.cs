@@ -32,7 +32,7 @@ namespace Lead.Objects
                     // The template must be a JaltatiaCustAnnP3CircleObject; otherwise the cast
                     // gives null.
                     JaltatiaCustAnnP3CircleObject obj = ObjectTemplate.Clone() as JaltatiaCustAnnP3CircleObject;
-					AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+					AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
 					obj.FirstPoint = p;
 					obj.SecondPoint = p;
 					obj.ThirdPoint = p;
@@ -43,7 +43,7 @@ namespace Lead.Objects
 				else
 				{
                     JaltatiaCustAnnP3CircleObject obj = DrawObject as JaltatiaCustAnnP3CircleObject;
-					AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+					AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
 					if (_clickCount == 1)
 					{
 						obj.SecondPoint = p;
@@ -83,7 +83,7 @@ namespace Lead.Objects
 				Rectangle r1 = DrawObject.InvalidRectangle;
 
                 JaltatiaCustAnnP3CircleObject obj = DrawObject as JaltatiaCustAnnP3CircleObject;
-				AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+				AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
 				if (_clickCount == 1)
 					obj.SecondPoint = p;
 				else if (_clickCount == 2)

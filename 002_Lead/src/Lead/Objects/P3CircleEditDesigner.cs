@@ -31,20 +31,20 @@ namespace Lead.Objects
         protected override void MoveControlPoint(int controlPointIndex, AnnPoint pt)
         {
             JaltatiaCustAnnP3CircleObject theObject = this.EditObject as JaltatiaCustAnnP3CircleObject;
-            // The dragged location is converted with the container's unit converter into the
-            // manager's current unit before it is stored. An index outside 0 to 2 changes nothing.
+            // The dragged location is converted with the container's unit converter into
+            // image pixels before it is stored. An index outside 0 to 2 changes nothing.
             switch (controlPointIndex)
             {
                 case 0:
-                    theObject.FirstPoint = pt.ConvertTo(this.Container.UnitConverter, LeadManager.Manager.Unit);
+                    theObject.FirstPoint = pt.ConvertTo(this.Container.UnitConverter, AnnUnit.Pixel);
                     break;
 
                 case 1:
-                    theObject.SecondPoint = pt.ConvertTo(this.Container.UnitConverter, LeadManager.Manager.Unit);
+                    theObject.SecondPoint = pt.ConvertTo(this.Container.UnitConverter, AnnUnit.Pixel);
                     break;
 
                 case 2:
-                    theObject.ThirdPoint = pt.ConvertTo(this.Container.UnitConverter, LeadManager.Manager.Unit);
+                    theObject.ThirdPoint = pt.ConvertTo(this.Container.UnitConverter, AnnUnit.Pixel);
                     break;
             }
         }

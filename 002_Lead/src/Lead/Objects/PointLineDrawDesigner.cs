@@ -35,7 +35,7 @@ namespace Lead.Objects
                 {
                     // First click, create the object
                     pointLineObj = this.ObjectTemplate.Clone() as JaltatiaCustAnnPointLineObject;
-                    AnnPoint pt = this.GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+                    AnnPoint pt = this.GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
                     // All three points start where the first click landed, and MouseMove then
                     // drags the line end away from them.
                     pointLineObj.FirstLinePoint = pt;
@@ -49,7 +49,7 @@ namespace Lead.Objects
                 {
                     pointLineObj = this.DrawObject as JaltatiaCustAnnPointLineObject;
                     
-                    AnnPoint pt = this.GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+                    AnnPoint pt = this.GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
                     if (_clickCount == 1)
                     {
                         pointLineObj.SecondLinePoint = pt;
@@ -92,7 +92,7 @@ namespace Lead.Objects
 
                 // Set the point where the mouse is
                 JaltatiaCustAnnPointLineObject pointLineObj = this.DrawObject as JaltatiaCustAnnPointLineObject;
-                AnnPoint pt = this.GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+                AnnPoint pt = this.GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
 
                 // The click count decides which point follows the mouse: the line end after one
                 // click, the point after two.

@@ -22,7 +22,7 @@ namespace Lead.Objects
         {
             if (e.Button == MouseButtons.Left)
             {
-                AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+                AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
                 if (DrawObject == null)
                 {
                     TwoLineObject obj = ObjectTemplate.Clone() as TwoLineObject;
@@ -70,7 +70,7 @@ namespace Lead.Objects
 
             Rectangle r1 = DrawObject.InvalidRectangle;
             TwoLineObject obj = DrawObject as TwoLineObject;
-            AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, LeadManager.Manager.Unit);
+            AnnPoint p = GetLogicalAnnPoint(e.X, e.Y, AnnUnit.Pixel);
             if (_clickCount == 1)
                 obj.FirstLineSecondPoint = p;
             else if (_clickCount == 3)

@@ -34,12 +34,12 @@ namespace Lead.Objects
          TwoLineObject l = EditObject as TwoLineObject;
          switch (controlPointIndex)
          {
-            // The dragged point is stored in the program's unit. Indices outside 0 to 3 change
-            // nothing.
-            case 0: l.FirstLineFirstPoint = pt.ConvertTo(Container.UnitConverter, LeadManager.Manager.Unit); break;
-            case 1: l.FirstLineSecondPoint = pt.ConvertTo(Container.UnitConverter, LeadManager.Manager.Unit); break;
-            case 2: l.SecondLineFirstPoint = pt.ConvertTo(Container.UnitConverter, LeadManager.Manager.Unit); break;
-            case 3: l.SecondLineSecondPoint = pt.ConvertTo(Container.UnitConverter, LeadManager.Manager.Unit); break;
+            // The dragged point is stored in image pixels, so it stays on the image when the DPI
+            // changes. Indices outside 0 to 3 change nothing.
+            case 0: l.FirstLineFirstPoint = pt.ConvertTo(Container.UnitConverter, AnnUnit.Pixel); break;
+            case 1: l.FirstLineSecondPoint = pt.ConvertTo(Container.UnitConverter, AnnUnit.Pixel); break;
+            case 2: l.SecondLineFirstPoint = pt.ConvertTo(Container.UnitConverter, AnnUnit.Pixel); break;
+            case 3: l.SecondLineSecondPoint = pt.ConvertTo(Container.UnitConverter, AnnUnit.Pixel); break;
          }
       }
 
