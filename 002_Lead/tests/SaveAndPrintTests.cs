@@ -162,6 +162,7 @@ namespace Lead.Tests
             }
             Assert.Equal(255, doc.getImage().GetPixelColor(40, 80).G);
             Assert.Single(doc.Automation.Container.Objects);
+            Assert.True(doc.Automation.ObjectsDirty);            // the document itself is still unsaved
         }
 
         [Fact]
@@ -184,6 +185,7 @@ namespace Lead.Tests
                 _manager.SendImage();
                 Assert.Equal(2, Directory.GetFiles(outbox).Length);
                 Assert.Contains(Directory.GetFiles(outbox).Select(File.ReadAllText), m => m.Contains("filename=\"d.email.jpg\""));
+                Assert.True(doc.Automation.ObjectsDirty);
             }
             finally
             {

@@ -837,6 +837,8 @@ namespace Lead
                 // image. The clone is put back at the end, so the on-screen document returns to
                 // its unburned state.
                 RasterImage cloneImage = rastCurImage.CloneAll();
+                // Saving the copy marks the document saved: its own changes stay unsaved.
+                bool objectsDirty = annCtrl.Automation.ObjectsDirty, imageDirty = annCtrl.Automation.ImageDirty;
                 annCtrl.Automation.Realize();
 
                 string oldFileName = annCtrl.Text;
@@ -861,6 +863,8 @@ namespace Lead
                 //restore originals
                 annCtrl.Viewer.Image = cloneImage;
                 annCtrl.Text = oldFileName;
+                annCtrl.Automation.ObjectsDirty = objectsDirty;
+                annCtrl.Automation.ImageDirty = imageDirty;
             }
             catch (Exception ex)
             {
@@ -885,6 +889,7 @@ namespace Lead
                 // file gets the annotations burned in, but the editor keeps them as separate
                 // objects.
                 RasterImage cloneImage = rastCurImage.CloneAll();
+                bool objectsDirty = annCtrl.Automation.ObjectsDirty, imageDirty = annCtrl.Automation.ImageDirty;
 
                 annCtrl.Automation.Realize();
                 // The image is marked dirty after Realize so the save treats the burned-in image
@@ -903,6 +908,8 @@ namespace Lead
 
                 //restore annCtrl.Viewer.Image;
                 annCtrl.Viewer.Image = cloneImage;
+                annCtrl.Automation.ObjectsDirty = objectsDirty;
+                annCtrl.Automation.ImageDirty = imageDirty;
             }
             catch (Exception ex)
             {

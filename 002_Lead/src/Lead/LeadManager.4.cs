@@ -365,10 +365,13 @@ namespace Lead
                     // format.
                     RasterImageFormat saveFormat = RasterImageFormat.Jpeg422;
                     int quality = 90;
+                    bool objectsDirty = annotationsControl.Automation.ObjectsDirty, imageDirty = annotationsControl.Automation.ImageDirty;
                     _mainWindow.saveThere(fileName, saveFormat, quality, false, false);
-                    // The control's FilePath is reset to the source path after saving, so the
-                    // temporary mail copy does not become the document's path.
+                    // The control's FilePath and its unsaved changes are restored after saving, so
+                    // the temporary mail copy does not become the document's path or save.
                     annotationsControl.FilePath = fullFileName;
+                    annotationsControl.Automation.ObjectsDirty = objectsDirty;
+                    annotationsControl.Automation.ImageDirty = imageDirty;
                 }
 
                 List<string> fileNames = new List<string>();
