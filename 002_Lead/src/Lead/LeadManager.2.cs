@@ -89,7 +89,11 @@ namespace Lead
                 {
                     PrintPreviewDialog dlg = new PrintPreviewDialog();
                     dlg.Document = _printDocument;
+                    // mono's preview leaves its own controller on the document, and Print would
+                    // then only draw another preview
+                    PrintController controller = _printDocument.PrintController;
                     dlg.ShowDialog((IWin32Window)_mainWindow);
+                    _printDocument.PrintController = controller;
                 }
                 catch
                 {
