@@ -427,8 +427,14 @@ namespace Insight {
 					if (thisBrowser.SelectedItems.Count > 0) {
 						thisBrowser.DoDragDrop(items[0].FileName, DragDropEffects.Copy);
 						// Moved out by the gallery it was dropped on: this gallery has no watcher.
-						if (!File.Exists(items[0].FileName))
-							thisBrowser.Items.RemoveAt(thisBrowser.Items.IndexOf(items[0]));
+						// mono hands the drop on after DoDragDrop returns, so this looks a little later.
+						System.Windows.Forms.Timer moved = new System.Windows.Forms.Timer { Interval = 500 };
+						moved.Tick += delegate {
+							moved.Dispose();
+							if (!File.Exists(items[0].FileName))
+								thisBrowser.Items.Remove(items[0]);
+						};
+						moved.Start();
 					}
 				}
 				catch (Exception ex) {
