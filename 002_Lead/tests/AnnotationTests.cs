@@ -19,25 +19,18 @@ namespace Lead.Tests
     /// commands) through LeadManager, drawing with mouse input on the viewer of a 100 dpi image
     /// in the example window.
     /// </summary>
-    public class AnnotationTests : IDisposable
+    public class AnnotationTests : ExampleWindowTests
     {
-        readonly MainWindow _window;
-        readonly LeadManager _manager;
         readonly RasterImageViewer _viewer;
 
         public AnnotationTests()
         {
-            _window = new MainWindow();
-            _window.Show();
-            _manager = _window.getLeadManager();
             RasterImage image = new RasterImage(RasterMemoryFlags.Conventional, 600, 400, 24, RasterByteOrder.Bgr, RasterViewPerspective.TopLeft, null, IntPtr.Zero, 0);
             image.XResolution = image.YResolution = 100;
             _manager.NewAnnotationForm(image, null, Color.White);
             _manager.SizeMode("Normal");
             _viewer = _manager.ActiveAnnotationsControl.Viewer;
         }
-
-        public void Dispose() { _window.Dispose(); }
 
         AnnAutomation Automation { get { return _manager.ActiveAnnotationsControl.Automation; } }
 

@@ -23,25 +23,8 @@ namespace Lead.Tests
     /// L3 (camera live view and stills), L18/L19 (galleries), L20 (object counting), L21 (video
     /// codecs) and L22 (application environment), with the example window as the host.
     /// </summary>
-    public class GalleryAndCountingTests : IDisposable
+    public class GalleryAndCountingTests : ExampleWindowTests
     {
-        readonly string _dir = Path.Combine(Path.GetTempPath(), "leadgallery-" + Guid.NewGuid().ToString("N"));
-        readonly MainWindow _window;
-        readonly LeadManager _manager;
-
-        public GalleryAndCountingTests()
-        {
-            Directory.CreateDirectory(_dir);
-            _window = new MainWindow();
-            _window.Show();
-            _manager = _window.getLeadManager();
-        }
-
-        public void Dispose()
-        {
-            _window.Dispose();
-            Directory.Delete(_dir, true);
-        }
 
         // Centres and radii of four black and three grey (160) dots on white, 400 x 300.
         static readonly int[,] Dots = { { 50, 50, 20 }, { 150, 60, 15 }, { 260, 50, 20 }, { 340, 120, 20 }, { 80, 200, 25 }, { 200, 180, 15 }, { 320, 240, 20 } };

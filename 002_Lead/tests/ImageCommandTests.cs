@@ -19,25 +19,8 @@ namespace Lead.Tests
     /// L9 (flip/rotate with annotations), L10 (geometric commands), L11 (region, floater, crop) and
     /// L12 (effects, contrast dialog, tint) through LeadManager and the example window's menus.
     /// </summary>
-    public class ImageCommandTests : IDisposable
+    public class ImageCommandTests : ExampleWindowTests
     {
-        readonly string _dir = Path.Combine(Path.GetTempPath(), "leadimage-" + Guid.NewGuid().ToString("N"));
-        readonly MainWindow _window;
-        readonly LeadManager _manager;
-
-        public ImageCommandTests()
-        {
-            Directory.CreateDirectory(_dir);
-            _window = new MainWindow();
-            _window.Show();
-            _manager = _window.getLeadManager();
-        }
-
-        public void Dispose()
-        {
-            _window.Dispose();
-            Directory.Delete(_dir, true);
-        }
 
         /// <summary>Opens a w x h picture, white with what draw paints on it, as a document.</summary>
         RasterImage Open(int w, int h, Action<Graphics> draw)

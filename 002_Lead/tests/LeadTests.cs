@@ -15,16 +15,15 @@ using Xunit;
 namespace Lead.Tests
 {
     /// <summary>
-    /// L1 (open an image as a document, its facts) and L8 (view modes) through LeadManager, with the
-    /// example window as the host.
+    /// Each test's host: the example window, and a folder of its own for the files it makes.
     /// </summary>
-    public class LeadManagerTests : IDisposable
+    public abstract class ExampleWindowTests : IDisposable
     {
-        readonly string _dir = Path.Combine(Path.GetTempPath(), "leadtests-" + Guid.NewGuid().ToString("N"));
-        readonly MainWindow _window;
-        readonly LeadManager _manager;
+        protected readonly string _dir = Path.Combine(Path.GetTempPath(), "leadtests-" + Guid.NewGuid().ToString("N"));
+        protected readonly MainWindow _window;
+        protected readonly LeadManager _manager;
 
-        public LeadManagerTests()
+        protected ExampleWindowTests()
         {
             Directory.CreateDirectory(_dir);
             _window = new MainWindow();
@@ -37,6 +36,14 @@ namespace Lead.Tests
             _window.Dispose();
             Directory.Delete(_dir, true);
         }
+    }
+
+    /// <summary>
+    /// L1 (open an image as a document, its facts) and L8 (view modes) through LeadManager, with the
+    /// example window as the host.
+    /// </summary>
+    public class LeadManagerTests : ExampleWindowTests
+    {
 
         /// <summary>
         /// A w x h picture, red on the left half and blue on the right. GDI+ here writes no

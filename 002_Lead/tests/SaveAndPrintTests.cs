@@ -20,25 +20,8 @@ namespace Lead.Tests
     /// L4 (save with annotations and extra info), L5 (realize), L6 (e-mail) and L7 (print) through
     /// LeadManager, with the example window as the host.
     /// </summary>
-    public class SaveAndPrintTests : IDisposable
+    public class SaveAndPrintTests : ExampleWindowTests
     {
-        readonly string _dir = Path.Combine(Path.GetTempPath(), "leadsave-" + Guid.NewGuid().ToString("N"));
-        readonly MainWindow _window;
-        readonly LeadManager _manager;
-
-        public SaveAndPrintTests()
-        {
-            Directory.CreateDirectory(_dir);
-            _window = new MainWindow();
-            _window.Show();
-            _manager = _window.getLeadManager();
-        }
-
-        public void Dispose()
-        {
-            _window.Dispose();
-            Directory.Delete(_dir, true);
-        }
 
         /// <summary>
         /// Opens a white 200 x 100 picture with a black ellipse on its right in the given format;
