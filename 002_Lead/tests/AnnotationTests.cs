@@ -19,25 +19,18 @@ namespace Lead.Tests
     /// commands) through LeadManager, drawing with mouse input on the viewer of a 100 dpi image
     /// in the example window.
     /// </summary>
-    public class AnnotationTests : IDisposable
+    public class AnnotationTests : ExampleWindowTests
     {
-        readonly MainWindow _window;
-        readonly LeadManager _manager;
         readonly RasterImageViewer _viewer;
 
         public AnnotationTests()
         {
-            _window = new MainWindow();
-            _window.Show();
-            _manager = _window.getLeadManager();
             RasterImage image = new RasterImage(RasterMemoryFlags.Conventional, 600, 400, 24, RasterByteOrder.Bgr, RasterViewPerspective.TopLeft, null, IntPtr.Zero, 0);
             image.XResolution = image.YResolution = 100;
             _manager.NewAnnotationForm(image, null, Color.White);
             _manager.SizeMode("Normal");
             _viewer = _manager.ActiveAnnotationsControl.Viewer;
         }
-
-        public void Dispose() { _window.Dispose(); }
 
         AnnAutomation Automation { get { return _manager.ActiveAnnotationsControl.Automation; } }
 
@@ -134,6 +127,12 @@ namespace Lead.Tests
 
             Drag("Ruler", 0, 300, 200, 300);                  // new rulers measure in the unit chosen
             Assert.Equal("1.000 in", Rows()[2]);
+
+            // a custom measurement stays on the image and reads the new DPI
+            Click("P3Circle", false, 400, 100, 450, 150, 400, 200);   // diameter 100 px
+            Assert.Equal("0.500 in", Rows()[3]);
+            _manager.setDpi(100);
+            Assert.Equal("1.000 in", Rows()[3]);
         }
 
         [Fact]

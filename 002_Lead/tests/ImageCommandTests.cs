@@ -19,25 +19,8 @@ namespace Lead.Tests
     /// L9 (flip/rotate with annotations), L10 (geometric commands), L11 (region, floater, crop) and
     /// L12 (effects, contrast dialog, tint) through LeadManager and the example window's menus.
     /// </summary>
-    public class ImageCommandTests : IDisposable
+    public class ImageCommandTests : ExampleWindowTests
     {
-        readonly string _dir = Path.Combine(Path.GetTempPath(), "leadimage-" + Guid.NewGuid().ToString("N"));
-        readonly MainWindow _window;
-        readonly LeadManager _manager;
-
-        public ImageCommandTests()
-        {
-            Directory.CreateDirectory(_dir);
-            _window = new MainWindow();
-            _window.Show();
-            _manager = _window.getLeadManager();
-        }
-
-        public void Dispose()
-        {
-            _window.Dispose();
-            Directory.Delete(_dir, true);
-        }
 
         /// <summary>Opens a w x h picture, white with what draw paints on it, as a document.</summary>
         RasterImage Open(int w, int h, Action<Graphics> draw)
@@ -112,6 +95,13 @@ namespace Lead.Tests
             // tint: the brightest channel times the colour
             Assert.True(_manager.forceColor(Color.FromArgb(255, 128, 0)));
             Assert.Equal(Color.FromArgb(255, 255, 128, 0), Pixel(image, 5, 5));
+
+            // an 8-bit image (after GrayScale, 8 bits by default) is made 24-bit to take the colour
+            Answer(() => _manager.Effect("GrayScale"), dialog => { });
+            Assert.Equal(8, image.BitsPerPixel);
+            Assert.True(_manager.forceColor(Color.FromArgb(0, 0, 255)));
+            Assert.Equal(24, image.BitsPerPixel);
+            Assert.Equal(Color.FromArgb(255, 0, 0, 152), Pixel(image, 30, 5));     // grey 152 of (255, 128, 0)
         }
 
         [Fact]
