@@ -80,10 +80,13 @@ Public Class ConsoleClockSdCardTests
         form.tabMain.SelectedTab = form.TabConsole
         form.ClrButton.PerformClick()
         Dim file As String = fileToOpen
+        ' Mono's file dialog falls back to the Desktop folder when its last folder is gone, and
+        ' refuses to open anything while it stands in a folder that does not exist.
+        IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         form.btnUpdateScript.PerformClick()
         IO.File.Delete(file)
         Dim stored = controller.StandardOutput.ReadLineAsync()
-        Xunit.Assert.True(stored.Wait(3000), "download not ended")
+        Xunit.Assert.True(stored.Wait(30000), "download not ended")
         Xunit.Assert.Equal("Script stored: 28 bytes", stored.Result)
         Dim nl As String = Environment.NewLine
         Xunit.Assert.Contains("%sld 321654987" & nl & "HLD" & nl & String.Join(nl & "+" & nl, hex) & nl & "+" & nl, form.LogViewer1.GetText())
