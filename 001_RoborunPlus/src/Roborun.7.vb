@@ -213,13 +213,14 @@ Partial Public Class Roborun
 
         device.SendCommand("%eerst 321654987")
         Threading.Thread.Sleep(50)
-        My.Settings.Reset()
-        My.Settings.Save()
-        LoadSettings()
         ' The flag is True only while Disconnect runs and is cleared before reconnecting.
         isUpdatingFirmware = True
         device.Disconnect()
         isUpdatingFirmware = False
+        ' Cleared after Disconnect, whose SetBoard copies the labels back from the tree shown.
+        My.Settings.Reset()
+        My.Settings.Save()
+        LoadSettings()
         device.Connect()
     End Sub
 

@@ -70,9 +70,9 @@ Public Class ConfigTreeTests
         Assert.False(listener.ProcessCommand("AI=1:2", False))
 
         Assert.Empty(TreeHelper.GetSetCommands(tree, True, True))
-        TreeHelper.SetNodeText(tree.Nodes(1).Nodes(0), "77", True)
+        TreeHelper.SetNodeText(tree.Nodes(1).Nodes(1).Nodes(0), "77", True)
         CType(curve.Nodes(4).Control, NodeTextBox).Text = "95"
-        Assert.Equal({"^ALIM 1 77", "^SXC 5 95"}, TreeHelper.GetSetCommands(tree, True, True).ToArray())
+        Assert.Equal({"^ALIM 2 77", "^SXC 5 95"}, TreeHelper.GetSetCommands(tree, True, True).ToArray())
         Assert.Empty(TreeHelper.GetSetCommands(tree, True, True))
         Assert.Contains("^SXC 1 0", TreeHelper.GetSetCommands(tree, False, True))
 
@@ -118,6 +118,7 @@ Public Class ConfigurationWindowTests
     Private keys As New Queue(Of String)
     Private keysAsked As Integer
     Private messageShown As Boolean
+    Private messageAnswer As Forms.DialogResult = Forms.DialogResult.Yes
 
     Public Sub New()
         controller = DeviceConnectionTests.StartController()
@@ -145,7 +146,7 @@ Public Class ConfigurationWindowTests
                 CType(f, RoborunPlus.ObtainLockKeyForm).btnOk.PerformClick()
             ElseIf f.GetType().Name = "MessageBoxForm" Then
                 messageShown = True
-                f.DialogResult = Forms.DialogResult.Yes
+                f.DialogResult = messageAnswer
             End If
         Next
     End Sub
@@ -176,6 +177,32 @@ Public Class ConfigurationWindowTests
         Assert.Equal("Horn", form.lstDigitalOutputs.Items(0).Caption)
         form.Close()
         Assert.Contains("rcb200/dout1=Horn", Global.RoborunPlus.My.MySettings.Default.TreeAliasesString)
+    End Sub
+
+    <Fact>
+    Public Sub ChannelTwoMotorValueIsLoadedAndSaved()
+        form.device.SendCommand("^ALIM 2 55")
+        form.btnLoadFromController.PerformClick()
+        Dim amps2 As TreeNode = form.treePowerBoard.Nodes(1).Nodes(1).Nodes(0)
+        Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(amps2) = "55", 30), "not read")
+        CType(amps2.Control, NodeTextBox).Text = "66"
+        form.btnSaveToController.PerformClick()
+        form.device.SendCommand("~ALIM")
+        Assert.True(DeviceConnectionTests.WaitFor(Function() form.device.PopLastCommandAndClear("ALIM") = "120:66", 30), "not saved")
+    End Sub
+
+    <Fact>
+    Public Sub ResetDefaultsClearsTheIoNames()
+        CType(form.treeControlBoard.Nodes(2).Nodes(0).Control, NodeStringTextBox).Text = "Horn"
+        form.btnSaveToController.PerformClick()
+        Assert.Equal("Horn", form.lstDigitalOutputs.Items(0).Caption)
+        messageAnswer = Forms.DialogResult.OK
+        form.btnRestoreFactoryDefaults.PerformClick()
+        Assert.True(DeviceConnectionTests.WaitFor(Function() form.treeControlBoard.Nodes.Count > 0, 60), "not reconnected")
+        Assert.Equal("", TreeHelper.GetNodeStringValue(form.treeControlBoard.Nodes(2).Nodes(0)))
+        Assert.Equal("DOut1", form.lstDigitalOutputs.Items(0).Caption)
+        form.Close()
+        Assert.DoesNotContain("Horn", Global.RoborunPlus.My.MySettings.Default.TreeAliasesString)
     End Sub
 
     <Fact>
