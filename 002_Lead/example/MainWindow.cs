@@ -430,6 +430,23 @@ namespace LeadExample
             { "LeadManager_UnitMicrometer", " µm" }, { "LeadManager_UnitMillimeter", " mm" },
             { "LeadManager_UnitCentimeter", " cm" }, { "LeadManager_UnitInch", " in" },
             { "MeasurementSquare", "²" },
+            { "LeadManager_MicronAbbreviation", "µm" },
+            { "LeadManager_AngularUnitDegree", "Degree (º)" }, { "LeadManager_AngularUnitRadian", "Radian (rad)" },
+            { "OverwriteExistingFile", "A file of this name already exists here. Replace it?" },
+            { "FileAlreadyExist", "File already exists" },
+            { "MainForm_buttonItemFastSaveLocation", "Select Directory" }, { "ThumbSelectedText", "selected" },
+            { "ThumbBtnOpenText", "Open" }, { "ThumbBtnOpenImageText", "Open" }, { "ThumbBtnSendText", "Send" },
+            { "ThumbBtnDeleteText", "Delete" }, { "ThumbBtnSendAsEmailText", "... as email attachment" },
+            { "ThumbBtnSaveImageToThisGalleryText", "Save image in this gallery" },
+            { "ThumbBtnSaveAsText", "Save as" }, { "ThumbLabelSaveAsText", "Save" }, { "ThumbBtnSaveFormatText", "Format: " },
+            { "Thumb_jpg", "jpg" }, { "Thumb_bmp", "bmp" }, { "Thumb_tif", "tif" }, { "Thumb_j2k", "j2k" },
+            { "ThumbRtnSaveQualityText", "Quality" },
+            { "ThumbBtnCopySettingsToCameraText", "Copy settings from this image to camera" },
+            { "ThumbBtnExtendedFocusText", "Extended Focus" }, { "ThumbBtnExtendedExposureText", "Extended Exposure" },
+            { "ThumbBtnChangeDirectoryText", "Change directory" },
+            { "ThumbBtnMakeThisFolderDefaultFolderText", "Make this the default directory" },
+            { "ThumbBtnSize", "Thumbnail size" }, { "ThumbBtnSizeSmall", "Small" }, { "ThumbBtnSizeMedium", "Medium" },
+            { "ThumbBtnSizeLarge", "Large" },
         };
 
         public override string GetString(string name) { return GetString(name, null); }

@@ -85,6 +85,12 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void Counting_WithNoDocumentOpen_AnswersImageProblem()
+        {
+            Assert.Equal(ObjectCounting.errorCode.ImageProblem, new ObjectCounting().countObjects());
+        }
+
+        [Fact]
         public void Camera_LiveViewShowsEachFrameAndAStillKeepsItsPixelsDpiAndExtraInfo()
         {
             const int w = 64, h = 48;

@@ -131,6 +131,23 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void SaveAs_ThenCloseYes_WritesTheNewFileAndLeavesTheFirstAlone()
+        {
+            AnnotationsControl doc = OpenImage("f.png", ImageFormat.Png);
+            byte[] first = File.ReadAllBytes(Path.Combine(_dir, "f.png"));
+            string saved = Path.Combine(_dir, "g.tif");
+            _window.saveThere(saved, RasterImageFormat.Tif, 0, true, true);
+            Assert.Equal(saved, doc.ImageFileName);
+            AddRedRectangle(doc);
+            Answer(_window.CloseActive, "Yes");
+            Assert.Equal(first, File.ReadAllBytes(Path.Combine(_dir, "f.png")));
+            Assert.False(File.Exists(Path.Combine(_dir, "f.ann")));
+            _manager.FileOpenRecentDocument(saved);
+            Assert.Single(_manager.ActiveAnnotationsControl.Automation.Container.Objects);
+            Assert.Equal(RasterImageFormat.Tif, _manager.ActiveAnnotationsControl.Viewer.Image.OriginalFormat);
+        }
+
+        [Fact]
         public void RealizeToFile_BurnsTheAnnotationsIntoTheCopyOnly()
         {
             AnnotationsControl doc = OpenImage("c.png", ImageFormat.Png);
@@ -146,6 +163,7 @@ namespace Lead.Tests
             Assert.Equal(255, doc.getImage().GetPixelColor(40, 80).G);
             Assert.Single(doc.Automation.Container.Objects);
             Assert.True(doc.Automation.ObjectsDirty);            // the document itself is still unsaved
+            Assert.Equal(Path.Combine(_dir, "c.png"), doc.ImageFileName);
         }
 
         [Fact]
@@ -169,6 +187,8 @@ namespace Lead.Tests
                 Assert.Equal(2, Directory.GetFiles(outbox).Length);
                 Assert.Contains(Directory.GetFiles(outbox).Select(File.ReadAllText), m => m.Contains("filename=\"d.email.jpg\""));
                 Assert.True(doc.Automation.ObjectsDirty);
+                Assert.Equal(Path.Combine(_dir, "d.png"), doc.ImageFileName);
+                Assert.Equal(RasterImageFormat.Png, doc.Viewer.Image.OriginalFormat);
             }
             finally
             {

@@ -639,7 +639,7 @@ namespace Insight
         {
             RasterImage anImage;
 
-            Leadtools.RasterImage actImage = Lead.LeadManager._leadManager.ActiveAnnotationsControl.Viewer.Image;
+            Leadtools.RasterImage actImage = Lead.LeadManager._leadManager.ActiveAnnotationsControl?.Viewer.Image;
 
             if (null == actImage)
             {

@@ -845,7 +845,7 @@ namespace Lead
                 bool objectsDirty = annCtrl.Automation.ObjectsDirty, imageDirty = annCtrl.Automation.ImageDirty;
                 annCtrl.Automation.Realize();
 
-                string oldFileName = annCtrl.Text;
+                string oldFileName = annCtrl.Text, imageFileName = annCtrl.ImageFileName;
                 string curFileName = getImageFileName();
 
                 // A name shorter than two characters is treated as no file name, and the control's
@@ -867,6 +867,7 @@ namespace Lead
                 //restore originals
                 annCtrl.Viewer.Image = cloneImage;
                 annCtrl.Text = oldFileName;
+                annCtrl.ImageFileName = imageFileName;
                 annCtrl.Automation.ObjectsDirty = objectsDirty;
                 annCtrl.Automation.ImageDirty = imageDirty;
             }
@@ -900,15 +901,16 @@ namespace Lead
                 // as changed content.
                 annCtrl.Automation.ImageDirty = true;
 
-                string oldFileName = annCtrl.Text;
+                string oldFileName = annCtrl.Text, imageFileName = annCtrl.ImageFileName;
 
                 // This is saved at quality 95.
                 _mainWindow.saveThere(fileName, rasterImageFormat, 95, false, false);
                 
-                // The caption and image are restored only after this pause, which runs on the UI
-                // thread and blocks it for half a second.
+                // The caption, file and image are restored only after this pause, which runs on the
+                // UI thread and blocks it for half a second.
                 System.Threading.Thread.Sleep(500);
                 annCtrl.Text = oldFileName;
+                annCtrl.ImageFileName = imageFileName;
 
                 //restore annCtrl.Viewer.Image;
                 annCtrl.Viewer.Image = cloneImage;

@@ -894,7 +894,9 @@ namespace Lead
         // The image has been saved to the file
         annotationControl.Automation.ImageDirty = false;
 
-        // Set the caption for the current image
+        // The saved file, in its format, becomes the document's file, and its caption
+        annotationControl.ImageFileName = fileName;
+        annotationControl.Viewer.Image.OriginalFormat = format;
         annotationControl.Text = _mainWindow.compactPath(fileName);
 
         // Save the extra info
