@@ -369,8 +369,9 @@ namespace Lead
                     string imageFileName = annotationsControl.ImageFileName;
                     RasterImageFormat imageFormat = annotationsControl.Viewer.Image.OriginalFormat;
                     _mainWindow.saveThere(fileName, saveFormat, quality, false, false);
-                    // The control's FilePath, its file and format and its unsaved changes are restored
-                    // after saving, so the temporary mail copy does not become the document's path or save.
+                    // The control's FilePath, its file and format and its unsaved changes are
+                    // restored after saving, so the temporary mail copy does not become the
+                    // document's path or save.
                     annotationsControl.FilePath = fullFileName;
                     annotationsControl.ImageFileName = imageFileName;
                     annotationsControl.Viewer.Image.OriginalFormat = imageFormat;
