@@ -109,15 +109,18 @@ namespace Evrelio.MicroBasic.Simulator
         {
             get
             {
-                if (_timers == null)
+                lock (timersLock)
                 {
-                    _timers = new List<MicroBasicTimer>(4);
-                    _timers.Add(new MicroBasicTimer());
-                    _timers.Add(new MicroBasicTimer());
-                    _timers.Add(new MicroBasicTimer());
-                    _timers.Add(new MicroBasicTimer());
+                    if (_timers == null)
+                    {
+                        _timers = new List<MicroBasicTimer>(4);
+                        _timers.Add(new MicroBasicTimer());
+                        _timers.Add(new MicroBasicTimer());
+                        _timers.Add(new MicroBasicTimer());
+                        _timers.Add(new MicroBasicTimer());
+                    }
+                    return _timers;
                 }
-                return _timers;
             }
         }
         private Dictionary<string, int> dict = new Dictionary<string, int>();
@@ -692,9 +695,9 @@ namespace Evrelio.MicroBasic.Simulator
                 case DeviceCommand.ATAN:
                     {
                         int value = PopVar();
-                        double d = 3.141592653589793 * value / 180;
-                        double sret = Math.Round(Math.Atan(d), 3) * 1000;
-                        PushVar((int)sret);
+                        double d = Math.Atan(value) * 180 / 3.141592653589793;
+                        double sret = Math.Round(d, 3) * 1000;
+                        PushVar((int)Math.Round(sret));
                         break;
                     }
                 default:

@@ -34,10 +34,10 @@ namespace Evrelio.MicroBasic.Simulator
             if (Disposing || IsDisposed)
                 return;
 
-            rtfConsole.SelectionColor = color;
             // An empty selection at the end makes SelectedText append, keeping earlier text and
             // its colours.
             rtfConsole.Select(rtfConsole.TextLength, 0);
+            rtfConsole.SelectionColor = color;
             rtfConsole.SelectedText = string.Format(format, args);
             rtfConsole.ScrollToCaret(); 
         }
@@ -93,12 +93,14 @@ namespace Evrelio.MicroBasic.Simulator
         /// </summary>
         private int GetUserValueMethod(string caption, int defaultValue)
         {
-            GetUserValueForm form = new GetUserValueForm();
-            form.Caption = caption;
-            form.Value = defaultValue;
-            if (form.ShowDialog(this) == DialogResult.OK)
-                return form.Value;
-            return defaultValue;
+            using (GetUserValueForm form = new GetUserValueForm())
+            {
+                form.Caption = caption;
+                form.Value = defaultValue;
+                if (form.ShowDialog(this) == DialogResult.OK)
+                    return form.Value;
+                return defaultValue;
+            }
         }
 
         /// <summary>

@@ -214,6 +214,25 @@ namespace Evrelio.MicroBasic.Tests
         }
 
         [Fact]
+        public void TheConsoleDropsWritesAfterItIsClosed()
+        {
+            var console = new MicroBasicSimulatorConsole();
+            console.Show();
+            console.Close();
+
+            Exception error = null;
+            var thread = new Thread(() =>
+            {
+                try { new MicroBasicSimulator(console, Asm("late")).Start(); }
+                catch (Exception e) { error = e; }
+            });
+            thread.Start();
+
+            Assert.True(thread.Join(5000));
+            Assert.Null(error);
+        }
+
+        [Fact]
         public void AnAnswerOfMinValueAbortsTheProgram()
         {
             CompilerHelper.ActiveConstantsList = new CompilerConstantsList("test");
@@ -229,8 +248,8 @@ namespace Evrelio.MicroBasic.Tests
         [Fact]
         public void MathsRoundToThousandths()
         {
-            Assert.Equal("8062,1414,500,-1000", Body(Run(Asm(
-                65, SQRT, PRINTVAL, ",", 2, SQRT, PRINTVAL, ",", 30, SIN, PRINTVAL, ",", 180, COS, PRINTVAL))));
+            Assert.Equal("8062,1414,500,-1000,45000", Body(Run(Asm(
+                65, SQRT, PRINTVAL, ",", 2, SQRT, PRINTVAL, ",", 30, SIN, PRINTVAL, ",", 180, COS, PRINTVAL, ",", 1, ATAN, PRINTVAL))));
         }
 
         [Fact]

@@ -174,13 +174,13 @@ Partial Module Controller
             Case DeviceCommand.GETTIMSTOP
                 stack.Push(If(timerCounting(stack.Pop()), 0, -1))
             Case DeviceCommand.SQRT, DeviceCommand.SIN, DeviceCommand.COS, DeviceCommand.ATAN
-                ' Results are thousandths; Sin and Cos take degrees.
+                ' Results are thousandths; Sin and Cos take degrees, Atan gives them.
                 Dim x As Double = stack.Pop()
                 Select Case op
                     Case DeviceCommand.SQRT : x = Math.Sqrt(x)
                     Case DeviceCommand.SIN : x = Math.Sin(x * Math.PI / 180)
                     Case DeviceCommand.COS : x = Math.Cos(x * Math.PI / 180)
-                    Case Else : x = Math.Atan(x * Math.PI / 180)
+                    Case Else : x = Math.Atan(x) * 180 / Math.PI
                 End Select
                 stack.Push(CInt(Math.Round(x * 1000)))
             Case Else
