@@ -4,7 +4,7 @@ Public Class ChangeLockKeyForm
         Get
             If IsNumeric(txtLockKey.Text.Trim()) Then
                 ' Fractional input is rounded, so "12.7" gives 13.
-                Return CInt(Val(txtLockKey.Text.Trim()))
+                Return CInt(CDbl(txtLockKey.Text.Trim()))
             End If
             ' Empty or non-numeric text reads as 0.
             Return 0
@@ -28,7 +28,7 @@ Public Class ChangeLockKeyForm
     End Sub
 
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
-        If Not IsNumeric(txtLockKey.Text.Trim()) OrElse Math.Abs(Val(txtLockKey.Text.Trim())) > Integer.MaxValue Then
+        If Not IsNumeric(txtLockKey.Text.Trim()) OrElse Math.Abs(CDbl(txtLockKey.Text.Trim())) > Integer.MaxValue Then
             txtLockKey.Focus()
             txtLockKey.SelectAll()
             MsgBox("Lock key must be numeric value.")

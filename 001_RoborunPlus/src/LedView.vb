@@ -176,6 +176,10 @@ Partial Public Class LedView
                 left += imageSize + Me.VerticalSpacing
             End If
         Next
+        brush.Dispose()
+        stringFormat.Dispose()
+        ledRedImage.Dispose()
+        ledBlackImage.Dispose()
     End Sub
 
     ''' <summary>

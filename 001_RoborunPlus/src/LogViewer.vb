@@ -154,6 +154,7 @@ Public Class LogViewer
                 Exit While
             End If
         End While
+        br.Dispose()
 
         ControlPaint.DrawBorder(g, New Rectangle(0, 0, Width, Height), SystemColors.ControlDarkDark, ButtonBorderStyle.Solid)
 

@@ -4,7 +4,7 @@ Public Class ObtainLockKeyForm
         Get
             If IsNumeric(Me.txtUnlockKey.Text.Trim()) Then
                 ' CInt rounds, so "1.5" gives 2; btnOk_Click lets no value beyond Integer range through.
-                Return CInt(Val(Me.txtUnlockKey.Text.Trim()))
+                Return CInt(CDbl(Me.txtUnlockKey.Text.Trim()))
             End If
             ' Nothing in an Integer getter is 0, so non-numeric text reads the same as key 0.
             Return Nothing
@@ -27,7 +27,7 @@ Public Class ObtainLockKeyForm
 
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
         ' Invalid input keeps the dialog open with the text selected for retyping.
-        If Not IsNumeric(Me.txtUnlockKey.Text.Trim()) OrElse Math.Abs(Val(Me.txtUnlockKey.Text.Trim())) > Integer.MaxValue Then
+        If Not IsNumeric(Me.txtUnlockKey.Text.Trim()) OrElse Math.Abs(CDbl(Me.txtUnlockKey.Text.Trim())) > Integer.MaxValue Then
             txtUnlockKey.Focus()
             txtUnlockKey.SelectAll()
             MsgBox("Invalid unlock key, it should be integer value.")

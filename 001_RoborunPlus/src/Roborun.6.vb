@@ -223,9 +223,10 @@ Partial Public Class Roborun
             ' Only the two data trees are filled in, so a saved file restores tree values and
             ' nothing else.
             Dim x As New XmlSerializer(data.GetType())
-            Dim s As New StreamWriter(dlgSaveProfile.FileName)
-            x.Serialize(s, data)
-            s.Close()
+            Using s As New StreamWriter(dlgSaveProfile.FileName)
+                x.Serialize(s, data)
+                s.Close()
+            End Using
 
         Catch ex As Exception
             MsgBox("Unable to save profile." & ControlChars.NewLine & ex.Message)
@@ -242,9 +243,10 @@ Partial Public Class Roborun
             Dim data As New DeviceProfile
 
             Dim x As New XmlSerializer(data.GetType())
-            Dim s As New FileStream(dlgLoadProfile.FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
-            data = DirectCast(x.Deserialize(s), DeviceProfile)
-            s.Close()
+            Using s As New FileStream(dlgLoadProfile.FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
+                data = DirectCast(x.Deserialize(s), DeviceProfile)
+                s.Close()
+            End Using
 
             ' The trees are updated before the aliases are rebuilt, so the aliases come from the
             ' loaded data.

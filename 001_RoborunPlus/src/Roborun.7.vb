@@ -588,7 +588,10 @@ NoPinout:
         ' entry 0.
         downloadCommands.AddRange(e.Commands)
 
+        ' Pauses both timers for the whole download, as the .hex update does.
+        isScriptUpdate = True
         dlgResult = PerformOperation(description, workerDownloadCode, downloadCommands)
+        isScriptUpdate = False
         If dlgResult <> DialogResult.OK Then
             ReportProgressError("")
             Exit Sub

@@ -117,7 +117,7 @@ Public Class ConfigurationWindowTests
     Private WithEvents answerer As New Forms.Timer With {.Interval = 100}
     Private keys As New Queue(Of String)
     Private keysAsked As Integer
-    Private messageShown As Boolean
+    Private messagesShown As Integer
     Private messageAnswer As Forms.DialogResult = Forms.DialogResult.Yes
 
     Public Sub New()
@@ -137,16 +137,25 @@ Public Class ConfigurationWindowTests
     End Sub
 
     Private Sub answerer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles answerer.Tick
-        For Each f As Forms.Form In Forms.Application.OpenForms.Cast(Of Forms.Form)().ToList()
+        ' Newest first: a message box is answered before the dialog beneath it gets its next key.
+        For Each f As Forms.Form In Forms.Application.OpenForms.Cast(Of Forms.Form)().Reverse().ToList()
             If TypeOf f Is RoborunPlus.YesNoForm Then
                 f.DialogResult = Forms.DialogResult.No
             ElseIf TypeOf f Is RoborunPlus.ObtainLockKeyForm AndAlso f.Visible AndAlso keys.Count > 0 Then
                 keysAsked += 1
                 CType(f, RoborunPlus.ObtainLockKeyForm).txtUnlockKey.Text = keys.Dequeue()
-                CType(f, RoborunPlus.ObtainLockKeyForm).btnOk.PerformClick()
+                ' Clicked after this tick, so a message box it shows is answered by the next one.
+                f.BeginInvoke(New Forms.MethodInvoker(AddressOf CType(f, RoborunPlus.ObtainLockKeyForm).btnOk.PerformClick))
+            ElseIf TypeOf f Is RoborunPlus.ChangeLockKeyForm AndAlso f.Visible AndAlso keys.Count > 0 Then
+                keysAsked += 1
+                Dim key As String = keys.Dequeue()
+                CType(f, RoborunPlus.ChangeLockKeyForm).txtLockKey.Text = key
+                CType(f, RoborunPlus.ChangeLockKeyForm).txtConfirm.Text = key
+                f.BeginInvoke(New Forms.MethodInvoker(AddressOf CType(f, RoborunPlus.ChangeLockKeyForm).btnOk.PerformClick))
             ElseIf f.GetType().Name = "MessageBoxForm" Then
-                messageShown = True
+                messagesShown += 1
                 f.DialogResult = messageAnswer
+                Exit For
             End If
         Next
     End Sub
@@ -154,19 +163,23 @@ Public Class ConfigurationWindowTests
     <Fact>
     Public Sub LockedControllerIsReadWithItsKeyAndTheLockIsRemoved()
         form.device.SendCommand("^RWD 42")
-        form.device.SendCommand("%lk 4242")
-        keys = New Queue(Of String)({"1111", "4242"})
+        ' A key past the Integer range is refused and asked again.
+        keys = New Queue(Of String)({"99999999999", "4242"})
+        form.btnAddRemoveLock.PerformClick()
+        Assert.Equal(2, keysAsked)
+        keys = New Queue(Of String)({"99999999999", "1111", "4242"})
+        messagesShown = 0
         form.btnLoadFromController.PerformClick()
         Dim watchdog As TreeNode = form.treeControlBoard.Nodes(0).Nodes(1).Nodes(0).Nodes(0)
         Assert.True(DeviceConnectionTests.WaitFor(Function() TreeHelper.GetNodeStringValue(watchdog) = "42", 30), "not read")
-        Assert.Equal(2, keysAsked)
-        Assert.True(messageShown, "the refused key was not reported")
+        Assert.Equal(5, keysAsked)
+        Assert.Equal(2, messagesShown)
 
         keys = New Queue(Of String)({"4242"})
         form.btnAddRemoveLock.PerformClick()
         form.device.SendCommand("~RWD")
         Assert.True(DeviceConnectionTests.WaitFor(Function() form.device.PopLastCommandAndClear("RWD") = "42", 30), "still locked")
-        Assert.Equal(3, keysAsked)
+        Assert.Equal(6, keysAsked)
     End Sub
 
     <Fact>

@@ -14,6 +14,7 @@ Public Class DeviceConnectionTests
     <Xunit.Fact>
     Public Sub FindsTheControllerParsesRepliesNoticesUnplugAndReconnects()
         Dim controller = StartController()
+        Dim pty As String = Run("readlink", Link).Trim()
         Dim device = NewDevice()
         Try
             device.Connect()
@@ -32,6 +33,8 @@ Public Class DeviceConnectionTests
 
             StopController(controller)
             Xunit.Assert.True(WaitFor(Function() Seen("unplugged " & Link) = 1, 30), "unplug not noticed")
+            ' The lost port is closed.
+            Xunit.Assert.DoesNotMatch("(?m) -> " & pty & "( |$)", Run("ls", "-l /proc/" & Process.GetCurrentProcess().Id & "/fd"))
             controller = StartController()
             Xunit.Assert.True(WaitFor(Function() Seen("plugged " & Link) = 2, 30), "no reconnect")
         Finally
@@ -88,6 +91,13 @@ Public Class DeviceConnectionTests
             Threading.Thread.Sleep(10)
         Loop
         Return True
+    End Function
+
+    Private Shared Function Run(ByVal command As String, ByVal arguments As String) As String
+        Dim info As New ProcessStartInfo(command, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using program As Process = Process.Start(info)
+            Return program.StandardOutput.ReadToEnd()
+        End Using
     End Function
 
     Friend Shared Function StartController(Optional ByVal options As String = "") As Process

@@ -229,7 +229,7 @@ Partial Public Class RoboRunDevice
         ' drop just this one entry.
         Dim node As LinkedListNode(Of String) = StoreCommand(args)
         RaiseEvent DeviceCommand(Me, args)
-        If args.RemoveFromCache Then
+        If args.RemoveFromCache AndAlso node IsNot Nothing Then
           node.List.Remove(node)
         End If
     End Select
@@ -430,6 +430,7 @@ Partial Public Class RoboRunDevice
     ' progress 0 clears the cache and raises DeviceUnPlugged.
     If Established And (Now - EstablishTime).TotalMilliseconds > iRespondDelay Then
       Established = False
+      numTrials = 0
       Dim portName As String = CurrentPort.PortName
       CloseCurrentPort()
       Me.worker.ReportProgress(0, New DeviceEventArgs(portName))
@@ -614,7 +615,9 @@ Partial Public Class RoboRunDevice
           '' Get rid of things
           CurrentPort.DiscardInBuffer()
           CurrentPort.DiscardOutBuffer()
-
+        Catch
+        End Try
+        Try
           ' Close the current port
           CurrentPort.Close()
           CurrentPort.Dispose()
@@ -650,6 +653,7 @@ Partial Public Class RoboRunDevice
     CloseCurrentPort()
     ' A ping left unanswered must not count against the next connection.
     Established = False
+    numTrials = 0
   End Sub
 
 #End Region
