@@ -182,6 +182,7 @@ namespace Lead.Tests
             string fourcc = listed[0].Split('\t')[0];
             Assert.Equal(fourcc[0] | fourcc[1] << 8 | fourcc[2] << 16 | fourcc[3] << 24, codecs[0].fccHandler);
             Assert.Equal(0, ICCodec.findIndexCodec((uint)codecs[0].fccHandler));
+            Assert.Equal(Enumerable.Range(0, codecs.Count), codecs.Select(c => c.index));
         }
 
         [Fact]

@@ -195,7 +195,7 @@ namespace Insight
             while (hr != 0)
             {
                 // Stores the result of the previous pass, so the final zero-handler query is never
-                // added to the list.
+                // added to the list. index has already moved one past the index that was queried.
                 if (bResult == true)
                 {
                     // hr holds the handler code from the out parameter, not a status code.
@@ -203,7 +203,7 @@ namespace Insight
                     mlist.Name = sName;
                     mlist.Description = sDescription;
                     mlist.Driver = sDriver;
-                    mlist.index = index;
+                    mlist.index = index - 1;
                     list.Add(mlist);
                 }
 
