@@ -85,6 +85,45 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void Counting_ExtraInfoShowsEachObjectsOrientation()
+        {
+            // A dot at (40, 40), then bars turned -30 and 60 degrees (rows grow downwards) and an
+            // upright one, centred on x 100, 250 and 340 of row 150; each is the same turned half
+            // round, so its centre is a whole pixel.
+            string file = Path.Combine(_dir, "bars.png");
+            using (Bitmap bmp = new Bitmap(400, 300, PixelFormat.Format24bppRgb))
+            using (Graphics g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                for (double t = -60; t <= 60; t += 0.5)
+                    for (double u = -8; u <= 8; u += 0.5)
+                        foreach (int[] bar in new[] { new[] { 100, -30 }, new[] { 250, 60 } })
+                        {
+                            double a = bar[1] * Math.PI / 180;
+                            bmp.SetPixel(bar[0] + (int)Math.Round(t * Math.Cos(a) - u * Math.Sin(a)), 150 + (int)Math.Round(t * Math.Sin(a) + u * Math.Cos(a)), Color.Black);
+                        }
+                g.FillRectangle(Brushes.Black, 333, 110, 15, 81);
+                for (int x = -12; x <= 12; x++)
+                    for (int y = -12; y <= 12; y++)
+                        if (x * x + y * y <= 144)
+                            bmp.SetPixel(40 + x, 40 + y, Color.Black);
+                bmp.Save(file, ImageFormat.Png);
+            }
+            _manager.FileOpenRecentDocument(file);
+            ObjectCounting counting = new ObjectCounting();
+            counting.countData.showExtraInfo = true;
+            Assert.Equal(ObjectCounting.errorCode.NoError, counting.countObjects());
+            double[] degrees = _manager.ActiveAnnotationsControl.Automation.Container.Objects.OfType<AnnTextObject>()
+                .Where(t => t.Text.StartsWith("#")).OrderBy(t => t.Bounds.X + t.Bounds.Width / 2)
+                .Select(t => double.Parse(System.Text.RegularExpressions.Regex.Match(t.Text, @"D\[(.*)'\]").Groups[1].Value)).ToArray();
+            Assert.Equal(4, degrees.Length);
+            Assert.Equal(0, degrees[0]);
+            Assert.InRange(degrees[1], -31, -29);
+            Assert.InRange(degrees[2], 59, 61);
+            Assert.Equal(-90, degrees[3]);
+        }
+
+        [Fact]
         public void Counting_WithNoDocumentOpen_AnswersImageProblem()
         {
             Assert.Equal(ObjectCounting.errorCode.ImageProblem, new ObjectCounting().countObjects());

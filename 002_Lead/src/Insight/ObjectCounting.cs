@@ -75,7 +75,7 @@ namespace Insight
 
             public ulong M1;
 
-            public ulong angle;
+            public long angle;
 
             public bool touchBorder;
         };
@@ -294,7 +294,7 @@ namespace Insight
 
             // Calculate the center. 
             UInt64 xc2, yc2;
-            ulong angle;
+            long angle;
             double temp;
             temp = 0;
             xc2 = 0;
@@ -311,8 +311,9 @@ namespace Insight
                     mxy = m11 / m00 - xc2 * yc2;
 
                     // Blob orientation in degrees from its second central moments. The moments use
-                    // integer division, so xc2 and yc2 are truncated centres.
-                    temp = Math.Atan(2.0 * mxy / (mx - my)) / 2;
+                    // integer division, so xc2 and yc2 are truncated centres. A round blob (mx equal
+                    // to my, no cross moment) has no direction and gets 0.
+                    temp = (mx == my && mxy == 0) ? 0 : Math.Atan(2.0 * (long)mxy / ((long)mx - (long)my)) / 2;
                     if (mx < my)
                     {
                         if (mxy != 0)
@@ -324,7 +325,7 @@ namespace Insight
                             temp = temp - Math.PI / 2;
                         }
                     }
-                    angle = (UInt64)(temp * 180 / Math.PI);
+                    angle = (Int64)(temp * 180 / Math.PI);
 
                 }
                 catch (Exception)
