@@ -210,6 +210,89 @@ namespace Lead.Tests
             Assert.False(_manager.readCameraInfo(Path.Combine(a, "other.png"), out name, out id, out tag));
         }
 
+        /// <summary>
+        /// Raises the mouse event on (OnMouseDown, OnMouseMove) of control at p.
+        /// </summary>
+        static void Mouse(Control control, string on, MouseButtons button, Point p)
+        {
+            typeof(Control).GetMethod(on, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { new MouseEventArgs(button, 1, p.X, p.Y, 0) });
+        }
+
+        static Point Centre(RasterImageList list, int item)
+        {
+            Rectangle r = list.GetItemRectangle(list.Items[item]);
+            return new Point(r.X + r.Width / 2, r.Y + r.Height / 2);
+        }
+
+        /// <summary>
+        /// The right-click menu's items, at any depth, of the gallery's browser.
+        /// </summary>
+        static List<BaseItem> MenuItems(Control browser)
+        {
+            List<BaseItem> items = new List<BaseItem>(browser.Controls.OfType<ButtonX>().Single().SubItems);
+            for (int i = 0; i < items.Count; i++)
+                items.AddRange(items[i].SubItems);
+            return items;
+        }
+
+        /// <summary>
+        /// Picks an item of the open menu.
+        /// </summary>
+        static void Pick(BaseItem item)
+        {
+            ((ToolStripItem)typeof(BaseItem).GetField("strip", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(item)).PerformClick();
+        }
+
+        [Fact]
+        public void ThumbGallery_FilterReloadsAndTheMenuActsOnThePressedThumbnailOrTheSelection()
+        {
+            string dots = MakeDots(), dir = Directory.CreateDirectory(Path.Combine(_dir, "g")).FullName;
+            foreach (string name in new[] { "a.png", "b.png", "c.png" })
+                File.Copy(dots, Path.Combine(dir, name));
+            File.WriteAllText(Path.Combine(dir, "a.png.cam.xml"), "<CameraInfo><CameraName>cam</CameraName><CameraId>0</CameraId><SettingsTag>gain 2</SettingsTag></CameraInfo>");
+            using (Bitmap bmp = new Bitmap(40, 30))
+                bmp.Save(Path.Combine(dir, "d.jpg"), ImageFormat.Jpeg);
+            PanelDockContainer panel = new PanelDockContainer { Size = new Size(400, 300) }, stitchPanel = new PanelDockContainer();
+            ThumbGallery thumbs = new ThumbGallery().InitBrowserControls(false, new DockContainerItem()).Dock(panel);
+            StitchGallery stitch = new StitchGallery().InitBrowserControls(false, new DockContainerItem()).Dock(stitchPanel);
+            _window.Controls.Add(panel);
+            RasterThumbnailBrowser browser = (RasterThumbnailBrowser)panel.Controls[0];
+            thumbs.LoadImages(dir, 64);
+            stitch.LoadImages(dir, 64);
+            Assert.Equal(4, browser.Items.Count);
+            thumbs.SetBrowserFilter("*.png");
+            stitch.SetBrowserFilter("*.png");
+            Assert.Equal(new[] { "a.png", "b.png", "c.png" }, browser.Items.Select(i => i.Text));
+            Assert.Equal(3, ((RasterThumbnailBrowser)stitchPanel.Controls[0]).Items.Count);
+
+            // The save box holds the pressed file's name; Save is enabled only while it holds one.
+            Mouse(browser, "OnMouseDown", MouseButtons.Right, Centre(browser, 0));
+            List<BaseItem> menu = MenuItems(browser);
+            TextBoxItem box = menu.OfType<TextBoxItem>().Single();
+            BaseItem save = menu.Single(i => i.Text == "Save");
+            Assert.Equal("a", box.ControlText);
+            Assert.True(save.Enabled);
+            box.ControlText = "";
+            Assert.False(save.Enabled);
+            box.ControlText = "copy";
+            Assert.True(save.Enabled);
+
+            // The pointer crosses empty space on its way to the menu: the pressed file's settings
+            // are still the ones taken.
+            Mouse(browser, "OnMouseMove", MouseButtons.None, new Point(395, 295));
+            Pick(menu.Single(i => i.Text.StartsWith("Copy settings")));
+
+            // With two selected (as Ctrl+click leaves them), Delete deletes both.
+            browser.Items[0].Selected = false;
+            browser.Items[1].Selected = browser.Items[2].Selected = true;
+            typeof(RasterImageList).GetMethod("RefreshSelection", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(browser, new object[] { true });
+            Mouse(browser, "OnMouseDown", MouseButtons.Right, Centre(browser, 1));
+            BaseItem delete = MenuItems(browser).Single(i => i.Text.StartsWith("Delete"));
+            Assert.Equal("Delete selected", delete.Text);
+            Pick(delete);
+            Assert.Equal(new[] { "a.png", "a.png.cam.xml", "d.jpg" }, Directory.GetFiles(dir).Select(Path.GetFileName).OrderBy(n => n));
+        }
+
         [Fact]
         public void Codecs_ListTheStandInFilesCodecsForTheBitDepth()
         {

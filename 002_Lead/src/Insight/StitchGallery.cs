@@ -166,8 +166,7 @@ namespace Insight {
 
 		public void SetBrowserFilter(string newBrowserFilter) {
 			browserFilter = newBrowserFilter;
-			cancelLoading = false;
-			thisBrowser.LoadThumbnails(currentFolder, browserFilter, RasterThumbnailBrowserLoadFlags.OnlyValidImageFiles);
+			LoadImages(currentFolder, thumbSize);
 
 		}
 

@@ -761,8 +761,8 @@ namespace Insight
       }
 
       /// <summary>
-      /// Keeps the watcher's filter in step with the loader's and starts a new load of the current
-      /// folder.
+      /// Keeps the watcher's filter in step with the loader's and loads the current folder anew,
+      /// as LoadImages does: a running load is stopped and the list emptied first.
       /// </summary>
       public void SetBrowserFilter(String newBrowserFilter)
       {
@@ -771,8 +771,7 @@ namespace Insight
          {
             fileSystemWatcher.Filter = browserFilter;
          }
-         cancelLoading = false;
-         thisBrowser.LoadThumbnails(currentFolder, browserFilter, RasterThumbnailBrowserLoadFlags.OnlyValidImages);
+         LoadImages(currentFolder, thumbSize);
       }
 
       /// <summary>
@@ -886,7 +885,7 @@ namespace Insight
       /// </summary>
       void thisBrowser_MouseMove(object sender, MouseEventArgs e)
       {         
-         hoveredThumb = thisBrowser.HitTest(e.X, e.Y);
+         RasterImageListItem hoveredThumb = thisBrowser.HitTest(e.X, e.Y);
 
          if (LastHoveredThumb != hoveredThumb)
          {
@@ -1517,9 +1516,15 @@ namespace Insight
       /// <summary>
       /// Rebuilds the path from the menu text set in updateDropDownMenu by cutting off the
       /// localized "Open " prefix. Nothing happens when that name does not exist in currentFolder.
+      /// With several thumbnails selected the entry reads "Open selected" and opens them all.
       /// </summary>
       private void buttonItemOpenImage_Click(object sender, EventArgs e)
       {
+         if (thisBrowser.SelectedItems.Count > 1)
+         {
+            openSelected();
+            return;
+         }
          string buttonText = buttonItemOpenImage.Text;
          string prefix = localizedString2("ThumbBtnOpenText", "Open") + " ";
          string fileName = buttonText.Remove(0, prefix.Length);
@@ -1566,7 +1571,7 @@ namespace Insight
       /// </summary>
       private void textBoxItemSaveFileName_TextChanged(object sender, EventArgs e)
       {
-         buttonItemSave.Enabled = textBoxItemSaveFileName.Text.Length > 0;
+         buttonItemSave.Enabled = textBoxItemSaveFileName.ControlText.Length > 0;
       }
 
       /// <summary>
@@ -1749,10 +1754,16 @@ namespace Insight
 
       /// <summary>
       /// Deletes from disk only. With file watching on, the thumbnail is removed through the
-      /// watcher's Deleted event.
+      /// watcher's Deleted event. With several thumbnails selected the entry reads "Delete
+      /// selected" and deletes them as the Delete key does.
       /// </summary>
       private void buttonItemDelete_Click(object sender, EventArgs e)
       {
+         if (thisBrowser.SelectedItems.Count > 1)
+         {
+            DeleteSelected();
+            return;
+         }
          string buttonText = buttonItemDelete.Text;
          string prefix = localizedString2("ThumbBtnDeleteText", "Delete") + " ";
          string fileName = buttonText.Remove(0, prefix.Length);
