@@ -1031,10 +1031,10 @@ namespace Insight
                 XmlSerializer cRestore = new XmlSerializer(typeof(TCounting));
                 if (File.Exists(fileName) == true)
                 {
-                    TextReader reader = new StreamReader(fileName);
-                    cnt = (TCounting)cRestore.Deserialize(reader);
-
-                    reader.Close();
+                    using (TextReader reader = new StreamReader(fileName))
+                    {
+                        cnt = (TCounting)cRestore.Deserialize(reader);
+                    }
                     return true;
                 }
             }

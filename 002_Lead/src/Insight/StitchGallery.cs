@@ -184,6 +184,7 @@ namespace Insight {
 			if (fbBrowser.ShowDialog() == DialogResult.OK) {
 				LoadImages(fbBrowser.SelectedPath, thumbSize);
 			}
+			fbBrowser.Dispose();
 		}
 
 		public void setBrowserDirectory(string newDir) {

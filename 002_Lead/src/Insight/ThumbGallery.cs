@@ -615,7 +615,8 @@ namespace Insight
 
       /// <summary>
       /// Removes each selected thumbnail and also deletes its file from disk. Any exception, such
-      /// as a file that cannot be deleted, stops the remaining deletions and is swallowed.
+      /// as a file that cannot be deleted, stops the remaining deletions and is swallowed; that
+      /// file's thumbnail stays.
       /// </summary>
       private void DeleteSelected()
       {
@@ -626,9 +627,9 @@ namespace Insight
 
             for( int i = 0 ; i < thisBrowser.SelectedItems.Count ; i ++ )
             {
+               File.Delete(array[i].FileName);
                int index = thisBrowser.Items.IndexOf(array[i]);
                thisBrowser.Items.RemoveAt(index);
-               File.Delete(array[i].FileName);
 
                // Each pass takes the first selected item from a freshly copied snapshot and
                // restarts at index 0. The loop ends only when SelectedItems becomes empty.
@@ -801,6 +802,7 @@ namespace Insight
 
             LoadImages(folderBrowserDialog1.SelectedPath, thumbSize);
          }
+         folderBrowserDialog1.Dispose();
       }
 
       /// <summary>
@@ -1792,8 +1794,8 @@ namespace Insight
                break;
             default:
                // blue
-               ColorBottom = Color.FromArgb(169, 208, 255);
-               ColorTop = Color.FromArgb(227, 239, 255);
+               ColorBottom = Color.FromArgb(227, 239, 255);
+               ColorTop = Color.FromArgb(169, 208, 255);
                break;
          }
          thisBrowser.Refresh();
