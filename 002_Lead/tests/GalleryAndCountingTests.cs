@@ -85,6 +85,45 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void Counting_ExtraInfoShowsEachObjectsOrientation()
+        {
+            // A dot at (40, 40), then bars turned -30 and 60 degrees (rows grow downwards) and an
+            // upright one, centred on x 100, 250 and 340 of row 150; each is the same turned half
+            // round, so its centre is a whole pixel.
+            string file = Path.Combine(_dir, "bars.png");
+            using (Bitmap bmp = new Bitmap(400, 300, PixelFormat.Format24bppRgb))
+            using (Graphics g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                for (double t = -60; t <= 60; t += 0.5)
+                    for (double u = -8; u <= 8; u += 0.5)
+                        foreach (int[] bar in new[] { new[] { 100, -30 }, new[] { 250, 60 } })
+                        {
+                            double a = bar[1] * Math.PI / 180;
+                            bmp.SetPixel(bar[0] + (int)Math.Round(t * Math.Cos(a) - u * Math.Sin(a)), 150 + (int)Math.Round(t * Math.Sin(a) + u * Math.Cos(a)), Color.Black);
+                        }
+                g.FillRectangle(Brushes.Black, 333, 110, 15, 81);
+                for (int x = -12; x <= 12; x++)
+                    for (int y = -12; y <= 12; y++)
+                        if (x * x + y * y <= 144)
+                            bmp.SetPixel(40 + x, 40 + y, Color.Black);
+                bmp.Save(file, ImageFormat.Png);
+            }
+            _manager.FileOpenRecentDocument(file);
+            ObjectCounting counting = new ObjectCounting();
+            counting.countData.showExtraInfo = true;
+            Assert.Equal(ObjectCounting.errorCode.NoError, counting.countObjects());
+            double[] degrees = _manager.ActiveAnnotationsControl.Automation.Container.Objects.OfType<AnnTextObject>()
+                .Where(t => t.Text.StartsWith("#")).OrderBy(t => t.Bounds.X + t.Bounds.Width / 2)
+                .Select(t => double.Parse(System.Text.RegularExpressions.Regex.Match(t.Text, @"D\[(.*)'\]").Groups[1].Value)).ToArray();
+            Assert.Equal(4, degrees.Length);
+            Assert.Equal(0, degrees[0]);
+            Assert.InRange(degrees[1], -31, -29);
+            Assert.InRange(degrees[2], 59, 61);
+            Assert.Equal(-90, degrees[3]);
+        }
+
+        [Fact]
         public void Counting_WithNoDocumentOpen_AnswersImageProblem()
         {
             Assert.Equal(ObjectCounting.errorCode.ImageProblem, new ObjectCounting().countObjects());
@@ -171,6 +210,89 @@ namespace Lead.Tests
             Assert.False(_manager.readCameraInfo(Path.Combine(a, "other.png"), out name, out id, out tag));
         }
 
+        /// <summary>
+        /// Raises the mouse event on (OnMouseDown, OnMouseMove) of control at p.
+        /// </summary>
+        static void Mouse(Control control, string on, MouseButtons button, Point p)
+        {
+            typeof(Control).GetMethod(on, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { new MouseEventArgs(button, 1, p.X, p.Y, 0) });
+        }
+
+        static Point Centre(RasterImageList list, int item)
+        {
+            Rectangle r = list.GetItemRectangle(list.Items[item]);
+            return new Point(r.X + r.Width / 2, r.Y + r.Height / 2);
+        }
+
+        /// <summary>
+        /// The right-click menu's items, at any depth, of the gallery's browser.
+        /// </summary>
+        static List<BaseItem> MenuItems(Control browser)
+        {
+            List<BaseItem> items = new List<BaseItem>(browser.Controls.OfType<ButtonX>().Single().SubItems);
+            for (int i = 0; i < items.Count; i++)
+                items.AddRange(items[i].SubItems);
+            return items;
+        }
+
+        /// <summary>
+        /// Picks an item of the open menu.
+        /// </summary>
+        static void Pick(BaseItem item)
+        {
+            ((ToolStripItem)typeof(BaseItem).GetField("strip", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(item)).PerformClick();
+        }
+
+        [Fact]
+        public void ThumbGallery_FilterReloadsAndTheMenuActsOnThePressedThumbnailOrTheSelection()
+        {
+            string dots = MakeDots(), dir = Directory.CreateDirectory(Path.Combine(_dir, "g")).FullName;
+            foreach (string name in new[] { "a.png", "b.png", "c.png" })
+                File.Copy(dots, Path.Combine(dir, name));
+            File.WriteAllText(Path.Combine(dir, "a.png.cam.xml"), "<CameraInfo><CameraName>cam</CameraName><CameraId>0</CameraId><SettingsTag>gain 2</SettingsTag></CameraInfo>");
+            using (Bitmap bmp = new Bitmap(40, 30))
+                bmp.Save(Path.Combine(dir, "d.jpg"), ImageFormat.Jpeg);
+            PanelDockContainer panel = new PanelDockContainer { Size = new Size(400, 300) }, stitchPanel = new PanelDockContainer();
+            ThumbGallery thumbs = new ThumbGallery().InitBrowserControls(false, new DockContainerItem()).Dock(panel);
+            StitchGallery stitch = new StitchGallery().InitBrowserControls(false, new DockContainerItem()).Dock(stitchPanel);
+            _window.Controls.Add(panel);
+            RasterThumbnailBrowser browser = (RasterThumbnailBrowser)panel.Controls[0];
+            thumbs.LoadImages(dir, 64);
+            stitch.LoadImages(dir, 64);
+            Assert.Equal(4, browser.Items.Count);
+            thumbs.SetBrowserFilter("*.png");
+            stitch.SetBrowserFilter("*.png");
+            Assert.Equal(new[] { "a.png", "b.png", "c.png" }, browser.Items.Select(i => i.Text));
+            Assert.Equal(3, ((RasterThumbnailBrowser)stitchPanel.Controls[0]).Items.Count);
+
+            // The save box holds the pressed file's name; Save is enabled only while it holds one.
+            Mouse(browser, "OnMouseDown", MouseButtons.Right, Centre(browser, 0));
+            List<BaseItem> menu = MenuItems(browser);
+            TextBoxItem box = menu.OfType<TextBoxItem>().Single();
+            BaseItem save = menu.Single(i => i.Text == "Save");
+            Assert.Equal("a", box.ControlText);
+            Assert.True(save.Enabled);
+            box.ControlText = "";
+            Assert.False(save.Enabled);
+            box.ControlText = "copy";
+            Assert.True(save.Enabled);
+
+            // The pointer crosses empty space on its way to the menu: the pressed file's settings
+            // are still the ones taken.
+            Mouse(browser, "OnMouseMove", MouseButtons.None, new Point(395, 295));
+            Pick(menu.Single(i => i.Text.StartsWith("Copy settings")));
+
+            // With two selected (as Ctrl+click leaves them), Delete deletes both.
+            browser.Items[0].Selected = false;
+            browser.Items[1].Selected = browser.Items[2].Selected = true;
+            typeof(RasterImageList).GetMethod("RefreshSelection", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(browser, new object[] { true });
+            Mouse(browser, "OnMouseDown", MouseButtons.Right, Centre(browser, 1));
+            BaseItem delete = MenuItems(browser).Single(i => i.Text.StartsWith("Delete"));
+            Assert.Equal("Delete selected", delete.Text);
+            Pick(delete);
+            Assert.Equal(new[] { "a.png", "a.png.cam.xml", "d.jpg" }, Directory.GetFiles(dir).Select(Path.GetFileName).OrderBy(n => n));
+        }
+
         [Fact]
         public void Codecs_ListTheStandInFilesCodecsForTheBitDepth()
         {
@@ -182,6 +304,7 @@ namespace Lead.Tests
             string fourcc = listed[0].Split('\t')[0];
             Assert.Equal(fourcc[0] | fourcc[1] << 8 | fourcc[2] << 16 | fourcc[3] << 24, codecs[0].fccHandler);
             Assert.Equal(0, ICCodec.findIndexCodec((uint)codecs[0].fccHandler));
+            Assert.Equal(Enumerable.Range(0, codecs.Count), codecs.Select(c => c.index));
         }
 
         [Fact]

@@ -166,8 +166,7 @@ namespace Insight {
 
 		public void SetBrowserFilter(string newBrowserFilter) {
 			browserFilter = newBrowserFilter;
-			cancelLoading = false;
-			thisBrowser.LoadThumbnails(currentFolder, browserFilter, RasterThumbnailBrowserLoadFlags.OnlyValidImageFiles);
+			LoadImages(currentFolder, thumbSize);
 
 		}
 
@@ -185,6 +184,7 @@ namespace Insight {
 			if (fbBrowser.ShowDialog() == DialogResult.OK) {
 				LoadImages(fbBrowser.SelectedPath, thumbSize);
 			}
+			fbBrowser.Dispose();
 		}
 
 		public void setBrowserDirectory(string newDir) {
