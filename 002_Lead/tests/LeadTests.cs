@@ -4,6 +4,7 @@ using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Lead.UI;
 using LeadExample;
@@ -39,8 +40,8 @@ namespace Lead.Tests
     }
 
     /// <summary>
-    /// L1 (open an image as a document, its facts) and L8 (view modes) through LeadManager, with the
-    /// example window as the host.
+    /// L1 (open an image as a document, its facts), L8 (view modes) and L3 (live camera frames)
+    /// through LeadManager, with the example window as the host.
     /// </summary>
     public class LeadManagerTests : ExampleWindowTests
     {
@@ -213,6 +214,37 @@ namespace Lead.Tests
                 Assert.False(string.IsNullOrEmpty(message), file);
                 Assert.Empty(_window.OpenControls);
                 Assert.Null(_manager.ActiveAnnotationsControl);
+            }
+        }
+
+        [Fact]
+        public void LiveFrame_WidthWithRowPadding_GoesInAndOutInTheBuffersUnpaddedRows()
+        {
+            const int w = 101, h = 10, length = w * h * 3, guard = 16;    // rows of 303 bytes; the image's are 304
+            RasterImage live = _manager.prepareLiveAnnotationForm(w, h, 24, 150, "Live", new ExtraInfo());
+            IntPtr frame = Marshal.AllocHGlobal(length + guard);
+            try
+            {
+                byte[] sent = Enumerable.Range(0, length).Select(i => (byte)(i % 251)).ToArray();
+                Marshal.Copy(sent, 0, frame, length);
+                _manager.updateCameraAnnotationForm((uint)length, frame);
+                byte[] row = new byte[w * 3];
+                for (int y = 0; y < h; y++)
+                {
+                    live.GetRowColumn(y, 0, row, 0, row.Length);
+                    Assert.Equal(sent.Skip(y * row.Length).Take(row.Length), row);
+                }
+
+                Marshal.Copy(Enumerable.Repeat((byte)0xCD, length + guard).ToArray(), 0, frame, length + guard);
+                Assert.True(_manager.getDataCameraAnnotationForm((uint)length, frame));
+                byte[] read = new byte[length + guard];
+                Marshal.Copy(frame, read, 0, read.Length);
+                Assert.Equal(sent, read.Take(length));
+                Assert.All(read.Skip(length), b => Assert.Equal(0xCD, b));   // nothing past the buffer
+            }
+            finally
+            {
+                Marshal.FreeHGlobal(frame);
             }
         }
 

@@ -784,23 +784,20 @@ namespace Lead
             {
                 return;
             }
-            int rowBytes = liveRasterImage.BytesPerLine;
+            int rowBytes = liveRasterImage.Width * liveRasterImage.BitsPerPixel / 8;
 
 
-            // Accepts the buffer only when its length equals width*height*bpp/8 exactly. Row
-            // padding is not counted, so for 24 bpp, width 101 and height 10 the check wants 3030
-            // bytes, yet the copy below moves BytesPerLine*Height bytes (104*10 = 1040 per ten
-            // rows when BytesPerLine is 104, giving 1040). Widths whose rows need padding will
-            // never match.
+            // Accepts the buffer only when its length equals width*height*bpp/8 exactly: rows
+            // without padding, so for 24 bpp, width 101 and height 10 the buffer holds 3030 bytes
+            // while the image's own rows are BytesPerLine (304) bytes long.
             if (liveRasterImage.Height * liveRasterImage.Width * liveRasterImage.BitsPerPixel / 8 != dataLength)
             {
                 return;
             }
 
-            // Writes the whole image in one call starting at row 0, column 0, with a length of
-            // BytesPerLine times Height, so the caller's buffer must hold that many bytes in the
-            // image's own row layout.
-            liveRasterImage.SetRowColumn(0, 0, byteRow, rowBytes * liveRasterImage.Height);
+            // Writes the image row by row, each from its place in the caller's unpadded buffer.
+            for (int row = 0; row < liveRasterImage.Height; row++)
+                liveRasterImage.SetRowColumn(row, 0, new IntPtr(byteRow.ToInt64() + row * rowBytes), rowBytes);
         }
 
         public bool getDataCameraAnnotationForm(uint dataLength, IntPtr byteRow)
@@ -810,7 +807,7 @@ namespace Lead
                 return false;
             }
 
-            int rowBytes = liveRasterImage.BytesPerLine;
+            int rowBytes = liveRasterImage.Width * liveRasterImage.BitsPerPixel / 8;
 
 
             // Applies the same exact-size rule as updateCameraAnnotationForm. On a mismatch it
@@ -820,9 +817,9 @@ namespace Lead
                 return false;
             }
 
-            // Reads the full live frame, padded rows included, into the caller's buffer, which
-            // therefore needs BytesPerLine*Height bytes of room.
-            liveRasterImage.GetRowColumn(0, 0, byteRow, rowBytes * liveRasterImage.Height);
+            // Reads the live frame row by row into the caller's buffer, without row padding.
+            for (int row = 0; row < liveRasterImage.Height; row++)
+                liveRasterImage.GetRowColumn(row, 0, new IntPtr(byteRow.ToInt64() + row * rowBytes), rowBytes);
             return true;
         }
         /// <summary>
