@@ -82,8 +82,15 @@ namespace Lead
                         }
                         else
                         {
-                            AnnFont font = editObject.NameFont;
-                            return (font.Style & FontStyle.Strikeout) == FontStyle.Strikeout;
+                            try
+                            {
+                                AnnFont font = editObject.NameFont;
+                                return (font.Style & FontStyle.Strikeout) == FontStyle.Strikeout;
+                            }
+                            catch (Exception)
+                            {
+                                // Objects without a name tag throw here; the default is returned
+                            }
                         }
                     }
                 }
@@ -186,19 +193,26 @@ namespace Lead
                         }
                         else
                         {
-                            AnnFont font = editObject.NameFont;
-                            AnnUnit unit = font.Size.Unit;
-                            if (unit == AnnUnit.Point)
+                            try
                             {
-                                sizeFactor = 1;
+                                AnnFont font = editObject.NameFont;
+                                AnnUnit unit = font.Size.Unit;
+                                if (unit == AnnUnit.Point)
+                                {
+                                    sizeFactor = 1;
+                                }
+                                foreach (float size in DefaultFontSizes)
+                                {
+                                    sizes.Add((size * sizeFactor).ToString());
+                                }
+                                string fontSize = (font.Size.Value * sizeFactor).ToString();
+                                if (!sizes.Contains(fontSize))
+                                    sizes.Add(fontSize);
                             }
-                            foreach (float size in DefaultFontSizes)
+                            catch (Exception)
                             {
-                                sizes.Add((size * sizeFactor).ToString());
+                                // Objects without a name tag throw here; the list stays empty
                             }
-                            string fontSize = (font.Size.Value * sizeFactor).ToString();
-                            if (!sizes.Contains(fontSize))
-                                sizes.Add(fontSize);
                         }
                     }
                 }
@@ -483,9 +497,11 @@ namespace Lead
                     {
                         if (editObject.Pen == null)
                         {
-                            // When no pen exists this step only creates a black pen, and the
-                            // chosen dash style is not applied to it. The same holds for the caps.
-                            editObject.Pen = new AnnPen(System.Drawing.Color.Black, new AnnLength());
+                            // When no pen exists a black pen is made to take the chosen dash
+                            // style. The caps below only create the pen.
+                            AnnPen pen = new AnnPen(System.Drawing.Color.Black, new AnnLength());
+                            pen.DashStyle = value;
+                            editObject.Pen = pen;
                         }
                         else
                         {

@@ -824,8 +824,17 @@ namespace Lead
                         // Name tag
                         else
                         {
-                            AnnFont font = automationObject.NameFont;
-                            return ((font.Style & FontStyle.Italic) == FontStyle.Italic);
+                            try
+                            {
+                                AnnFont font = automationObject.NameFont;
+                                return ((font.Style & FontStyle.Italic) == FontStyle.Italic);
+                            }
+                            catch (Exception)
+                            {
+                                // Encapsulated objects do not
+                                // have Name tags, this will throw
+                                // an exception if no Name tag exists
+                            }
                         }
                     }
                 }
@@ -925,8 +934,17 @@ namespace Lead
                         // Name tag
                         else
                         {
-                            AnnFont font = automationObject.NameFont;
-                            return ((font.Style & FontStyle.Underline) == FontStyle.Underline);
+                            try
+                            {
+                                AnnFont font = automationObject.NameFont;
+                                return ((font.Style & FontStyle.Underline) == FontStyle.Underline);
+                            }
+                            catch (Exception)
+                            {
+                                // Encapsulated objects do not
+                                // have Name tags, this will throw
+                                // an exception if no Name tag exists
+                            }
                         }
                     }
                 }
