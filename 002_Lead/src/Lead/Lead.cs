@@ -733,7 +733,12 @@ namespace Lead
             // on one of them only: the region takes precedence.
             bool isImageModified = ((tab.Viewer.Image.HasRegion) ? true : false) || (((tab.Viewer.FloaterImage != null) && tab.Viewer.FloaterVisible) ? true : false);
             if (tab.Viewer.Image.HasRegion)
+            {
+                // The image is cut to the region's bounds, and the region is dropped with the rest.
+                Rectangle regionBounds = tab.Viewer.Image.GetRegionBounds(null);
                 tab.Viewer.Image.MakeRegionEmpty();
+                new CropCommand(regionBounds).Run(tab.Viewer.Image);
+            }
             else if (tab.Viewer.FloaterVisible && tab.Viewer.FloaterImage != null)
             {
                 // Interactive mode is cleared before the floater replaces the image, so no
