@@ -103,6 +103,16 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void Tools_PointsOnOneRowOrPastTheSegmentsEnd_GiveNoCircleAndARulerToTheEnd()
+        {
+            _manager.Unit = AnnUnit.Millimeter;
+            Click("P3Circle", false, 100, 200, 200, 200, 200, 200);           // one row, the last two the same
+            Click("TwoP3Circle", false, 350, 250, 400, 300, 350, 350, 250, 280, 300, 280, 300, 280);
+            Click("PointLine", false, 500, 50, 500, 150, 550, 250);            // below a vertical line's end
+            Assert.Equal(new[] { "0.00 mm", "0.00 mm", "28.40 mm" }, Rows());  // (550,250) to (500,150)
+        }
+
+        [Fact]
         public void Units_DecimalsAndCalibrationRescaleTheMeasurements()
         {
             Drag("Ruler", 100, 100, 200, 100);                 // 100 px at 100 dpi

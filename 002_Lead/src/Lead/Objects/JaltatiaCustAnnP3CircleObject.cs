@@ -460,8 +460,9 @@ namespace Lead.Objects
             double m1 = deltaPt1Y / deltaPt1X;
             double m2 = deltaPt2Y / deltaPt2X;
             // Equal slopes mean the three points lie on one line, so no circle passes through them
-            // and the empty rectangle is returned.
-            if (Math.Abs(m1 - m2) <= const_dbl)
+            // and the empty rectangle is returned. Two coinciding points give a slope of 0/0 (NaN),
+            // which no comparison catches, and no circle either.
+            if (Math.Abs(m1 - m2) <= const_dbl || double.IsNaN(m1 - m2))
             {
                 return cirRect;
             }

@@ -228,12 +228,10 @@ namespace Lead.Objects
             np.X = (float)((double)firstLinePoint.X + d * (double)(secondLinePoint.X - firstLinePoint.X));
             np.Y = (float)((double)firstLinePoint.Y + d * (double)(secondLinePoint.Y - firstLinePoint.Y));
 
-            // In case of np.X is less than the first point of line or greater than the second point of the
-            // line, we need to adjust np to be on the line, to keep the ruler active on the line
-            if (np.X < firstLinePoint.X && firstLinePoint.X < secondLinePoint.X) np = firstLinePoint;
-            else if (np.X > firstLinePoint.X && firstLinePoint.X > secondLinePoint.X) np = firstLinePoint;
-            else if (np.X < secondLinePoint.X && secondLinePoint.X < firstLinePoint.X) np = secondLinePoint;
-            else if (np.X > secondLinePoint.X && secondLinePoint.X > firstLinePoint.X) np = secondLinePoint;
+            // In case np lies before the first point of the line (d < 0) or past the second (d > 1),
+            // we need to adjust np to be on the line, to keep the ruler active on the line
+            if (d < 0) np = firstLinePoint;
+            else if (d > 1) np = secondLinePoint;
 
             // The caller passes pixel points, so the result is tagged as pixels to match.
             np.Unit = AnnUnit.Pixel;

@@ -152,9 +152,9 @@ namespace Lead.Objects
             base.DrawObject(graphics);
 
 
-            // A zero width means the second circle could not be resolved (points missing,
-            // collinear or degenerate). The ruler is then skipped because it has no second centre.
-            if (rectCounterClock.Width != 0)
+            // A zero width means a circle could not be resolved (points missing, collinear or
+            // degenerate). The ruler is then skipped because it lacks one of its centres.
+            if (rectClock.Width != 0 && rectCounterClock.Width != 0)
             {
                 // Centres are computed in pixel space and mapped through the current transform, so
                 // the ruler follows zoom and scroll. The centre of a rectangle at (0,-2) sized 4x4
@@ -375,8 +375,8 @@ namespace Lead.Objects
             double m2 = v2Slope / v2Offset;
 
             // Equal slopes mean the three points lie on one line, so no circle passes through
-            // them.
-            if (Math.Abs(m1 - m2) <= epsilon)
+            // them. Two coinciding points give a slope of 0/0 (NaN), and no circle either.
+            if (Math.Abs(m1 - m2) <= epsilon || double.IsNaN(m1 - m2))
             {
                 return rect;
             }
