@@ -35,7 +35,7 @@ namespace Lead.Objects
       bool _acute = false;
       int _anglePrecision = 0;
       AnnAngularUnit _angularUnit = AnnAngularUnit.Degree;
-      string _angularUnitAbbreviation = "rad";
+      string _angularUnitAbbreviation = "º";
       AnnLength _arcRadius = new AnnLength();
       bool _protractorImplemented = false;
       bool _showAngle = false;
@@ -134,11 +134,18 @@ namespace Lead.Objects
       public override object Clone()
       {
          TwoLineObject twoLineObject = base.Clone() as TwoLineObject;
-         // The four points are set on the clone here, after base.Clone returns.
+         // The four points and the angle settings are set on the clone here, after base.Clone
+         // returns.
          twoLineObject.FirstLineFirstPoint = FirstLineFirstPoint;
          twoLineObject.FirstLineSecondPoint = FirstLineSecondPoint;
          twoLineObject.SecondLineFirstPoint = SecondLineFirstPoint;
          twoLineObject.SecondLineSecondPoint = SecondLineSecondPoint;
+         twoLineObject.Acute = Acute;
+         twoLineObject.AnglePrecision = AnglePrecision;
+         twoLineObject.AngularUnit = AngularUnit;
+         twoLineObject.AngularUnitAbbreviation = AngularUnitAbbreviation;
+         twoLineObject.ArcRadius = ArcRadius;
+         twoLineObject.ShowAngle = ShowAngle;
          return twoLineObject;
       }
 
@@ -259,7 +266,7 @@ namespace Lead.Objects
                      // AngularUnit.
                      text += " " + _angularUnitAbbreviation;
 
-                     _textInvalidRec.Width = graphics.MeasureString(text + 50, font).Width;
+                     _textInvalidRec.Width = graphics.MeasureString(text, font).Width;
                      _textInvalidRec.Height = graphics.MeasureString(text, font).Height;
 
                      using (Brush brush = new SolidBrush(this.Pen.Color))
