@@ -105,6 +105,17 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void ContrastDialog_WithoutAnImage_ShowsAndGivesTheChosenValue()
+        {
+            object resources = typeof(Lead.LeadManager).GetField("_resourceManager", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(_manager);
+            using (MainDemo.ContrastDialog dialog = new MainDemo.ContrastDialog(null, (System.Resources.ResourceManager)resources))
+            {
+                Answer(() => dialog.ShowDialog(), d => All(d).OfType<NumericUpDown>().Single().Value = 30);
+                Assert.Equal(300, dialog.Contrast);
+            }
+        }
+
+        [Fact]
         public void FlipAndRotate_TurnTheAnnotationsWithTheImage()
         {
             RasterImage image = Open(40, 30, g => g.FillRectangle(Brushes.Red, 5, 10, 20, 4));

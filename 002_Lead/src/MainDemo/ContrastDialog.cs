@@ -124,6 +124,9 @@ namespace MainDemo
       {
          try
          {
+            // Without an image there is no preview to update.
+            if (_originalImage == null)
+               return;
             Leadtools.RasterImage dummyImage;
             Leadtools.ImageProcessing.CloneCommand cloneCommand = new Leadtools.ImageProcessing.CloneCommand();
             // Make a clone of the image
@@ -149,6 +152,8 @@ namespace MainDemo
                _afterViewer.OffsetImage(_beforeViewer.Offset);
                _afterViewer.Invalidate();
             }      
+            else
+               dummyImage.Dispose();
          }
          catch (Exception ex)
          {
@@ -267,7 +272,8 @@ namespace MainDemo
             btnOk.Text = _resourceManager.GetString("ContrastDialog_btnOk");
             btnCancel.Text = _resourceManager.GetString("ContrastDialog_btnCancel");
 
-            if (_beforeViewer.Image != null)
+            // Without an image no viewers were made.
+            if (_beforeViewer != null && _beforeViewer.Image != null)
             {
                tsbtnFit.Checked = false;
                tsbtnNormal.Checked = true;               
@@ -378,6 +384,11 @@ namespace MainDemo
             if(components != null)
             {
                components.Dispose();
+            }
+            // The after image is the dialog's own clone; the original belongs to the caller.
+            if (_afterImage != null)
+            {
+               _afterImage.Dispose();
             }
          }
          base.Dispose(disposing);
