@@ -113,6 +113,20 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void TextEdit_AtZoom_TheBoxCoversTheScaledText()
+        {
+            Drag("Text", 50, 20, 200, 60);
+            _manager.Zoom = 200;
+            Select(100, 40);
+            Mouse("MouseDown", 100, 40);
+            typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(_viewer, new object[] { EventArgs.Empty });
+            Mouse("MouseUp", 100, 40);
+            TextBox box = _viewer.Controls.OfType<TextBox>().Single();
+            Assert.Equal(new Size(300, 80), box.Size);
+            Assert.Equal("Text", box.Text);
+        }
+
+        [Fact]
         public void Units_DecimalsAndCalibrationRescaleTheMeasurements()
         {
             Drag("Ruler", 100, 100, 200, 100);                 // 100 px at 100 dpi

@@ -74,12 +74,13 @@ namespace Insight.Objects.Lead
                         // set before Show.
                         txt.Parent = view;
                         // Leaving the box writes its text back to the annotation and disposes the
-                        // box, so each edit ends with one write.
+                        // box and its font, so each edit ends with one write.
                         txt.Leave += delegate(object sender, EventArgs ea)
                         {
                             TextBox control = sender as TextBox;
                             annObj.Text = control.Text;
                             control.Dispose();
+                            textBoxFont.Dispose();
                         };
                         txt.Show();
 
