@@ -50,15 +50,16 @@ namespace Lead
         /// </summary>
         public void Print()
         {
-            // Print errors are caught and ignored here, so a failed print shows no message.
+            // A failed print shows its error.
             if (_printDocument != null)
             {
                 try
                 {
                     _printDocument.Print();
                 }
-                catch
+                catch (Exception ex)
                 {
+                    Messager.ShowError((IWin32Window)_mainWindow, ex);
                 }
             }
         }
@@ -94,9 +95,11 @@ namespace Lead
                     PrintController controller = _printDocument.PrintController;
                     dlg.ShowDialog((IWin32Window)_mainWindow);
                     _printDocument.PrintController = controller;
+                    dlg.Dispose();
                 }
-                catch
+                catch (Exception ex)
                 {
+                    Messager.ShowError((IWin32Window)_mainWindow, ex);
                 }
             }
         }
@@ -386,6 +389,7 @@ namespace Lead
                                 // scale, so the viewer is not touched.
                                 if (dlg.ShowDialog((IWin32Window)_mainWindow) == DialogResult.OK)
                                     newscalefactor = dlg.Value / 100f;
+                                dlg.Dispose();
                                 break;
                             }
                         default:

@@ -851,10 +851,11 @@ namespace Lead
       {
         return false; //we can't be saving a camera image!
       }
+      RasterCodecs codecs = null;
       try
       {
         // This raster codec will be used to save the image
-        RasterCodecs codecs = new RasterCodecs();
+        codecs = new RasterCodecs();
         switch (format)
         {
           case RasterImageFormat.Tif:
@@ -917,6 +918,11 @@ namespace Lead
       {
         string msg = ex.Message;
         return false;
+      }
+      finally
+      {
+        if (codecs != null)
+          codecs.Dispose();
       }
 
       if (closeImage)
