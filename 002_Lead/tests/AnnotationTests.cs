@@ -103,6 +103,30 @@ namespace Lead.Tests
         }
 
         [Fact]
+        public void Tools_PointsOnOneRowOrPastTheSegmentsEnd_GiveNoCircleAndARulerToTheEnd()
+        {
+            _manager.Unit = AnnUnit.Millimeter;
+            Click("P3Circle", false, 100, 200, 200, 200, 200, 200);           // one row, the last two the same
+            Click("TwoP3Circle", false, 350, 250, 400, 300, 350, 350, 250, 280, 300, 280, 300, 280);
+            Click("PointLine", false, 500, 50, 500, 150, 550, 250);            // below a vertical line's end
+            Assert.Equal(new[] { "0.00 mm", "0.00 mm", "28.40 mm" }, Rows());  // (550,250) to (500,150)
+        }
+
+        [Fact]
+        public void TextEdit_AtZoom_TheBoxCoversTheScaledText()
+        {
+            Drag("Text", 50, 20, 200, 60);
+            _manager.Zoom = 200;
+            Select(100, 40);
+            Mouse("MouseDown", 100, 40);
+            typeof(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(_viewer, new object[] { EventArgs.Empty });
+            Mouse("MouseUp", 100, 40);
+            TextBox box = _viewer.Controls.OfType<TextBox>().Single();
+            Assert.Equal(new Size(300, 80), box.Size);
+            Assert.Equal("Text", box.Text);
+        }
+
+        [Fact]
         public void Units_DecimalsAndCalibrationRescaleTheMeasurements()
         {
             Drag("Ruler", 100, 100, 200, 100);                 // 100 px at 100 dpi

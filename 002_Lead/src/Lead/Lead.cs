@@ -82,8 +82,15 @@ namespace Lead
                         }
                         else
                         {
-                            AnnFont font = editObject.NameFont;
-                            return (font.Style & FontStyle.Strikeout) == FontStyle.Strikeout;
+                            try
+                            {
+                                AnnFont font = editObject.NameFont;
+                                return (font.Style & FontStyle.Strikeout) == FontStyle.Strikeout;
+                            }
+                            catch (Exception)
+                            {
+                                // Objects without a name tag throw here; the default is returned
+                            }
                         }
                     }
                 }
@@ -186,19 +193,26 @@ namespace Lead
                         }
                         else
                         {
-                            AnnFont font = editObject.NameFont;
-                            AnnUnit unit = font.Size.Unit;
-                            if (unit == AnnUnit.Point)
+                            try
                             {
-                                sizeFactor = 1;
+                                AnnFont font = editObject.NameFont;
+                                AnnUnit unit = font.Size.Unit;
+                                if (unit == AnnUnit.Point)
+                                {
+                                    sizeFactor = 1;
+                                }
+                                foreach (float size in DefaultFontSizes)
+                                {
+                                    sizes.Add((size * sizeFactor).ToString());
+                                }
+                                string fontSize = (font.Size.Value * sizeFactor).ToString();
+                                if (!sizes.Contains(fontSize))
+                                    sizes.Add(fontSize);
                             }
-                            foreach (float size in DefaultFontSizes)
+                            catch (Exception)
                             {
-                                sizes.Add((size * sizeFactor).ToString());
+                                // Objects without a name tag throw here; the list stays empty
                             }
-                            string fontSize = (font.Size.Value * sizeFactor).ToString();
-                            if (!sizes.Contains(fontSize))
-                                sizes.Add(fontSize);
                         }
                     }
                 }
@@ -483,9 +497,11 @@ namespace Lead
                     {
                         if (editObject.Pen == null)
                         {
-                            // When no pen exists this step only creates a black pen, and the
-                            // chosen dash style is not applied to it. The same holds for the caps.
-                            editObject.Pen = new AnnPen(System.Drawing.Color.Black, new AnnLength());
+                            // When no pen exists a black pen is made to take the chosen dash
+                            // style. The caps below only create the pen.
+                            AnnPen pen = new AnnPen(System.Drawing.Color.Black, new AnnLength());
+                            pen.DashStyle = value;
+                            editObject.Pen = pen;
                         }
                         else
                         {
@@ -717,7 +733,12 @@ namespace Lead
             // on one of them only: the region takes precedence.
             bool isImageModified = ((tab.Viewer.Image.HasRegion) ? true : false) || (((tab.Viewer.FloaterImage != null) && tab.Viewer.FloaterVisible) ? true : false);
             if (tab.Viewer.Image.HasRegion)
+            {
+                // The image is cut to the region's bounds, and the region is dropped with the rest.
+                Rectangle regionBounds = tab.Viewer.Image.GetRegionBounds(null);
                 tab.Viewer.Image.MakeRegionEmpty();
+                new CropCommand(regionBounds).Run(tab.Viewer.Image);
+            }
             else if (tab.Viewer.FloaterVisible && tab.Viewer.FloaterImage != null)
             {
                 // Interactive mode is cleared before the floater replaces the image, so no
@@ -784,23 +805,20 @@ namespace Lead
             {
                 return;
             }
-            int rowBytes = liveRasterImage.BytesPerLine;
+            int rowBytes = liveRasterImage.Width * liveRasterImage.BitsPerPixel / 8;
 
 
-            // Accepts the buffer only when its length equals width*height*bpp/8 exactly. Row
-            // padding is not counted, so for 24 bpp, width 101 and height 10 the check wants 3030
-            // bytes, yet the copy below moves BytesPerLine*Height bytes (104*10 = 1040 per ten
-            // rows when BytesPerLine is 104, giving 1040). Widths whose rows need padding will
-            // never match.
+            // Accepts the buffer only when its length equals width*height*bpp/8 exactly: rows
+            // without padding, so for 24 bpp, width 101 and height 10 the buffer holds 3030 bytes
+            // while the image's own rows are BytesPerLine (304) bytes long.
             if (liveRasterImage.Height * liveRasterImage.Width * liveRasterImage.BitsPerPixel / 8 != dataLength)
             {
                 return;
             }
 
-            // Writes the whole image in one call starting at row 0, column 0, with a length of
-            // BytesPerLine times Height, so the caller's buffer must hold that many bytes in the
-            // image's own row layout.
-            liveRasterImage.SetRowColumn(0, 0, byteRow, rowBytes * liveRasterImage.Height);
+            // Writes the image row by row, each from its place in the caller's unpadded buffer.
+            for (int row = 0; row < liveRasterImage.Height; row++)
+                liveRasterImage.SetRowColumn(row, 0, new IntPtr(byteRow.ToInt64() + row * rowBytes), rowBytes);
         }
 
         public bool getDataCameraAnnotationForm(uint dataLength, IntPtr byteRow)
@@ -810,7 +828,7 @@ namespace Lead
                 return false;
             }
 
-            int rowBytes = liveRasterImage.BytesPerLine;
+            int rowBytes = liveRasterImage.Width * liveRasterImage.BitsPerPixel / 8;
 
 
             // Applies the same exact-size rule as updateCameraAnnotationForm. On a mismatch it
@@ -820,9 +838,9 @@ namespace Lead
                 return false;
             }
 
-            // Reads the full live frame, padded rows included, into the caller's buffer, which
-            // therefore needs BytesPerLine*Height bytes of room.
-            liveRasterImage.GetRowColumn(0, 0, byteRow, rowBytes * liveRasterImage.Height);
+            // Reads the live frame row by row into the caller's buffer, without row padding.
+            for (int row = 0; row < liveRasterImage.Height; row++)
+                liveRasterImage.GetRowColumn(row, 0, new IntPtr(byteRow.ToInt64() + row * rowBytes), rowBytes);
             return true;
         }
         /// <summary>
