@@ -146,7 +146,7 @@ namespace Evrelio.MicroBasic.Simulator
             _pointer = 0;
 
             _intVars = new int[NumIntVariables];
-            _boolVars = new bool[NumIntVariables];
+            _boolVars = new bool[NumBoolVariables];
 
             _varStack = new Stack<int>(VarStackSize);
             _callStack = new Stack<int>(CallStackSize);
@@ -248,7 +248,7 @@ namespace Evrelio.MicroBasic.Simulator
         protected void LoadBoolVar()
         {
             int index = PopVar();
-            if (index < 0 || index >= NumIntVariables)
+            if (index < 0 || index >= NumBoolVariables)
             {
                 throw new Exception(String.Format("BoolVariable index '{0}' out of range.", index));
             }
@@ -258,7 +258,7 @@ namespace Evrelio.MicroBasic.Simulator
         protected void SaveBoolVar()
         {
             int index = PopVar();
-            if (index < 0 || index >= NumIntVariables)
+            if (index < 0 || index >= NumBoolVariables)
             {
                 throw new Exception(String.Format("BoolVariable index '{0}' out of range.", index));
             }
