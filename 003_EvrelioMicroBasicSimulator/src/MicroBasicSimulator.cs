@@ -252,7 +252,7 @@ namespace Evrelio.MicroBasic.Simulator
             {
                 throw new Exception(String.Format("BoolVariable index '{0}' out of range.", index));
             }
-            PushVar((bool)BoolVars[index] ? TRUE : FALSE);
+            PushVar(BoolVars[index] ? TRUE : FALSE);
         }
 
         protected void SaveBoolVar()
@@ -271,7 +271,7 @@ namespace Evrelio.MicroBasic.Simulator
         protected int GetConfigDefault(int paramnum,int index)
         {
             string key = CreateKey("config", paramnum, index);
-            if (dict.ContainsKey(key) == true)
+            if (dict.ContainsKey(key))
                 return dict[key];
             else
                 return 0;
@@ -279,7 +279,7 @@ namespace Evrelio.MicroBasic.Simulator
         protected int GetValueDefault(int paramnum,int index)
         {
             string key = CreateKey("value", paramnum, index);
-            if (dict.ContainsKey(key) == true)
+            if (dict.ContainsKey(key))
                 return dict[key];
             else
                 return 0;
@@ -735,10 +735,10 @@ namespace Evrelio.MicroBasic.Simulator
                         break;
                     }
                     ExecuteCommand(cmd);
-                    if (IsAborted==true)
+                    if (IsAborted)
                         break;
                 }
-                if (IsAborted == true)
+                if (IsAborted)
                 {
                     Console.WriteError("Program aborted by user.");
                 }
@@ -778,7 +778,7 @@ namespace Evrelio.MicroBasic.Simulator
                 {
                     foreach (MicroBasicTimer timer in Timers)
                     {
-                        if (timer.IsCountDown == true && timer.TimerCount > 0)
+                        if (timer.IsCountDown && timer.TimerCount > 0)
                         {
                             timer.TimerCount = timer.TimerCount - 1;
                         }
