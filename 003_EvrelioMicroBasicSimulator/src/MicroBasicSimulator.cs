@@ -678,7 +678,7 @@ namespace Evrelio.MicroBasic.Simulator
                 case DeviceCommand.SIN:
                     {
                         int value = PopVar();
-                        double d = 3.141592653589793 * value / 180;
+                        double d = Math.PI * value / 180;
                         double sret = Math.Round(Math.Sin(d), 3) * 1000;
                         PushVar((int)sret);
                         break;
@@ -686,7 +686,7 @@ namespace Evrelio.MicroBasic.Simulator
                 case DeviceCommand.COS:
                     {
                         int value = PopVar();
-                        double d = 3.141592653589793 * value / 180;
+                        double d = Math.PI * value / 180;
                         double sret = Math.Round(Math.Cos(d), 3) * 1000;
                         PushVar((int)sret);
 
@@ -695,7 +695,7 @@ namespace Evrelio.MicroBasic.Simulator
                 case DeviceCommand.ATAN:
                     {
                         int value = PopVar();
-                        double d = Math.Atan(value) * 180 / 3.141592653589793;
+                        double d = Math.Atan(value) * 180 / Math.PI;
                         double sret = Math.Round(d, 3) * 1000;
                         PushVar((int)Math.Round(sret));
                         break;
