@@ -510,8 +510,7 @@ namespace Evrelio.MicroBasic.Simulator
                     }
                 case DeviceCommand.RETURN:
                     {
-                        int address = PopCall();
-                        Pointer = address;
+                        Pointer = PopCall();
                         break;
                     }
 
@@ -671,7 +670,7 @@ namespace Evrelio.MicroBasic.Simulator
                 case DeviceCommand.SQRT:
                     {
                         int value = PopVar();
-                        double sroot = Math.Round(Math.Sqrt(System.Convert.ToDouble(value)), 3) * 1000;
+                        double sroot = Math.Round(Math.Sqrt(value), 3) * 1000;
                         PushVar((int)Math.Round(sroot));
                         break;
                     }
