@@ -123,7 +123,7 @@ namespace Evrelio.MicroBasic.Simulator
                 }
             }
         }
-        private Dictionary<string, int> dict = new Dictionary<string, int>();
+        private Dictionary<string, int> defaults = new Dictionary<string, int>();
         #endregion
 
         #region Construction
@@ -271,28 +271,28 @@ namespace Evrelio.MicroBasic.Simulator
         protected int GetConfigDefault(int paramnum,int index)
         {
             string key = CreateKey("config", paramnum, index);
-            if (dict.ContainsKey(key))
-                return dict[key];
+            if (defaults.ContainsKey(key))
+                return defaults[key];
             else
                 return 0;
                     }
         protected int GetValueDefault(int paramnum,int index)
         {
             string key = CreateKey("value", paramnum, index);
-            if (dict.ContainsKey(key))
-                return dict[key];
+            if (defaults.ContainsKey(key))
+                return defaults[key];
             else
                 return 0;
         }
         protected void SetConfigDefault(int paramnum,int index,int value)
         {
             string key = CreateKey("config", paramnum, index);
-            dict[key] = value;
+            defaults[key] = value;
         }
         protected void SetValueDefault(int paramnum,int index,int value)
         {
             string key = CreateKey("value", paramnum, index);
-            dict[key] = value;
+            defaults[key] = value;
 
         }
         private void ExecuteCommand(DeviceCommand cmd)
