@@ -553,23 +553,23 @@ namespace Evrelio.MicroBasic.Simulator
                     {
                         int val = PopVar();
                         int cindex = PopVar();
-                        int cmd2 = PopVar();
-                        Console.WriteCommand(String.Format("Calling: SetConfig({0}, {1}, {2})\r\n", Compiler.Common.CompilerHelper.ActiveConstantsList.ConfigList.GetKey(cmd2), cindex, val));
+                        int paramnum = PopVar();
+                        Console.WriteCommand(String.Format("Calling: SetConfig({0}, {1}, {2})\r\n", Compiler.Common.CompilerHelper.ActiveConstantsList.ConfigList.GetKey(paramnum), cindex, val));
                         break;
                     }
                 case DeviceCommand.GETCONF:
                     {
                         int cindex = PopVar();
-                        int cmd2 = PopVar();
-                        Console.WriteCommand(String.Format("Calling: GetConfig({0}, {1})...", Compiler.Common.CompilerHelper.ActiveConstantsList.ConfigList.GetKey(cmd2), cindex));
-                        int val = Console.GetUserValue(String.Format("GetConfig({0}, {1}):", Compiler.Common.CompilerHelper.ActiveConstantsList.ConfigList.GetKey(cmd2), cindex), GetConfigDefault(cmd2, cindex));
+                        int paramnum = PopVar();
+                        Console.WriteCommand(String.Format("Calling: GetConfig({0}, {1})...", Compiler.Common.CompilerHelper.ActiveConstantsList.ConfigList.GetKey(paramnum), cindex));
+                        int val = Console.GetUserValue(String.Format("GetConfig({0}, {1}):", Compiler.Common.CompilerHelper.ActiveConstantsList.ConfigList.GetKey(paramnum), cindex), GetConfigDefault(paramnum, cindex));
                         if (val == int.MinValue)
                         {
                             Abort();
                             break;
                         }
                         Console.WriteCommand(String.Format("returned {0}.\r\n", val));
-                        SetConfigDefault(cmd2, cindex, val);
+                        SetConfigDefault(paramnum, cindex, val);
                         PushVar(val);
                         break;
                     }
@@ -577,17 +577,17 @@ namespace Evrelio.MicroBasic.Simulator
                     {
                         int val = PopVar();
                         int cindex = PopVar();
-                        int cmd2 = PopVar();
-                        Console.WriteCommand(String.Format("Calling: SetCommand({0}, {1}, {2})\r\n", Compiler.Common.CompilerHelper.ActiveConstantsList.CommandsList.GetKey(cmd2), cindex, val));
+                        int paramnum = PopVar();
+                        Console.WriteCommand(String.Format("Calling: SetCommand({0}, {1}, {2})\r\n", Compiler.Common.CompilerHelper.ActiveConstantsList.CommandsList.GetKey(paramnum), cindex, val));
                         break;
                     }
                 case DeviceCommand.GETVAL:
                     {
                         int cindex = PopVar();
-                        int cmd2 = PopVar();
+                        int paramnum = PopVar();
 
-                        Console.WriteCommand(String.Format("Calling: GetValue({0}, {1})...", Compiler.Common.CompilerHelper.ActiveConstantsList.ValuesList.GetKey(cmd2), cindex));
-                        int val = Console.GetUserValue(String.Format("GetValue({0}, {1}):", Compiler.Common.CompilerHelper.ActiveConstantsList.ValuesList.GetKey(cmd2), cindex), GetValueDefault(cmd2, cindex));
+                        Console.WriteCommand(String.Format("Calling: GetValue({0}, {1})...", Compiler.Common.CompilerHelper.ActiveConstantsList.ValuesList.GetKey(paramnum), cindex));
+                        int val = Console.GetUserValue(String.Format("GetValue({0}, {1}):", Compiler.Common.CompilerHelper.ActiveConstantsList.ValuesList.GetKey(paramnum), cindex), GetValueDefault(paramnum, cindex));
                         
                         if (val == int.MinValue)
                         {
@@ -595,7 +595,7 @@ namespace Evrelio.MicroBasic.Simulator
                             break;
                         }
                         Console.WriteCommand(String.Format("returned {0}.\r\n", val));
-                        SetValueDefault(cmd2, cindex, val);
+                        SetValueDefault(paramnum, cindex, val);
                         PushVar(val);
                         break;
                     }
