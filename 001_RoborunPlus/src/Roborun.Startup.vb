@@ -260,7 +260,7 @@ Partial Public Class Roborun
 
         If IsNumeric(My.Settings.DeviceUnlockKey.Trim()) Then
             ' Val gives a Double and CInt rounds it. A numeric string outside the Integer range
-            ' throws here, which takes Form1_Load into its reset prompt.
+            ' throws here, which takes Roborun_Load into its reset prompt.
             lockKey = CInt(Val(My.Settings.DeviceUnlockKey.Trim()))
         Else
             lockKey = Nothing
@@ -327,7 +327,7 @@ Partial Public Class Roborun
         Next
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Roborun_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The build number is read as a count of days after the base date. The revision label
         ' shows that date beside the major and minor version. The label's designer text is the
         ' format string.
@@ -419,7 +419,7 @@ Partial Public Class Roborun
     End Sub
 
 
-    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub Roborun_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' This is set before Disconnect so that the unplug handler skips its UI updates and the
         ' lost-controller dialog.
         Me.isFormClosed = True

@@ -34,7 +34,7 @@ Public Class StartupTests
 
     Friend Shared Function StartMainForm() As RoborunPlus.Roborun
         Dim form As New RoborunPlus.Roborun
-        ' Form1_Load lists the tree files in <exe folder>/Trees; here the exe is the test host, so
+        ' Roborun_Load lists the tree files in <exe folder>/Trees; here the exe is the test host, so
         ' the form is pointed at the Trees folder beside this test instead.
         Dim trees As String = System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "Trees")).FullName
         GetType(RoborunPlus.Roborun).GetField("_treesPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, trees & System.IO.Path.DirectorySeparatorChar)
