@@ -155,8 +155,8 @@ Partial Public Class Roborun
     ''' <param name="PowerBoard">Name of power board model</param>
     Private Sub SetBoard(ByVal controlBoard As String, ByVal powerBoard As String, ByVal firmwareID As String, ByVal issueCommands As Boolean)
 
-        Dim s As String  'selected control Treefile
-        Dim p As String  'selected power tree file
+        Dim controlTreeFile As String
+        Dim powerTreeFile As String
         Dim controlTreeFound As Boolean
         Dim powerTreeFound As Boolean
 
@@ -166,14 +166,14 @@ Partial Public Class Roborun
 
         ' The power tree is read first because its configuration may name the control board model.
         ' That name then replaces the model reported by the controller.
-        p = GetTreeFile(powerBoard, firmwareID)
-        powerTreeFound = File.Exists(p)
+        powerTreeFile = GetTreeFile(powerBoard, firmwareID)
+        powerTreeFound = File.Exists(powerTreeFile)
 
         Dim powerBoardTreeView As LidorSystems.IntegralUI.Lists.TreeView
         Dim powerBoardConfig As TreeConfig
         If (powerTreeFound) Then
             powerBoardTreeView = New LidorSystems.IntegralUI.Lists.TreeView()
-            RoborunPlus.TreeHelpers.TreeHelper.LoadTree(powerBoardTreeView, p)
+            RoborunPlus.TreeHelpers.TreeHelper.LoadTree(powerBoardTreeView, powerTreeFile)
             powerBoardConfig = New TreeConfig()
             If (Not powerBoardTreeView.Tag Is Nothing) Then
                 powerBoardConfig = CType(powerBoardTreeView.Tag, RoborunPlus.TreeHelpers.TreeConfig)
@@ -186,12 +186,12 @@ Partial Public Class Roborun
         Dim searchByName As Boolean = (controlBoard = Me.ControlBoardType)
         Dim searchByPower As Boolean = (powerBoard = Me.PowerBoardType)
 
-        s = GetTreeFile(controlBoard, firmwareID)
-        controlTreeFound = File.Exists(s)
+        controlTreeFile = GetTreeFile(controlBoard, firmwareID)
+        controlTreeFound = File.Exists(controlTreeFile)
 
         ' Check if this is the "Undefined" board. "Undefined board is a placeholder if the VX.abcd format is not recognized
-        Dim controlTreeNotFound As Boolean = (controlBoard.ToUpper = "UNDEFINED")
-        Dim powerTreeNotFound As Boolean = (powerBoard.ToUpper = "UNDEFINED")
+        Dim controlBoardUndefined As Boolean = (controlBoard.ToUpper = "UNDEFINED")
+        Dim powerBoardUndefined As Boolean = (powerBoard.ToUpper = "UNDEFINED")
         lstStatus.Value = 0
         lstFault.Value = 0
         lstDigitalInputs.Value = 0
@@ -203,15 +203,15 @@ Partial Public Class Roborun
                 controlBoard <> DeviceHelper.UnknownBoard AndAlso
              controlBoard <> lastControlBoard Then
             Dim errorText As String = ""
-            If controlTreeNotFound AndAlso powerTreeNotFound Then
+            If controlBoardUndefined AndAlso powerBoardUndefined Then
                 errorText = "Control and Power Units not recognized"
             Else
-                If controlTreeNotFound Then
+                If controlBoardUndefined Then
                     errorText &= "Control unit not recognized" + ControlChars.NewLine
                 ElseIf Not controlTreeFound Then
                     errorText &= "Control unit configuration menu file is missing" + ControlChars.NewLine
                 End If
-                If powerTreeNotFound Then
+                If powerBoardUndefined Then
                     errorText &= "Power unit not recognized" + ControlChars.NewLine
                 ElseIf Not powerTreeFound Then
                     errorText &= "Power unit configuration menu file is missing" + ControlChars.NewLine
@@ -252,8 +252,8 @@ Partial Public Class Roborun
             ' Clear data inputs before a new board is selected. This avoids confusion
             ' if a board does not have space for the required number of data input  fields.
 
-            LoadControlBoardConfig(s, issueCommands)
-            LoadPowerBoardConfig(p, issueCommands)
+            LoadControlBoardConfig(controlTreeFile, issueCommands)
+            LoadPowerBoardConfig(powerTreeFile, issueCommands)
             LoadAliases()
             SetChartConfiguration()
             If controlBoardType <> DeviceHelper.UnknownBoard Then
@@ -344,31 +344,31 @@ Partial Public Class Roborun
     ''' <param name="e">Event arguments</param>
     ''' <remarks>Returns True if arguments processed well</remarks>
     Private Function HandleRunTabCommands(ByVal e As DeviceCommandEventArgs) As Boolean
-        Dim args As String
+        Dim command As String
         ' Implements keyword tokens
         Const Token As String = ":"
-        Dim keysToPress As New List(Of Integer?)
+        Dim values As New List(Of Integer?)
 
 
         ' A command with no arguments counts as handled.
         If e.CommandArguments.Length = 0 Then Return True
         'Pass this command to the charting engine 
         If chartFeeder.ProcessCommand(e.Data) Then Return True
-        args = e.CommandText.ToUpper
-        Select Case args
+        command = e.CommandText.ToUpper
+        Select Case command
             Case "CL" ' Controller Node List
-                Dim i As List(Of UInteger?) = New List(Of UInteger?)
+                Dim nodes As List(Of UInteger?) = New List(Of UInteger?)
                 ' Unparseable entries are kept as Nothing so node positions are preserved. "1::3"
                 ' gives 1, Nothing, 3.
                 For Each s As String In e.CommandArguments.Split(New String() {Token}, StringSplitOptions.None)
                     Dim convertResult As UInteger = 0
                     If UInteger.TryParse(s, convertResult) Then
-                        i.Add(convertResult)
+                        nodes.Add(convertResult)
                     Else
-                        i.Add(Nothing)
+                        nodes.Add(Nothing)
                     End If
                 Next
-                If (i.Count > 0) Then dlgSelectNode.SetNodes(i)
+                If (nodes.Count > 0) Then dlgSelectNode.SetNodes(nodes)
                 Return True
             Case "LK" 'Lock
                 'Command response 
@@ -376,14 +376,14 @@ Partial Public Class Roborun
                 'State             Argument
                 'Controller locked	1
                 'Controller not locked	0
-                keysToPress = SplitIntegerArgs(e.CommandArguments, Token)
-                If keysToPress.Count > 0 Then
+                values = SplitIntegerArgs(e.CommandArguments, Token)
+                If values.Count > 0 Then
                     Dim argVal As Integer?
-                    argVal = keysToPress(0)
+                    argVal = values(0)
                     ' A non-numeric first argument leaves isDeviceLocked unchanged; any number
                     ' other than 1 means unlocked.
                     If argVal.HasValue Then
-                        isDeviceLocked = (keysToPress(0).Value = 1)
+                        isDeviceLocked = (values(0).Value = 1)
                     End If
                 End If
                 Return True
@@ -403,25 +403,22 @@ Partial Public Class Roborun
                 Return True
             Case "FID"
                 timerRevision.Stop()
-                Dim controlBoard As String = ""
-                Dim args2() As String = e.CommandArguments.Split(New String() {" "}, StringSplitOptions.None)
-                If args2.Length > 1 AndAlso args2(1).Length > 1 Then
+                Dim firmwareID As String = ""
+                Dim fidParts() As String = e.CommandArguments.Split(New String() {" "}, StringSplitOptions.None)
+                If fidParts.Length > 1 AndAlso fidParts(1).Length > 1 Then
 
                     ' Takes the second space-separated token without its first character. For
                     ' arguments "a bcd" this gives "cd". The length check keeps a one-character
                     ' token from yielding an empty name.
-                    controlBoard = args2(1).Substring(1)
+                    firmwareID = fidParts(1).Substring(1)
                 End If
                 lblFID.Text = "Firmware ID: " & e.CommandArguments
                 SyncLock objRevisionLock
-                    Dim powerBoard As String = System.Convert.ToString(timerRevision.Tag)
+                    Dim trnResponse As String = System.Convert.ToString(timerRevision.Tag)
                     timerRevision.Tag = Nothing
                     ' Return inside SyncLock still releases the lock.
-                    If String.IsNullOrEmpty(powerBoard) Then Return True
-                    ' The variable named powerBoard carries the whole stored TRN response and
-                    ' controlBoard the firmware token, matching the trnResponse and firmwareID
-                    ' parameters of this overload.
-                    SetBoard(powerBoard, controlBoard)
+                    If String.IsNullOrEmpty(trnResponse) Then Return True
+                    SetBoard(trnResponse, firmwareID)
                     Return True
                 End SyncLock
             Case "TM"
@@ -433,13 +430,13 @@ Partial Public Class Roborun
                 'day	Integer between 0 to 31
                 'month	Integer between 0 to 11
                 'year (offset from 1900)   Integer 0 (year 1900) to 255 (year 2155)
-                keysToPress = SplitIntegerArgs(e.CommandArguments, Token)
-                If keysToPress.Count > 0 Then
+                values = SplitIntegerArgs(e.CommandArguments, Token)
+                If values.Count > 0 Then
                     ' Only the first value is passed to ConvertFromDeviceTime; a non-numeric one
                     ' leaves txtTime unchanged.
-                    Dim argVal As Integer? = keysToPress(0)
+                    Dim argVal As Integer? = values(0)
                     If argVal.HasValue Then
-                        txtTime.Text = ConvertFromDeviceTime(keysToPress(0).Value).ToString("dd/MM/yyyy hh:mm:ss tt")
+                        txtTime.Text = ConvertFromDeviceTime(values(0).Value).ToString("dd/MM/yyyy hh:mm:ss tt")
                     End If
                 End If
                 Return True
@@ -454,13 +451,13 @@ Partial Public Class Roborun
     ''' </summary>
     Private Sub timerRevision_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timerRevision.Tick
         timerRevision.Stop()
-        Dim powerBoard As String
+        Dim trnResponse As String
 
         SyncLock objRevisionLock
-            powerBoard = System.Convert.ToString(timerRevision.Tag)
+            trnResponse = System.Convert.ToString(timerRevision.Tag)
             timerRevision.Tag = Nothing
-            If String.IsNullOrEmpty(powerBoard) Then Return
-            Me.SetBoard(powerBoard, "")
+            If String.IsNullOrEmpty(trnResponse) Then Return
+            Me.SetBoard(trnResponse, "")
         End SyncLock
     End Sub
 
@@ -499,10 +496,10 @@ Partial Public Class Roborun
     Private Function HandleConstantsCommands(ByVal e As DeviceCommandEventArgs) As Boolean
         Dim elements As String()
         Dim tokenSplit As String = ":"
-        Dim args As String
-        args = e.CommandText.ToUpper
+        Dim command As String
+        command = e.CommandText.ToUpper
         elements = e.CommandArguments.Split(New String() {tokenSplit}, StringSplitOptions.None)
-        Select Case args
+        Select Case command
             Case "|~"
                 'Configuration constants
                 If elements.Length > 1 Then
