@@ -148,7 +148,7 @@ Partial Public Class Roborun
 
     Private readingFileTaskLock As New Object
     Private Sub readingFileTask_TaskPerforming(ByVal task As TreeDesigner.BackgroundTask, ByVal e As System.ComponentModel.DoWorkEventArgs)
-        Dim fileName = String.Format("%sread ""{0}""", e.Argument)
+        Dim readCommand = String.Format("%sread ""{0}""", e.Argument)
         Dim contents As New Text.StringBuilder
         Dim fileReadingComplete As String = ""
         Dim handler As DeviceCommandHandler = Nothing
@@ -159,7 +159,7 @@ Partial Public Class Roborun
                           fileReadingComplete = ev.Data.Substring(0, 1)
                           RemoveHandler device.DeviceCommand, handler
                       Else
-                          If ev.Data.StartsWith(fileName, StringComparison.CurrentCultureIgnoreCase) Then
+                          If ev.Data.StartsWith(readCommand, StringComparison.CurrentCultureIgnoreCase) Then
                               Return
                           End If
                           SyncLock readingFileTaskLock
@@ -173,7 +173,7 @@ Partial Public Class Roborun
             device.SuspendDiscovery = True
             Thread.Sleep(100)
             AddHandler device.DeviceCommand, handler
-            device.SendCommand(fileName)
+            device.SendCommand(readCommand)
 
             Dim previousReadLength = 0
             Dim noChangeCount As Integer = 0
@@ -245,17 +245,17 @@ Partial Public Class Roborun
         Dim handler As DeviceCommandHandler = Nothing
         ' This placeholder matches no real command until the loop sets the echo for each file.
         Dim commandEcho As String = "%%%%%%%"
-        Dim failed As String = ""
+        Dim endMarker As String = ""
 
         deletingErrorText = ""
         task.SetProgressStyle(Windows.Forms.ProgressBarStyle.Continuous)
         task.SetProgress(0, filesToDelete.Count)
 
-        ' This handler stays attached across all files. failed is reset before each command so a
+        ' This handler stays attached across all files. endMarker is reset before each command so a
         ' marker from one file does not finish the next.
         handler = Sub(sender As Object, ev As DeviceCommandEventArgs)
                       If ev.Data.StartsWith("+") Or ev.Data.StartsWith("-") Then
-                          failed = ev.Data.Substring(0, 1)
+                          endMarker = ev.Data.Substring(0, 1)
                       Else
                           If ev.Data.StartsWith(commandEcho, StringComparison.CurrentCultureIgnoreCase) Then
                               Return
@@ -270,14 +270,14 @@ Partial Public Class Roborun
             AddHandler device.DeviceCommand, handler
 
             For index As Integer = 0 To filesToDelete.Count - 1
-                failed = ""
+                endMarker = ""
                 Dim file = filesToDelete(index)
                 task.SetDetails(String.Format("Deleting {0}...", fileViewer.FormatFileName(file)))
                 commandEcho = String.Format("%sdel ""{0}""", file)
                 device.SendCommand(commandEcho)
                 Dim wait = 0
                 Dim errorText As String = ""
-                Do While failed = String.Empty
+                Do While endMarker = String.Empty
                     wait += 1
                     ' The per-file limit is about 2 seconds. A timeout is recorded for this file
                     ' and the loop moves on instead of aborting.
@@ -287,7 +287,7 @@ Partial Public Class Roborun
                     End If
                     Thread.Sleep(100)
                 Loop
-                If failed = "-" Then
+                If endMarker = "-" Then
                     errorText = "Deleting file command failed."
                 End If
 
@@ -333,13 +333,13 @@ Partial Public Class Roborun
 
     Private Sub sderaseTask_TaskPerforming(ByVal task As TreeDesigner.BackgroundTask, ByVal e As System.ComponentModel.DoWorkEventArgs)
         Dim command As String = e.Argument
-        Dim success As String = ""
+        Dim endMarker As String = ""
         Dim handler As DeviceCommandHandler = Nothing
         task.SetDetails("Erasing SD Card may take several seconds, please wait.")
         handler = Sub(sender As Object, ev As DeviceCommandEventArgs)
 
                       If ev.Data.StartsWith("+") Or ev.Data.StartsWith("-") Then
-                          success = ev.Data.Substring(0, 1)
+                          endMarker = ev.Data.Substring(0, 1)
                           RemoveHandler device.DeviceCommand, handler
                       Else
                           If ev.Data.StartsWith(command, StringComparison.CurrentCultureIgnoreCase) Then
@@ -357,7 +357,7 @@ Partial Public Class Roborun
             device.SendCommand(command)
 
             Dim wait = 0
-            Do Until success <> String.Empty
+            Do Until endMarker <> String.Empty
                 wait += 1
                 ' Erase reports no progress, so this is a fixed limit: 100 polls of 100 ms,
                 ' roughly 10 seconds in all.
@@ -367,7 +367,7 @@ Partial Public Class Roborun
                 Thread.Sleep(100)
             Loop
 
-            If success = "-" Then
+            If endMarker = "-" Then
                 Throw New Exception("Erasing SD Card command faild.")
             End If
 
@@ -406,8 +406,8 @@ Partial Public Class Roborun
         Dim errors As New System.Text.StringBuilder
         Dim handler As DeviceCommandHandler = Nothing
         Dim filecontent As New Text.StringBuilder
-        Dim commandEcho2 As String = "%%%%%%%"
-        Dim failed As String = ""
+        Dim commandEcho As String = "%%%%%%%"
+        Dim endMarker As String = ""
         ' The first list entry is the destination folder, not a file. Files to read start at index
         ' 1, which is why progress runs to Count - 1 and why the caller compares against
         ' filesSaved.Count + 1.
@@ -421,9 +421,9 @@ Partial Public Class Roborun
                       ' End markers here must be the whole line "+" or "-", so a file line that
                       ' only begins with one of them is kept as content.
                       If ev.Data = "+" Or ev.Data = "-" Then
-                          failed = ev.Data.Substring(0, 1)
+                          endMarker = ev.Data.Substring(0, 1)
                       Else
-                          If ev.Data.StartsWith(commandEcho2, StringComparison.CurrentCultureIgnoreCase) Then
+                          If ev.Data.StartsWith(commandEcho, StringComparison.CurrentCultureIgnoreCase) Then
                               Return
                           End If
                           SyncLock readingFileTaskLock
@@ -439,17 +439,17 @@ Partial Public Class Roborun
             Thread.Sleep(100)
             AddHandler device.DeviceCommand, handler
             For index As Integer = 1 To filesToSave.Count - 1
-                failed = ""
+                endMarker = ""
                 Dim filename = filesToSave(index)
 
                 Dim fileDisplayName As String = fileViewer.FormatFileName(filename)
                 ' The same capture applies here: the handler compares against whatever
-                ' commandEcho2 holds now, so the echo of this file's command is skipped.
-                commandEcho2 = String.Format("%sread ""{0}""", filename)
+                ' commandEcho holds now, so the echo of this file's command is skipped.
+                commandEcho = String.Format("%sread ""{0}""", filename)
                 ' The handler lambda captures the filecontent variable, not the builder, so
                 ' replacing it here makes this file's lines go into a fresh buffer.
                 filecontent = New Text.StringBuilder
-                device.SendCommand(commandEcho2)
+                device.SendCommand(commandEcho)
                 Dim previousReadLength = 0
                 Dim noChangeCount As Integer = 0
                 Dim errorText As String = ""
@@ -459,7 +459,7 @@ Partial Public Class Roborun
                         readlength = filecontent.Length
                     End SyncLock
                     task.SetDetails(String.Format("Saving {1}...{0}{2:#,###,###,###,###} character(s) read.", Environment.NewLine, fileDisplayName, readlength))
-                    If failed <> String.Empty Then
+                    If endMarker <> String.Empty Then
                         Exit Do
                     End If
                     If previousReadLength = readlength Then
@@ -475,7 +475,7 @@ Partial Public Class Roborun
                     Thread.Sleep(100)
                     previousReadLength = readlength
                 Loop
-                If failed = "-" Then
+                If endMarker = "-" Then
                     errorText = "Saving file command failed."
                 End If
                 If Not String.IsNullOrEmpty(errorText) Then
@@ -484,8 +484,8 @@ Partial Public Class Roborun
                     Try
                         ' ":" is replaced with "-" because Windows file names cannot contain a
                         ' colon. A write failure is recorded for this file and the loop goes on.
-                        Dim savealFile As String = Path.Combine(saveFolder, fileDisplayName.Replace(":", "-"))
-                        System.IO.File.WriteAllText(savealFile, filecontent.ToString)
+                        Dim savePath As String = Path.Combine(saveFolder, fileDisplayName.Replace(":", "-"))
+                        System.IO.File.WriteAllText(savePath, filecontent.ToString)
                         filesSaved.Add(filename)
                     Catch ex As Exception
                         errors.AppendLine(String.Format("- {0}: {1}", fileDisplayName, ex.Message))
@@ -537,7 +537,7 @@ Partial Public Class Roborun
             Return False
         End If
 
-        Dim cmds As New List(Of Integer?)
+        Dim values As New List(Of Integer?)
         Dim delim As String = ":"
 
         Select Case e.CommandText.ToUpper
@@ -550,8 +550,8 @@ Partial Public Class Roborun
                     Return True
                 End If
 
-                cmds = TreeHelpers.TreeHelper.SplitIntegerArgs(e.CommandArguments, delim)
-                If cmds.Count = 0 Then
+                values = TreeHelpers.TreeHelper.SplitIntegerArgs(e.CommandArguments, delim)
+                If values.Count = 0 Then
                     Return True
                 End If
 
@@ -567,7 +567,7 @@ Partial Public Class Roborun
 
                 Dim value = ""
                 Dim pos As Integer = 0
-                Do While pos < lastVariableRequestArgs.Variable.Length AndAlso pos < cmds.Count
+                Do While pos < lastVariableRequestArgs.Variable.Length AndAlso pos < values.Count
 
                     If value <> "" Then
                         value &= ", "
@@ -577,9 +577,9 @@ Partial Public Class Roborun
                         ' Byte variables are shown as booleans, with 0 as False and any other
                         ' value as True. For example, reply "1:0:5" for a 3-element byte array
                         ' shows "[True, False, True]".
-                        value &= Convert.ToBoolean(cmds(pos)).ToString
+                        value &= Convert.ToBoolean(values(pos)).ToString
                     Else
-                        value &= cmds(pos).ToString
+                        value &= values(pos).ToString
                     End If
 
                     pos += 1
@@ -610,7 +610,7 @@ Partial Public Class Roborun
     Private Sub ddlComPort_DropDown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddlComPort.DropDown
         ' The selection is saved before the list is rebuilt and put back afterwards. "Auto" is
         ' always the first entry.
-        Dim ddlComPort_SelectedItem As Object = ddlComPort.SelectedItem
+        Dim selectedItem As Object = ddlComPort.SelectedItem
         Dim portsTmp As New SortedList(Of String, String)
         For Each port In DeviceHelper.SerialPortNames
             ' Short names such as COM3 get a "_" prefix in the sort key only, so they sort apart
@@ -626,7 +626,7 @@ Partial Public Class Roborun
         For Each port In portsTmp.Keys
             ddlComPort.Items.Add(portsTmp(port))
         Next
-        ddlComPort.SelectedItem = ddlComPort_SelectedItem
+        ddlComPort.SelectedItem = selectedItem
     End Sub
 
     Private Sub ddlComPort_SelectionChangeCommitted(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlComPort.SelectionChangeCommitted
