@@ -196,7 +196,7 @@ Partial Public Class RoboRunDevice
     ' Progress codes: 0 unplugged, 1 plugged, 2 raw data, 3 port check result, 4 check start, 5
     ' parsed response.
     Select Case e.ProgressPercentage
-      Case 1
+      Case DeviceEvents.DevicePlugged
         ' Handle Device Plugged Event
 
         ' Clear out previous commands
@@ -207,7 +207,7 @@ Partial Public Class RoboRunDevice
         SuspendDiscovery = False
 
         RaiseEvent DevicePlugged(Me, CType(e.UserState, DeviceEventArgs))
-      Case 0
+      Case DeviceEvents.DeviceUnPlugged
         ' Handle Device UnPlugged Event
 
         ' Clear out previous commands
@@ -217,13 +217,13 @@ Partial Public Class RoboRunDevice
         SuspendDiscovery = False
 
         RaiseEvent DeviceUnPlugged(Me, CType(e.UserState, DeviceEventArgs))
-      Case 2
+      Case DeviceEvents.DeviceDataRecieved
         RaiseEvent DeviceDataRead(Me, CType(e.UserState, DeviceDataReceivedEventArgs))
-      Case 4
+      Case DeviceEvents.DeviceCheckStart
         RaiseEvent DeviceCheckStart(Me, CType(e.UserState, EventArgs))
-      Case 3
+      Case DeviceEvents.DeviceComChecked
         RaiseEvent DeviceComChecked(Me, CType(e.UserState, DeviceComCheckedEventArgs))
-      Case 5
+      Case DeviceEvents.DeviceCommand
         Dim args As DeviceCommandEventArgs = CType(e.UserState, DeviceCommandEventArgs)
         ' The response is cached before handlers run. A handler can then set RemoveFromCache to
         ' drop just this one entry.
@@ -361,7 +361,7 @@ Partial Public Class RoboRunDevice
   ''' </summary>
   ''' <remarks></remarks>
   Private Function CheckAllPorts() As Boolean
-    worker.ReportProgress(4, New EventArgs())
+    worker.ReportProgress(DeviceEvents.DeviceCheckStart, New EventArgs())
 
     ' Once a port is open, a pass pings only when no ping is waiting and then polls. Port scanning
     ' happens only while CurrentPort is Nothing.
@@ -392,7 +392,7 @@ Partial Public Class RoboRunDevice
       If DeviceHelper.SerialPortNames.Contains(comPortName) Then
         ' If CheckPort failed, we know that the device and port is not ready, so we wait before another check
         If CBool(CheckPort(comPortName)) Then
-          worker.ReportProgress(1, New DeviceEventArgs(CurrentPort.PortName))
+          worker.ReportProgress(DeviceEvents.DevicePlugged, New DeviceEventArgs(CurrentPort.PortName))
           WaitForCheck()
           Exit For
         Else
@@ -433,7 +433,7 @@ Partial Public Class RoboRunDevice
       numTrials = 0
       Dim portName As String = CurrentPort.PortName
       CloseCurrentPort()
-      Me.worker.ReportProgress(0, New DeviceEventArgs(portName))
+      Me.worker.ReportProgress(DeviceEvents.DeviceUnPlugged, New DeviceEventArgs(portName))
       Exit Sub
     ElseIf Not SuspendDiscovery And Established And (Now - EstablishTime).TotalMilliseconds > (numTrials + 1) * CheckInterval Then
       Write(DeviceHelper.DiscoveryToSend)
@@ -452,7 +452,7 @@ Partial Public Class RoboRunDevice
     existing = existing.Replace(vbCr & vbCr, vbCr)  ' \r\r = \r
 
     If Not String.IsNullOrEmpty(existing) Then
-      Me.worker.ReportProgress(2, New DeviceDataReceivedEventArgs(existing))
+      Me.worker.ReportProgress(DeviceEvents.DeviceDataRecieved, New DeviceDataReceivedEventArgs(existing))
 
       ' Add the data that was read to the end of the buffer
       CommandBuffer &= existing
@@ -498,7 +498,7 @@ Partial Public Class RoboRunDevice
       End If
 
       ' Report the progress
-      Me.worker.ReportProgress(5, New DeviceCommandEventArgs(sResp, sKey, sValue))
+      Me.worker.ReportProgress(DeviceEvents.DeviceCommand, New DeviceCommandEventArgs(sResp, sKey, sValue))
     Next
 
 
@@ -560,7 +560,7 @@ Partial Public Class RoboRunDevice
 
       serialDevice.Open()
     Catch ex As Exception
-      Me.worker.ReportProgress(3, New DeviceComCheckedEventArgs(portName, ComPortStatus.Closed, Err.Description))
+      Me.worker.ReportProgress(DeviceEvents.DeviceComChecked, New DeviceComCheckedEventArgs(portName, ComPortStatus.Closed, Err.Description))
       Return False
     End Try
 
@@ -584,7 +584,7 @@ Partial Public Class RoboRunDevice
             serialDevice.Close()
           Catch
           End Try
-          Me.worker.ReportProgress(3, New DeviceComCheckedEventArgs(portName, ComPortStatus.Closed, "Device not found."))
+          Me.worker.ReportProgress(DeviceEvents.DeviceComChecked, New DeviceComCheckedEventArgs(portName, ComPortStatus.Closed, "Device not found."))
           Return False
         End If
       End If
@@ -593,14 +593,14 @@ Partial Public Class RoboRunDevice
         serialDevice.Close()
       Catch
       End Try
-      Me.worker.ReportProgress(3, New DeviceComCheckedEventArgs(portName, ComPortStatus.Closed, Err.Description))
+      Me.worker.ReportProgress(DeviceEvents.DeviceComChecked, New DeviceComCheckedEventArgs(portName, ComPortStatus.Closed, Err.Description))
       Return False
     End Try
 
     ' CurrentPort is set only after the handshake passes. Failed ports have already been closed
     ' above.
     CurrentPort = serialDevice
-    Me.worker.ReportProgress(3, New DeviceComCheckedEventArgs(portName, ComPortStatus.Open, ""))
+    Me.worker.ReportProgress(DeviceEvents.DeviceComChecked, New DeviceComCheckedEventArgs(portName, ComPortStatus.Open, ""))
     Return True
   End Function
 
