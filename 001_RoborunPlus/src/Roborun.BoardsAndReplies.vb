@@ -42,8 +42,7 @@ Partial Public Class Roborun
         ' Unknown control board: the tree is loaded from an empty stream and controlBoardConfig
         ' stays the fresh TreeConfig created above.
         If ControlBoardType = DeviceHelper.UnknownBoard Then
-            Dim s As String = ""
-            Dim ms As New MemoryStream(System.Text.UTF8Encoding.UTF8.GetBytes(s))
+            Dim ms As New MemoryStream(System.Text.UTF8Encoding.UTF8.GetBytes(""))
             LoadTree(treeControlBoard, ms)
             Exit Sub
         End If
@@ -97,8 +96,7 @@ Partial Public Class Roborun
             EnableSlider2(False, -1000, 1000)
             EnableSlider3(False, -1000, 1000)
             sdCardTabEnabled = False
-            Dim s As String = ""
-            Dim ms As New MemoryStream(System.Text.UTF8Encoding.UTF8.GetBytes(s))
+            Dim ms As New MemoryStream(System.Text.UTF8Encoding.UTF8.GetBytes(""))
             LoadTree(treePowerBoard, ms)
         Else
             rightTreeListener = New TreeCommandListener

@@ -62,8 +62,7 @@ Partial Public Class Roborun
             ' unparsed reply leaves the previous display unchanged.
             If Args.Count > 0 Then
                 If Args(0).HasValue Then
-                    Dim din As Integer = Args(0).Value
-                    lstDigitalInputs.Value = din
+                    lstDigitalInputs.Value = Args(0).Value
                 End If
             End If
         End If
@@ -71,8 +70,7 @@ Partial Public Class Roborun
             Args = TreeHelper.SplitIntegerArgs(device.PopLastCommandAndClear("DO"), sig)
             If Args.Count > 0 Then
                 If Args(0).HasValue Then
-                    Dim dOut As Integer = Args(0).Value
-                    lstDigitalOutputs.Value = dOut
+                    lstDigitalOutputs.Value = Args(0).Value
                 End If
             End If
         End If
@@ -80,8 +78,7 @@ Partial Public Class Roborun
             Args = TreeHelper.SplitIntegerArgs(device.PopLastCommandAndClear("FS"), sig)
             If Args.Count > 0 Then
                 If Args(0).HasValue Then
-                    Dim flagsStatus As Integer = Args(0).Value
-                    lstStatus.Value = flagsStatus
+                    lstStatus.Value = Args(0).Value
                 End If
             End If
         End If
@@ -90,8 +87,7 @@ Partial Public Class Roborun
             Args = TreeHelper.SplitIntegerArgs(device.PopLastCommandAndClear("FF"), sig)
             If Args.Count > 0 Then
                 If Args(0).HasValue Then
-                    Dim flagsFault As Integer = Args(0).Value
-                    lstFault.Value = flagsFault
+                    lstFault.Value = Args(0).Value
                 End If
             End If
         End If

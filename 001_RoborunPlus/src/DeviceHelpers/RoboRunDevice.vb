@@ -344,8 +344,7 @@ Partial Public Class RoboRunDevice
     ' Loop forever, waiting for a device to be plugged in
     While Not Me.worker.CancellationPending
       ' If we've cancelled <worker.CancellationPending is true>, we exit now.
-      Dim returnVal As Boolean = CheckAllPorts()
-      If Not returnVal Then
+      If Not CheckAllPorts() Then
         Exit Sub
       End If
 
