@@ -137,10 +137,8 @@ Partial Public Class LedView
         Dim ledRedImage As Bitmap = My.Resources.LedResources.Red
         Dim ledBlackImage As Bitmap = My.Resources.LedResources.Black
 
-        ' Despite the names, top holds the horizontal position and left the vertical one. They are
-        ' passed to the rectangles as x and y.
-        Dim top As Integer = MyBase.Padding.Left
-        Dim left As Integer = MyBase.Padding.Top
+        Dim left As Integer = MyBase.Padding.Left
+        Dim top As Integer = MyBase.Padding.Top
         Dim avialableWidth As Integer = Me.Width - MyBase.Padding.Horizontal
         Dim imageSize As Integer = ledRedImage.Height
         ' LEDs per row: with width 210, no padding and LedWidth 67, that is Floor(3.13) = 3. A
@@ -165,15 +163,15 @@ Partial Public Class LedView
                 caption = Me.LedCaptions(i - 1)
             End If
 
-            g.DrawImage(img, New Rectangle(top, left, imageSize, imageSize))
-            g.DrawString(caption, Me.Font, brush, New Rectangle(top + imageSize + 2, left, Me.LedWidth - imageSize - 2, imageSize), stringFormat)
+            g.DrawImage(img, New Rectangle(left, top, imageSize, imageSize))
+            g.DrawString(caption, Me.Font, brush, New Rectangle(left + imageSize + 2, top, Me.LedWidth - imageSize - 2, imageSize), stringFormat)
 
-            top += Me.LedWidth
+            left += Me.LedWidth
             ' Wrap after imageCount LEDs. Each row is the image height plus VerticalSpacing lower,
             ' for example 16 + 5 = 21 px.
             If i Mod imageCount = 0 Then
-                top = MyBase.Padding.Left
-                left += imageSize + Me.VerticalSpacing
+                left = MyBase.Padding.Left
+                top += imageSize + Me.VerticalSpacing
             End If
         Next
         brush.Dispose()

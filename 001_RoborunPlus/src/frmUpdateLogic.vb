@@ -193,7 +193,7 @@ Public Class frmUpdateLogic
 
     Private WithEvents myProcess As New Process()
 
-    Private Sub bkgwUpdateFirmware_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles worker.DoWork
+    Private Sub worker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles worker.DoWork
         Me.IsRunning = True
         ReportLog(0, "Starting " + utilityPath + " " + utilityArgs + vbCrLf)
 
@@ -241,7 +241,7 @@ Public Class frmUpdateLogic
         End If
     End Sub
 
-    Private Sub bkgwUpdateFirmware_ProgressChanged(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles worker.ProgressChanged
+    Private Sub worker_ProgressChanged(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles worker.ProgressChanged
         If (TypeOf e.UserState Is String) Then
             Me.UpdateToLog(e.UserState.ToString())
         End If
@@ -251,7 +251,7 @@ Public Class frmUpdateLogic
     ''' Runs on the UI thread after every run, whether it succeeded, failed or was cancelled. An
     ''' exception thrown in DoWork arrives here as e.Error.
     ''' </summary>
-    Private Sub bkgwUpdateFirmware_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles worker.RunWorkerCompleted
+    Private Sub worker_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles worker.RunWorkerCompleted
         Me.EnableControls(True)
         If e.Cancelled Then
             MsgBox("Logic update was canceled.")
