@@ -4,7 +4,7 @@ Imports System.Threading
 Imports RoborunPlus.DeviceHelpers
 
 ''' <summary>
-''' Firmware update over the COM port (job R22). The main form sets RoborunForm and shows it as a
+''' Firmware update over the COM port. The main form sets RoborunForm and shows it as a
 ''' dialog while the device is disconnected. A command on the port restarts the controller into its
 ''' loader, and the file is sent to the loader with XMODEM through WSC32 (wsc32.vb) and XYM32 (xym32.vb).
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Rules the start path (R1) and the Run tab rest on: an unknown board leaves empty menu trees
+''' Rules the start path and the Run tab rest on: an unknown board leaves empty menu trees
 ''' without a TreeConfig, replies split into integers keep their positions, and the chart feeder
 ''' claims only the replies to its own repeating query.
 ''' </summary>

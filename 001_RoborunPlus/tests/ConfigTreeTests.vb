@@ -6,7 +6,7 @@ Imports RoborunPlus.TreeHelpers.Controls
 Imports Xunit
 
 ''' <summary>
-''' The configuration menus (R3, R4) and their values (R5-R7): the shipped tree files give the
+''' The configuration menus and their values: the shipped tree files give the
 ''' board configuration that the main form reads and a node editor for each value; the trees' read
 ''' and write commands, the replies that fill them, and the profile saved to disk.
 ''' </summary>
@@ -104,7 +104,7 @@ End Class
 
 ''' <summary>
 ''' The configuration tab through the main window against the simulated controller on
-''' /dev/ttyUSB90: a locked controller (R5, R9), I/O names (R10) and the range capture (R12). The
+''' /dev/ttyUSB90: a locked controller, I/O names and the range capture. The
 ''' window's dialogs are answered as a user would: "read configuration?" No, the unlock key from
 ''' the queue, and Yes to the lock removal.
 ''' </summary>

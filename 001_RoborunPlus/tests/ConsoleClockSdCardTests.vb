@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' R20, R21, R25, R32: the Console tab, the controller clock, script update from a .hex file and
+''' The Console tab, the controller clock, script update from a .hex file and
 ''' the SD Card tab, used through the main window against the simulated controller on /dev/ttyUSB90.
 ''' The window's own dialogs are answered as a user would: "read configuration?" No, delete and
 ''' erase Yes, and the open-file dialog gets the .hex file's path.

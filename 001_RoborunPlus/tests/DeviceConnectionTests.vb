@@ -1,5 +1,5 @@
 ''' <summary>
-''' R2: RoboRunDevice finds the controller on its own (port scan, ENQ/ACK), parses its replies,
+''' RoboRunDevice finds the controller on its own (port scan, ENQ/ACK), parses its replies,
 ''' notices when it goes away and reconnects. Runs against the simulated controller in
 ''' stubs/SerialController, started here on /dev/ttyUSB90 (root); the project's run settings preload
 ''' its ptyshim.so into the test host, so SerialPort can open the pseudo-terminal.

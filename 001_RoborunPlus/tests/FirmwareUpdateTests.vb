@@ -1,5 +1,5 @@
 ''' <summary>
-''' R22 and R24: the firmware update over the COM port (frmUpdateFirmware with the WSC32/XYM32
+''' The firmware update over the COM port (frmUpdateFirmware with the WSC32/XYM32
 ''' stand-ins) against the simulated controller on /dev/ttyUSB90, and the logic update's utility run
 ''' (frmUpdateLogic with stubs/LogicUtility). Both forms ask before they start; the tests answer.
 ''' </summary>

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports RoborunPlus
 
 ''' <summary>
-''' R18: the joystick's position to slider value rule of frmJoystickConfig (scale, inversion, centre).
+''' The joystick's position to slider value rule of frmJoystickConfig (scale, inversion, centre).
 ''' </summary>
 Public Class JoystickRuleTests
     <Xunit.Fact>
@@ -30,7 +30,7 @@ Public Class JoystickRuleTests
 End Class
 
 ''' <summary>
-''' R18 and R19 through the main window against the simulated controller on /dev/ttyUSB90: the
+''' The joystick and the calibration through the main window against the simulated controller on /dev/ttyUSB90: the
 ''' joystick drives sliders 1 and 2 and their !M command, and the hidden calibration dialog (five
 ''' clicks on the logo) calibrates the analog inputs and amps 1. Dialogs are answered as a user
 ''' would: "read configuration?" No, "save the amps calibration?" Yes.

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports RoborunPlus.TreeDesigner.UserControls
 
 ''' <summary>
-''' R13-R17: the Run tab of the main window against the simulated controller on /dev/ttyUSB90
+''' The Run tab of the main window against the simulated controller on /dev/ttyUSB90
 ''' (RCB200:PWR2460, two motor channels). What the window sends is seen in the controller's echo.
 ''' </summary>
 <Xunit.Collection("Serial port")>

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' R26, R28-R30: the Scripting tab against the simulated controller (started with -v, so its output shows
+''' The Scripting tab against the simulated controller (started with -v, so its output shows
 ''' the lines it received and the scripts it stored): the controller's constants, download to a node
 ''' and a refused download,
 ''' inspecting the running script's variables, run / pause / restart. Modal boxes the program shows

@@ -3,7 +3,7 @@
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' R1: the main window is created and loaded as the application starts it (the joystick driver
+''' The main window is created and loaded as the application starts it (the joystick driver
 ''' check, then Roborun), shows its four tabs with no controller attached, and the tab chosen
 ''' when it closes is the one shown at the next start (SaveSettings -> user.config -> LoadSettings).
 ''' </summary>
