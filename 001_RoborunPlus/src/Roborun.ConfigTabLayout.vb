@@ -7,7 +7,7 @@ Imports System.Math
 Imports System.Drawing.Printing
 Imports System.ComponentModel
 
-Imports MicroBasicLibrary
+Imports Evrelio.MicroBasic
 
 Imports LidorSystems.IntegralUI
 Imports LidorSystems.IntegralUI.Lists
