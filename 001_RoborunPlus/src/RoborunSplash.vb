@@ -5,7 +5,7 @@ Public NotInheritable Class RoborunSplash
 
         Dim roborunVersionDate As New Date(2000, 1, 1)
         ' The build number counts days from 1 Jan 2000, so build 100 shows as 4/10/00.
-        Dim d2 As Date = roborunVersionDate.AddDays(My.Application.Info.Version.Build)
+        Dim compileDate As Date = roborunVersionDate.AddDays(My.Application.Info.Version.Build)
 
 
         'Application title
@@ -15,7 +15,7 @@ Public NotInheritable Class RoborunSplash
         Copyright.Text = My.Application.Info.Copyright
         ' This fills in the designer's "Rev {0}.{1}. {2}" template, which has no placeholders left
         ' after one run.
-        Version.Text = String.Format(Version.Text, My.Application.Info.Version.Major, My.Application.Info.Version.Minor, d2.ToString("M/d/yy"))
+        Version.Text = String.Format(Version.Text, My.Application.Info.Version.Major, My.Application.Info.Version.Minor, compileDate.ToString("M/d/yy"))
 
     End Sub
 
