@@ -15,8 +15,8 @@ using Xunit;
 namespace Lead.Tests
 {
     /// <summary>
-    /// L13-L17 (annotation tools, units and calibration, the measurement list, styles, editing
-    /// commands) through LeadManager, drawing with mouse input on the viewer of a 100 dpi image
+    /// Annotation tools, units and calibration, the measurement list, styles and editing
+    /// commands through LeadManager, drawing with mouse input on the viewer of a 100 dpi image
     /// in the example window.
     /// </summary>
     public class AnnotationTests : ExampleWindowTests

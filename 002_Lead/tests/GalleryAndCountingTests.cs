@@ -20,8 +20,8 @@ using Xunit;
 namespace Lead.Tests
 {
     /// <summary>
-    /// L3 (camera live view and stills), L18/L19 (galleries), L20 (object counting), L21 (video
-    /// codecs) and L22 (application environment), with the example window as the host.
+    /// Camera live view and stills, the galleries, object counting, video codecs and the
+    /// application environment, with the example window as the host.
     /// </summary>
     public class GalleryAndCountingTests : ExampleWindowTests
     {

@@ -16,8 +16,8 @@ using Xunit;
 namespace Lead.Tests
 {
     /// <summary>
-    /// L9 (flip/rotate with annotations), L10 (geometric commands), L11 (region, floater, crop) and
-    /// L12 (effects, contrast dialog, tint) through LeadManager and the example window's menus.
+    /// Flip/rotate with annotations, geometric commands, region, floater and crop, and effects,
+    /// the contrast dialog and tint through LeadManager and the example window's menus.
     /// </summary>
     public class ImageCommandTests : ExampleWindowTests
     {

@@ -40,8 +40,8 @@ namespace Lead.Tests
     }
 
     /// <summary>
-    /// L1 (open an image as a document, its facts), L8 (view modes) and L3 (live camera frames)
-    /// through LeadManager, with the example window as the host.
+    /// Opening an image as a document and its facts, view modes and live camera frames through
+    /// LeadManager, with the example window as the host.
     /// </summary>
     public class LeadManagerTests : ExampleWindowTests
     {

@@ -17,8 +17,8 @@ using Xunit;
 namespace Lead.Tests
 {
     /// <summary>
-    /// L4 (save with annotations and extra info), L5 (realize), L6 (e-mail) and L7 (print) through
-    /// LeadManager, with the example window as the host.
+    /// Saving with annotations and extra info, realize, e-mail and print through LeadManager, with
+    /// the example window as the host.
     /// </summary>
     public class SaveAndPrintTests : ExampleWindowTests
     {

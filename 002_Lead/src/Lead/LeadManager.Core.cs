@@ -402,7 +402,7 @@ namespace Lead
 
         #endregion
 
-        #region Save (L4)
+        #region Save
 
         /// <summary>
         /// Saves the active document into its own file in the given format, with its annotations
