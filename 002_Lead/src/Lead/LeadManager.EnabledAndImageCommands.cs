@@ -24,8 +24,8 @@ namespace Lead
       public bool? CheckEnabled(string name)
       {
          UI.AnnotationsControl annControl = this.ActiveAnnotationsControl;
-         bool retVal2 = false;
-         bool retVal1 = false;
+         bool isChecked = false;
+         bool enabled = false;
 
          // With no active annotations control, only Open and SaveFormat are enabled. Every other
          // name returns null.
@@ -37,201 +37,201 @@ namespace Lead
                #region "Main Menu"
                #region "File Menu"
                case "Open":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Save":
-                  retVal1 = (annControl.Automation.ImageDirty || annControl.Automation.ObjectsDirty);
+                  enabled = (annControl.Automation.ImageDirty || annControl.Automation.ObjectsDirty);
                   break;
 
                case "SaveAs":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "SaveFormat":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Print":
-                  retVal1 = (_printDocument != null);
+                  enabled = (_printDocument != null);
                   break;
 
                case "PrintPreview":
-                  retVal1 = (_printDocument != null);
+                  enabled = (_printDocument != null);
                   break;
 
                case "Undo":
-                  retVal1 = annControl.Automation.CanUndo;
+                  enabled = annControl.Automation.CanUndo;
                   break;
 
                case "Redo":
-                  retVal1 = annControl.Automation.CanRedo;
+                  enabled = annControl.Automation.CanRedo;
                   break;
 
                case "Paste":
-                  retVal1 = (annControl.Automation.CanPaste || annControl.Viewer.FloaterImage != null);
+                  enabled = (annControl.Automation.CanPaste || annControl.Viewer.FloaterImage != null);
                   break;
 
                case "PasteNewImage":
-                  retVal1 = (RasterClipboard.IsReady || annControl.Viewer.FloaterImage != null);
+                  enabled = (RasterClipboard.IsReady || annControl.Viewer.FloaterImage != null);
                   break;
 
                case "Cut":
-                  retVal1 = annControl.Automation.CanCopy;
+                  enabled = annControl.Automation.CanCopy;
                   break;
 
                case "Copy":
-                  retVal1 = (annControl.Automation.CanCopy || annControl.Viewer.FloaterImage != null);
+                  enabled = (annControl.Automation.CanCopy || annControl.Viewer.FloaterImage != null);
                   break;
 
                case "Delete":
-                  retVal1 = annControl.Automation.CanDelete;
+                  enabled = annControl.Automation.CanDelete;
                   break;
 
                case "SelectAll":
-                  retVal1 = annControl.Automation.CanSelectAll;
+                  enabled = annControl.Automation.CanSelectAll;
                   break;
 
                case "SelectNone":
-                  retVal1 = annControl.Automation.CanSelectNone;
+                  enabled = annControl.Automation.CanSelectNone;
                   break;
                #endregion // "File Menu"
 
                #region "View Menu"
                case "SizeModeFit":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Fit);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Fit);
                   break;
 
                case "SizeModeStretch":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Stretch);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Stretch);
                   break;
 
                case "SizeModeFitAlways":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.FitAlways);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.FitAlways);
                   break;
 
                case "SizeModeFitWidth":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.FitWidth);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.FitWidth);
                   break;
 
                case "SizeModeNormal":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Normal);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Normal);
                   break;
 
                case "Zoom":
                   // Zoom is enabled only in Normal size mode.
-                  retVal1 = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Normal);
+                  enabled = (annControl.Automation.Viewer.SizeMode == RasterPaintSizeMode.Normal);
                   break;
 
                case "InteractiveModeNone":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.InteractiveMode == RasterViewerInteractiveMode.None);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.InteractiveMode == RasterViewerInteractiveMode.None);
                   break;
 
                case "InteractiveModeMagnifyGlass":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.InteractiveMode == RasterViewerInteractiveMode.MagnifyGlass);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.InteractiveMode == RasterViewerInteractiveMode.MagnifyGlass);
                   break;
 
                case "InteractiveModePan":
-                  retVal1 = true;
-                  retVal2 = (annControl.Automation.Viewer.InteractiveMode == RasterViewerInteractiveMode.Pan);
+                  enabled = true;
+                  isChecked = (annControl.Automation.Viewer.InteractiveMode == RasterViewerInteractiveMode.Pan);
                   break;
 
                case "PaintProperties":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "UseDpi":
-                  retVal1 = true;
-                  retVal2 = annControl.Automation.Viewer.UseDpi;
+                  enabled = true;
+                  isChecked = annControl.Automation.Viewer.UseDpi;
                   break;
                #endregion // "View Menu"
 
                #region "Image Menu"
                case "Flip":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Rotate":
-                  retVal1 = true;
+                  enabled = true;
                   break;
                #endregion // "Image Menu"
 
                #region "Annotations Menu"
                case "UserModeDesign":
-                  retVal1 = true;
-                  retVal2 = (_automationManager.UserMode == AnnUserMode.Design);
+                  enabled = true;
+                  isChecked = (_automationManager.UserMode == AnnUserMode.Design);
                   break;
 
                case "UserModeRun":
-                  retVal1 = true;
-                  retVal2 = (_automationManager.UserMode == AnnUserMode.Run);
+                  enabled = true;
+                  isChecked = (_automationManager.UserMode == AnnUserMode.Run);
                   break;
 
                case "Realize":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "BringToFront":
-                  retVal1 = annControl.Automation.CanBringToFront;
+                  enabled = annControl.Automation.CanBringToFront;
                   break;
 
                case "SendToBack":
-                  retVal1 = annControl.Automation.CanSendToBack;
+                  enabled = annControl.Automation.CanSendToBack;
                   break;
 
                case "BringToFirst":
-                  retVal1 = annControl.Automation.CanBringToFirst;
+                  enabled = annControl.Automation.CanBringToFirst;
                   break;
 
                case "SendToLast":
-                  retVal1 = annControl.Automation.CanSendToLast;
+                  enabled = annControl.Automation.CanSendToLast;
                   break;
 
                case "FlipAnn":
                   // Flipping annotations and the properties dialog are available only in Design
                   // mode, whatever the automation reports.
-                  retVal1 = ((_automationManager.UserMode == AnnUserMode.Design) ? annControl.Automation.CanFlip : false);
+                  enabled = ((_automationManager.UserMode == AnnUserMode.Design) ? annControl.Automation.CanFlip : false);
                   break;
 
                case "Group":
-                  retVal1 = annControl.Automation.CanGroup;
+                  enabled = annControl.Automation.CanGroup;
                   break;
 
                case "Ungroup":
-                  retVal1 = annControl.Automation.CanUngroup;
+                  enabled = annControl.Automation.CanUngroup;
                   break;
 
                case "Lock":
-                  retVal1 = annControl.Automation.CanLock;
+                  enabled = annControl.Automation.CanLock;
                   break;
 
                case "Unlock":
-                  retVal1 = annControl.Automation.CanUnlock;
+                  enabled = annControl.Automation.CanUnlock;
                   break;
 
                case "ResetRotatePoints":
-                  retVal1 = annControl.Automation.CanResetRotatePoints;
+                  enabled = annControl.Automation.CanResetRotatePoints;
                   break;
 
                case "RotateMode":
-                  retVal1 = true;
-                  retVal2 = annControl.Automation.Rotate;
+                  enabled = true;
+                  isChecked = annControl.Automation.Rotate;
                   break;
 
                case "AntiAlias":
-                  retVal1 = true;
-                  retVal2 = AntiAlias;
+                  enabled = true;
+                  isChecked = AntiAlias;
                   break;
 
                case "Properties":
-                  retVal1 = ((_automationManager.UserMode == AnnUserMode.Design) ? annControl.Automation.CanShowObjectPropertiesDialog : false);
+                  enabled = ((_automationManager.UserMode == AnnUserMode.Design) ? annControl.Automation.CanShowObjectPropertiesDialog : false);
                   break;
                #endregion // "Annotations Menu"
 
@@ -239,36 +239,36 @@ namespace Lead
                // Enabled when the image has a region or when a floater exists and is visible. This
                // matches the two cases that CombineFloater handles.
                case "RegionNone":
-                  retVal1 = (annControl.Viewer.Image.HasRegion || (annControl.Viewer.FloaterImage != null ? annControl.Viewer.FloaterVisible : false));
+                  enabled = (annControl.Viewer.Image.HasRegion || (annControl.Viewer.FloaterImage != null ? annControl.Viewer.FloaterVisible : false));
                   break;
 
                case "RegionRectangle":
-                  retVal1 = true;
-                  retVal2 = ((annControl.Viewer.InteractiveMode == RasterViewerInteractiveMode.RegionCreate) ? (annControl.Viewer.InteractiveRegionType == RasterViewerInteractiveRegionType.Rectangle) : false);
+                  enabled = true;
+                  isChecked = ((annControl.Viewer.InteractiveMode == RasterViewerInteractiveMode.RegionCreate) ? (annControl.Viewer.InteractiveRegionType == RasterViewerInteractiveRegionType.Rectangle) : false);
                   break;
 
                case "RegionEllipse":
-                  retVal1 = true;
-                  retVal2 = ((annControl.Viewer.InteractiveMode == RasterViewerInteractiveMode.RegionCreate) ? (annControl.Viewer.InteractiveRegionType == RasterViewerInteractiveRegionType.Ellipse) : false);
+                  enabled = true;
+                  isChecked = ((annControl.Viewer.InteractiveMode == RasterViewerInteractiveMode.RegionCreate) ? (annControl.Viewer.InteractiveRegionType == RasterViewerInteractiveRegionType.Ellipse) : false);
                   break;
 
                case "RegionFreehand":
-                  retVal1 = true;
-                  retVal2 = ((annControl.Viewer.InteractiveMode == RasterViewerInteractiveMode.RegionCreate) ? (annControl.Viewer.InteractiveRegionType == RasterViewerInteractiveRegionType.Freehand) : false);
+                  enabled = true;
+                  isChecked = ((annControl.Viewer.InteractiveMode == RasterViewerInteractiveMode.RegionCreate) ? (annControl.Viewer.InteractiveRegionType == RasterViewerInteractiveRegionType.Freehand) : false);
                   break;
 
                case "RegionCancel":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Resize":
-                  retVal1 = true;
+                  enabled = true;
                   break;
                #endregion // "Tools Menu"
 
                #region "PageMenu"
                case "Info":
-                  retVal1 = true;
+                  enabled = true;
                   break;
                #endregion // "PageMenu"
                #endregion // "Main Menu"
@@ -276,131 +276,131 @@ namespace Lead
                #region "Sidebar"
                #region "Effects"
                case "MotionBlur":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "AntiAliasE":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Average":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Sharpen":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "UnsharpMask":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "AutoBinarize":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Invert":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "GrayScale":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "IntensityDetect":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Solarize":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Posterize":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Brightness":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Contrast":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Hue":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "AddNoise":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Saturation":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Gamma":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "BalanceColors":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Halftone":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "ColorResolution":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "GrayScaleFactor":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Equalize":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "StretchIntensity":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "HistogramContrast":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "NoiseMedian":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "NoiseMax":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "NoiseMin":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Fill":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "UniqueColors":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "SwapColors":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Crop":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "RemapIntensity":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                #endregion //"Effects"
@@ -412,106 +412,106 @@ namespace Lead
                // directly, with negative values for built-in objects and 1000 and up for the
                // others, so each case must use a unique id.
                case "CurrentObjectSelect":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -1);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -1);
                   break;
 
                case "CurrentObjectPointer":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -9);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -9);
                   break;
 
                case "CurrentObjectLine":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -2);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -2);
                   break;
 
                case "CurrentObjectClosedCurve":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -8);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -8);
                   break;
 
                case "CurrentObjectCurve":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -7);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -7);
                   break;
 
                case "CurrentObjectPolyline":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -5);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -5);
                   break;
 
                case "CurrentObjectRectangle":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -3);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -3);
                   break;
 
                case "CurrentObjectTextPointer":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -14);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -14);
                   break;
 
                case "CurrentObjectText":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -12);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -12);
                   break;
 
                case "CurrentObjectEllipse":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == 1004);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == 1004);
                   break;
 
                case "CurrentObjectPolygon":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -6);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -6);
                   break;
 
                case "CurrentObjectFreehand":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -10);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -10);
                   break;
 
                case "CurrentObjectProtractor":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -24);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -24);
                   break;
 
                case "CurrentObjectRuler":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -22);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -22);
                   break;
                case "CurrentObjectPolyRuler":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == -23);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == -23);
                   break;
 
                case "CurrentObjectP3Circle":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == 1000);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == 1000);
                   break;
 
                case "CurrentObjectTwoP3Circle":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == 1001);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == 1001);
                   break;
 
                case "CurrentObjectPointLine":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == 1002);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == 1002);
                   break;
 
                case "CurrentObjectTwoLine":
-                  retVal1 = (_automationManager.UserMode == AnnUserMode.Design);
-                  retVal2 = (_automationManager.CurrentObjectId == 1003);
+                  enabled = (_automationManager.UserMode == AnnUserMode.Design);
+                  isChecked = (_automationManager.CurrentObjectId == 1003);
                   break;
                #endregion
                #region "Font"
                case "FontFamily":
-                  retVal1 = (obj != null);
+                  enabled = (obj != null);
                   break;
 
                case "FontSize":
-                  retVal1 = (obj != null);
+                  enabled = (obj != null);
                   break;
 
                // Bold is enabled only when the font family has a Regular style. Italic, underline
@@ -524,18 +524,18 @@ namespace Lead
                      if (((AnnDrawable)obj).SupportsFont)
                      {
                         System.Drawing.FontFamily fontfamily = new System.Drawing.FontFamily(((AnnDrawable)obj).Font.FamilyName);
-                        retVal1 = fontfamily.IsStyleAvailable(System.Drawing.FontStyle.Regular);
+                        enabled = fontfamily.IsStyleAvailable(System.Drawing.FontStyle.Regular);
                         AnnFont sfont = ((AnnDrawable)obj).Font;
-                        retVal2 = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Bold) == System.Drawing.FontStyle.Bold);
+                        isChecked = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Bold) == System.Drawing.FontStyle.Bold);
                      }
                      else
                      {
                         try
                         {
                            System.Drawing.FontFamily fontfamily = new System.Drawing.FontFamily(obj.NameFont.FamilyName);
-                           retVal1 = fontfamily.IsStyleAvailable(System.Drawing.FontStyle.Regular);
+                           enabled = fontfamily.IsStyleAvailable(System.Drawing.FontStyle.Regular);
                            AnnFont sfont = obj.NameFont;
-                           retVal2 = ((obj.NameFont.Style & System.Drawing.FontStyle.Bold) == System.Drawing.FontStyle.Bold);
+                           isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Bold) == System.Drawing.FontStyle.Bold);
                         }
                         catch (System.Exception exp)
                         {
@@ -550,17 +550,17 @@ namespace Lead
                   {
                      if (((AnnDrawable)obj).SupportsFont)
                      {
-                        retVal1 = true;
+                        enabled = true;
                         AnnFont sfont = ((AnnDrawable)obj).Font;
-                        retVal2 = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Italic) == System.Drawing.FontStyle.Italic);
+                        isChecked = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Italic) == System.Drawing.FontStyle.Italic);
                      }
                      else
                      {
                         try
                         {
-                           retVal1 = true;
+                           enabled = true;
                            AnnFont sfont = obj.NameFont;
-                           retVal2 = ((obj.NameFont.Style & System.Drawing.FontStyle.Italic) == System.Drawing.FontStyle.Italic);
+                           isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Italic) == System.Drawing.FontStyle.Italic);
                         }
                         catch (System.Exception exp)
                         {
@@ -575,17 +575,17 @@ namespace Lead
                   {
                      if (((AnnDrawable)obj).SupportsFont)
                      {
-                        retVal1 = true;
+                        enabled = true;
                         AnnFont sfont = ((AnnDrawable)obj).Font;
-                        retVal2 = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Underline) == System.Drawing.FontStyle.Underline);
+                        isChecked = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Underline) == System.Drawing.FontStyle.Underline);
                      }
                      else
                      {
                         try
                         {
-                           retVal1 = true;
+                           enabled = true;
                            AnnFont sfont = obj.NameFont;
-                           retVal2 = ((obj.NameFont.Style & System.Drawing.FontStyle.Underline) == System.Drawing.FontStyle.Underline);
+                           isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Underline) == System.Drawing.FontStyle.Underline);
                         }
                         catch (System.Exception exp)
                         {
@@ -600,17 +600,17 @@ namespace Lead
                   {
                      if (((AnnDrawable)obj).SupportsFont)
                      {
-                        retVal1 = true;
+                        enabled = true;
                         AnnFont sfont = ((AnnDrawable)obj).Font;
-                        retVal2 = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Strikeout) == System.Drawing.FontStyle.Strikeout);
+                        isChecked = ((((AnnDrawable)obj).Font.Style & System.Drawing.FontStyle.Strikeout) == System.Drawing.FontStyle.Strikeout);
                      }
                      else
                      {
                         try
                         {
-                           retVal1 = true;
+                           enabled = true;
                            AnnFont sfont = obj.NameFont;
-                           retVal2 = ((obj.NameFont.Style & System.Drawing.FontStyle.Strikeout) == System.Drawing.FontStyle.Strikeout);
+                           isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Strikeout) == System.Drawing.FontStyle.Strikeout);
                         }
                         catch (System.Exception exp)
                         {
@@ -622,27 +622,27 @@ namespace Lead
                #endregion
                #region "Misc more"
                case "Send":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "TextColor":
-                  retVal1 = (obj != null ? ((AnnDrawable)obj).SupportsFont : false);
+                  enabled = (obj != null ? ((AnnDrawable)obj).SupportsFont : false);
                   break;
 
                case "FillColor":
-                  retVal1 = (obj != null ? ((AnnDrawable)obj).SupportsBrush : false);
+                  enabled = (obj != null ? ((AnnDrawable)obj).SupportsBrush : false);
                   break;
 
                case "LineColor":
-                  retVal1 = (obj != null ? ((AnnDrawable)obj).SupportsPen : false);
+                  enabled = (obj != null ? ((AnnDrawable)obj).SupportsPen : false);
                   break;
 
                case "Unit":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "Decimals":
-                  retVal1 = true;
+                  enabled = true;
                   break;
                #endregion
                #endregion
@@ -654,25 +654,25 @@ namespace Lead
             switch (name)
             {
                case "Open":
-                  retVal1 = true;
+                  enabled = true;
                   break;
 
                case "SaveFormat":
-                  retVal1 = true;
+                  enabled = true;
                   break;
                default:
                   break;
             }
          }
          // Folds the two flags into a tri-state result. null means disabled, false means enabled
-         // but not checked, and true means checked. retVal2 wins over retVal1, so a checked item
-         // comes back true even if retVal1 was false.
-         bool? retVal3 = new bool?();
-         if (retVal1)
-            retVal3 = new bool?(false);
-         if (retVal2)
-            retVal3 = new bool?(true);
-         return retVal3;
+         // but not checked, and true means checked. isChecked wins over enabled, so a checked item
+         // comes back true even if enabled was false.
+         bool? state = new bool?();
+         if (enabled)
+            state = new bool?(false);
+         if (isChecked)
+            state = new bool?(true);
+         return state;
       }
 	  
 	  	///////////////////////////Region/////////////////
