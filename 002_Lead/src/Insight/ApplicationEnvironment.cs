@@ -124,7 +124,7 @@ namespace Insight
                 workPath = workPath + Path.DirectorySeparatorChar;
             // CreateDirectory also creates any missing parent folders, and a trailing separator is
             // accepted.
-            if (false == Directory.Exists(workPath))
+            if (!Directory.Exists(workPath))
                 Directory.CreateDirectory(workPath);
             return workPath;
         }

@@ -94,7 +94,7 @@ namespace Insight
                 }
             }
 
-            return (hr != 0 ? false : true);
+            return (hr == 0);
         }
         #endregion
 
@@ -196,7 +196,7 @@ namespace Insight
             {
                 // Stores the result of the previous pass, so the final zero-handler query is never
                 // added to the list. index has already moved one past the index that was queried.
-                if (bResult == true)
+                if (bResult)
                 {
                     // hr holds the handler code from the out parameter, not a status code.
                     mlist.fccHandler = hr;

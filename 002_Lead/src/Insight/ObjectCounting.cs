@@ -181,7 +181,7 @@ namespace Insight
 
             Color colorMark = blobData.colorMark;
             // Transparent means stamp only, with no painting into img24.
-            bool paintBlob = (colorMark != Color.Transparent ? true : false);
+            bool paintBlob = (colorMark != Color.Transparent);
             bool calcCenterMoments = blobData.calculateMoments;
 
             Byte track = blobData.trackPixValue;
@@ -490,7 +490,7 @@ namespace Insight
             int refThrRed = -1, refThrGreen = -1, refThrBlue = -1;
             bool aboveRed = false, aboveGreen = false, aboveBlue = false;
 
-            if (thrSetting.isColor == false)
+            if (!thrSetting.isColor)
             {
                 refThrMono = 3 * thrSetting.thrMono;
             }
@@ -525,9 +525,9 @@ namespace Insight
                         filled = true;
                     }
                     // else,  if it's a color thresholding ....
-                    if (((red <= refThrRed && aboveRed == false) || (red >= refThrRed && aboveRed == true))
-                        && ((green <= refThrGreen && aboveGreen == false) || (green >= refThrGreen && aboveGreen == true))
-                        && (((blue <= refThrBlue) && aboveBlue == false) || ((blue >= refThrBlue) && aboveBlue == true)))
+                    if (((red <= refThrRed && !aboveRed) || (red >= refThrRed && aboveRed))
+                        && ((green <= refThrGreen && !aboveGreen) || (green >= refThrGreen && aboveGreen))
+                        && (((blue <= refThrBlue) && !aboveBlue) || ((blue >= refThrBlue) && aboveBlue)))
                     {
                         filled = true;
                     }
@@ -601,14 +601,14 @@ namespace Insight
 
             bool block;
 
-            block = (val >= min && val <= max) ? true : false;
+            block = (val >= min && val <= max);
 
             if (min > max)
             {
                 // With min greater than max the test becomes an exclusion band: values at or below
                 // max, or at or above min, pass. For min 50 and max 10, 5 and 60 pass while 30 is
                 // rejected. Bounds are inclusive in both forms.
-                block = (val >= min || val <= max) ? true : false;
+                block = (val >= min || val <= max);
             }
             return block;
         }
@@ -671,7 +671,7 @@ namespace Insight
 
             int img8Sz = width * height;
             byte[] img8 = new byte[img8Sz];
-            if (countData.unSupervisedThresholding == true)
+            if (countData.unSupervisedThresholding)
             {
                 ColorResolutionCommand colorCommand = new ColorResolutionCommand(ColorResolutionCommandMode.InPlace, 1, RasterByteOrder.Rgb, RasterDitheringMethod.None, ColorResolutionCommandPaletteFlags.Optimized, null);
                 colorCommand.Run(tempImage);
@@ -683,7 +683,7 @@ namespace Insight
                 // 0 to 1 and any other value to 0.
                 tempImage.GetRowColumn(0, 0, img8, 0, img8Sz);
 
-                if (countData.objectIsDarkerThanBackground == true)
+                if (countData.objectIsDarkerThanBackground)
                 {
                     Invert8(img8, width, height);
                 }
@@ -699,7 +699,7 @@ namespace Insight
             }
             int blobsCnt = 0;
 
-            if ((countData.morphology == true))
+            if (countData.morphology)
             {
                 showProgress(1, localizedString1("cnt_Morphing"), eProgressItemType.Marquee);
 
@@ -746,7 +746,7 @@ namespace Insight
             UInt64 minSz = (UInt64)(awarp((float)countData.minimumAreaPctUnWarped) * width * height) / 100;
 
             UInt64 maxSz = (UInt64)(awarp((float)countData.maximumAreaPctUnWarped) * width * height) / 100;
-            if (countData.discardBySize == false)
+            if (!countData.discardBySize)
             {
                 minSz = 0;
                 maxSz = UInt64.MaxValue;
@@ -755,7 +755,7 @@ namespace Insight
             UInt64 minM1, maxM1;
             minM1 = countData.minimumM1;
             maxM1 = countData.maximumM1;
-            if (countData.discardByM1 == false)
+            if (!countData.discardByM1)
             {
                 minM1 = 0;
                 maxM1 = UInt64.MaxValue;
@@ -792,12 +792,12 @@ namespace Insight
                         // The border flag rejects a blob only when discardBorderTouchingObjects is
                         // set; otherwise it is cleared, also in the stored copy.
                         blobData.touchBorder &= countData.discardBorderTouchingObjects;
-                        takeIt &= (blobData.touchBorder == false);
+                        takeIt &= !blobData.touchBorder;
 
 
                         // M1 is computed only for blobs that passed the size and border tests. A
                         // rejected blob keeps the M1 of an earlier one, but it is not stored.
-                        if (takeIt == true)
+                        if (takeIt)
                         {
                             processBlobM1(img8, width, height, w, h, ref blobData);
 
@@ -809,7 +809,7 @@ namespace Insight
                             takeIt &= checkAgainstLimits(blobData.M1, minM1, maxM1);
                         }
 
-                        if (takeIt == true)
+                        if (takeIt)
                         {
                             blobsCnt++;
 
@@ -820,7 +820,7 @@ namespace Insight
                             // affects only the painting pass, not the stored entry.
                             blobs.Add(blobData);
                             blobData.colorMark = Color.Transparent;
-                            if (countData.randomObjectColor == true)
+                            if (countData.randomObjectColor)
                             {
                                 // Next's upper bound is exclusive, so each channel lies in
                                 // 64..254, keeping random colours away from black.
@@ -828,7 +828,7 @@ namespace Insight
 
                             }
                             // When both colour options are set, SteelBlue wins.
-                            if (countData.oneObjectColor == true)
+                            if (countData.oneObjectColor)
                             {
                                 blobData.colorMark = Color.SteelBlue;
                             }
@@ -838,7 +838,7 @@ namespace Insight
                             // Rejected blobs are painted LightPink when any colouring is on. With
                             // Transparent, the last pass only re-stamps without painting.
                             blobData.colorMark = Color.Transparent;
-                            if ((countData.randomObjectColor == true) || (countData.oneObjectColor == true))
+                            if (countData.randomObjectColor || countData.oneObjectColor)
                             {
                                 blobData.colorMark = Color.LightPink;
 
@@ -856,7 +856,7 @@ namespace Insight
 
             dispText = localizedString1("cnt_ObjectCount") + " : " + blobsCnt.ToString(); ;
 
-            if (countData.createNewImage == true)
+            if (countData.createNewImage)
             {
                 dispHeader = localizedString1("cnt_ObjectCount");
 
@@ -915,7 +915,7 @@ namespace Insight
                 // row index: a centre in row 10 of a 480-row image gives 470.
                 yC = (actImage.ViewPerspective == RasterViewPerspective.BottomLeft) ? height - (int)curBlob.yc : (int)curBlob.yc;
                 blobStrId = "#" + blobIdx.ToString();
-                if (countData.showExtraInfo == true)
+                if (countData.showExtraInfo)
                 {
                     // Area as a percentage of the whole image; 19200 pixels of 307200 prints as
                     // 6.25%.
@@ -1020,7 +1020,7 @@ namespace Insight
         {
 
             cnt = new TCounting();
-            if (File.Exists(fileName) == false)
+            if (!File.Exists(fileName))
             {
                 return false;
             }
@@ -1029,7 +1029,7 @@ namespace Insight
             {
 
                 XmlSerializer cRestore = new XmlSerializer(typeof(TCounting));
-                if (File.Exists(fileName) == true)
+                if (File.Exists(fileName))
                 {
                     using (TextReader reader = new StreamReader(fileName))
                     {

@@ -173,7 +173,7 @@ namespace Insight
          }
          // With refresh, the current folder is reloaded from scratch at the new size. The
          // thumbnail-size menu stays disabled until FinishedLoadingThumbnails.
-         if (refresh == true)
+         if (refresh)
          {
             // remove all of the existing thumbs before loading new ones
             buttonItemThumbSize.Enabled = false;
@@ -483,7 +483,7 @@ namespace Insight
          balloonInfo.SetCaption("");
          balloonInfo.SetText("");
 
-         if(filesystemwatch == true)
+         if(filesystemwatch)
          {
             this.fileSystemWatcher = new FileSystemWatcher();
             ((System.ComponentModel.ISupportInitialize)(this.fileSystemWatcher)).BeginInit();

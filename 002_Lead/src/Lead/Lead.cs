@@ -731,7 +731,7 @@ namespace Lead
             AnnotationsControl tab = ActiveAnnotationsControl;
             // Records whether a region or a visible floater existed before cropping. The crop acts
             // on one of them only: the region takes precedence.
-            bool isImageModified = ((tab.Viewer.Image.HasRegion) ? true : false) || (((tab.Viewer.FloaterImage != null) && tab.Viewer.FloaterVisible) ? true : false);
+            bool isImageModified = tab.Viewer.Image.HasRegion || ((tab.Viewer.FloaterImage != null) && tab.Viewer.FloaterVisible);
             if (tab.Viewer.Image.HasRegion)
             {
                 // The image is cut to the region's bounds, and the region is dropped with the rest.

@@ -622,7 +622,7 @@ namespace Lead
                 var encObj = ((AnnEncryptObject)obj);
                 if (encObj != null)
                 {
-                    if (encObj.Encryptor == false)
+                    if (!encObj.Encryptor)
                     {
                         result = true;
                     }

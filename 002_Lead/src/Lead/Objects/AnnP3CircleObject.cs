@@ -402,27 +402,27 @@ namespace Lead.Objects
 
             // The first accepted order wins. Later orders are tried only when a line in an earlier
             // order is horizontal or vertical.
-            if (IsPerpendicular(pt1, pt2, pt3) == false)
+            if (!IsPerpendicular(pt1, pt2, pt3))
             {
                 newRect = CalcCircle(pt1, pt2, pt3);
             }
-            else if (IsPerpendicular(pt1, pt3, pt2) == false)
+            else if (!IsPerpendicular(pt1, pt3, pt2))
             {
                 newRect = CalcCircle(pt1, pt3, pt2);
             }
-            else if (IsPerpendicular(pt2, pt1, pt3) == false)
+            else if (!IsPerpendicular(pt2, pt1, pt3))
             {
                 newRect = CalcCircle(pt2, pt1, pt3);
             }
-            else if (IsPerpendicular(pt2, pt3, pt1) == false)
+            else if (!IsPerpendicular(pt2, pt3, pt1))
             {
                 newRect = CalcCircle(pt2, pt3, pt1);
             }
-            else if (IsPerpendicular(pt3, pt2, pt1) == false)
+            else if (!IsPerpendicular(pt3, pt2, pt1))
             {
                 newRect = CalcCircle(pt3, pt2, pt1);
             }
-            else if (IsPerpendicular(pt3, pt1, pt2) == false)
+            else if (!IsPerpendicular(pt3, pt1, pt2))
             {
                 newRect = CalcCircle(pt3, pt1, pt2);
             }

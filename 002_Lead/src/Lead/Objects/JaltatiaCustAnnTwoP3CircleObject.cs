@@ -315,28 +315,28 @@ namespace Lead.Objects
         protected AnnRectangle GetEllipseRectangle(PointF pt1, PointF pt2, PointF pt3)
         {
             AnnRectangle ellipseRect = new AnnRectangle();
-            if (IsPerpendicular(pt1, pt2, pt3) == false)
+            if (!IsPerpendicular(pt1, pt2, pt3))
             {
                 ellipseRect = CalcCircle(pt1, pt2, pt3);
 
             }
-            else if (IsPerpendicular(pt1, pt3, pt2) == false)
+            else if (!IsPerpendicular(pt1, pt3, pt2))
             {
                 ellipseRect = CalcCircle(pt1, pt3, pt2);
             }
-            else if (IsPerpendicular(pt2, pt1, pt3) == false)
+            else if (!IsPerpendicular(pt2, pt1, pt3))
             {
                 ellipseRect = CalcCircle(pt2, pt1, pt3);
             }
-            else if (IsPerpendicular(pt2, pt3, pt1) == false)
+            else if (!IsPerpendicular(pt2, pt3, pt1))
             {
                 ellipseRect = CalcCircle(pt2, pt3, pt1);
             }
-            else if (IsPerpendicular(pt3, pt2, pt1) == false)
+            else if (!IsPerpendicular(pt3, pt2, pt1))
             {
                 ellipseRect = CalcCircle(pt3, pt2, pt1);
             }
-            else if (IsPerpendicular(pt3, pt1, pt2) == false)
+            else if (!IsPerpendicular(pt3, pt1, pt2))
             {
                 ellipseRect = CalcCircle(pt3, pt1, pt2);
             }

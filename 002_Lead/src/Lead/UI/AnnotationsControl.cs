@@ -244,7 +244,7 @@ namespace Lead.UI
             {
                 base.Text = value;
                 // Sanity
-                if (!(_textChangedHandler == null))
+                if (_textChangedHandler != null)
                     _textChangedHandler(this, new EventArgs());
             }
         }
@@ -479,7 +479,7 @@ namespace Lead.UI
             }
             set
             {
-                if ( !( null==Automation ) )
+                if (Automation != null)
                 {
                     Automation.Active = value;
                 }

@@ -28,7 +28,7 @@ namespace Insight.Objects.Lead
             if (EditObject is AnnTextObject)
             {
                 AnnTextObject annObj = EditObject as AnnTextObject;
-                if (doubleClick == true)
+                if (doubleClick)
                 {
                     doubleClick = false;
                     if (EditObject is AnnTextObject)
