@@ -100,7 +100,7 @@ namespace Insight
 
         public static string Version()
         {
-            string s = Application.ProductVersion.ToString();
+            string s = Application.ProductVersion;
             while (s.EndsWith(".0"))
                 s = s.Remove(s.LastIndexOf(".0"), ".0".Length);
             return s;

@@ -415,8 +415,8 @@ namespace Lead
             // the subject ends in a single space.
             for (int a = 0; a < fileNames.Count; a++)
             {
-                myMapi.AddAttachment(fileNames[a].ToString());
-                fileNamesHumanReadable += Path.GetFileName(fileNames[a].ToString());
+                myMapi.AddAttachment(fileNames[a]);
+                fileNamesHumanReadable += Path.GetFileName(fileNames[a]);
                 if (a<fileNames.Count-1)
                 {
                     fileNamesHumanReadable += ", ";

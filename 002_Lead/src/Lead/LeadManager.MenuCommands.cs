@@ -36,7 +36,7 @@ namespace Lead
             dlg.TagFormat = _tagFormat;
             // The stored settings change only when the user clicks OK. The commands are refreshed
             // either way.
-            if (dlg.ShowDialog((IWin32Window)_mainWindow) == DialogResult.OK)
+            if (dlg.ShowDialog(_mainWindow) == DialogResult.OK)
             {
                 _saveFormat = dlg.SaveFormat;
                 _tiffTags = dlg.TiffTags;
@@ -59,7 +59,7 @@ namespace Lead
                 }
                 catch (Exception ex)
                 {
-                    Messager.ShowError((IWin32Window)_mainWindow, ex);
+                    Messager.ShowError(_mainWindow, ex);
                 }
             }
         }
@@ -70,7 +70,7 @@ namespace Lead
         public void PrintWithPrinterSelecting()
         {
             PrintDialog dlg = new PrintDialog();
-            if (dlg.ShowDialog((IWin32Window)_mainWindow) == DialogResult.OK)
+            if (dlg.ShowDialog(_mainWindow) == DialogResult.OK)
             {
                 // The chosen printer settings stay on the shared print document, so later prints
                 // without the dialog use the same printer.
@@ -93,13 +93,13 @@ namespace Lead
                     // mono's preview leaves its own controller on the document, and Print would
                     // then only draw another preview
                     PrintController controller = _printDocument.PrintController;
-                    dlg.ShowDialog((IWin32Window)_mainWindow);
+                    dlg.ShowDialog(_mainWindow);
                     _printDocument.PrintController = controller;
                     dlg.Dispose();
                 }
                 catch (Exception ex)
                 {
-                    Messager.ShowError((IWin32Window)_mainWindow, ex);
+                    Messager.ShowError(_mainWindow, ex);
                 }
             }
         }
@@ -119,7 +119,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
             finally
             {
@@ -139,7 +139,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
             finally
             {
@@ -163,7 +163,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
             finally
             {
@@ -186,7 +186,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
             finally
             {
@@ -206,7 +206,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
             finally
             {
@@ -226,13 +226,13 @@ namespace Lead
                 // When a floater image exists, it goes to the system clipboard as a DIB with
                 // palette and region. The selected annotations are not copied in that case.
                 if (ctrl.Viewer.FloaterImage != null)
-                    RasterClipboard.Copy((IWin32Window)_mainWindow, ctrl.Viewer.FloaterImage, RasterClipboardCopyFlags.Empty | RasterClipboardCopyFlags.Dib | RasterClipboardCopyFlags.Palette | RasterClipboardCopyFlags.Region);
+                    RasterClipboard.Copy(_mainWindow, ctrl.Viewer.FloaterImage, RasterClipboardCopyFlags.Empty | RasterClipboardCopyFlags.Dib | RasterClipboardCopyFlags.Palette | RasterClipboardCopyFlags.Region);
                 else
                     ctrl.Automation.Copy();
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
             finally
             {
@@ -387,7 +387,7 @@ namespace Lead
                                 dlg.MaximumValue = (int)(_maximumScaleFactor * 100);
                                 // If the dialog is cancelled, newscalefactor keeps the current
                                 // scale, so the viewer is not touched.
-                                if (dlg.ShowDialog((IWin32Window)_mainWindow) == DialogResult.OK)
+                                if (dlg.ShowDialog(_mainWindow) == DialogResult.OK)
                                     newscalefactor = dlg.Value / 100f;
                                 dlg.Dispose();
                                 break;
@@ -479,7 +479,7 @@ namespace Lead
                                  if (annCtrl != null)
                                      annCtrl.Viewer.PaintProperties = _paintProperties;
                              };
-            dlg.ShowDialog((IWin32Window)_mainWindow);
+            dlg.ShowDialog(_mainWindow);
 
             _mainWindow.UpdateCommands();
         }
@@ -535,7 +535,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
 
             _mainWindow.UpdateCommands();
@@ -655,7 +655,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
             _mainWindow.UpdateCommands();
         }
@@ -877,7 +877,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
 
             _mainWindow.UpdateCommands();
@@ -923,7 +923,7 @@ namespace Lead
             }
             catch (Exception ex)
             {
-                Messager.ShowError((IWin32Window)_mainWindow, ex);
+                Messager.ShowError(_mainWindow, ex);
             }
 
             _mainWindow.UpdateCommands();

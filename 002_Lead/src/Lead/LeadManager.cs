@@ -342,7 +342,7 @@ namespace Lead
           // Cast the annObject to a JaltatiaCustAnnP3CircleObject:
           JaltatiaCustAnnP3CircleObject customObj = (JaltatiaCustAnnP3CircleObject)annObject;
           // Change JaltatiaCustAnnP3CircleObject's Dpi to the new resolution:
-          customObj.DpiX = ((JaltatiaCustAnnP3CircleObject)annObject).DpiY = newDpi;
+          customObj.DpiX = customObj.DpiY = newDpi;
         }
 
         // Check if the current object from type JaltatiaCustAnnTwoP3CircleObject:
@@ -351,7 +351,7 @@ namespace Lead
           // Cast the annObject to a JaltatiaCustAnnTwoP3CircleObject:
           JaltatiaCustAnnTwoP3CircleObject customObj = (JaltatiaCustAnnTwoP3CircleObject)annObject;
           // Change JaltatiaCustAnnTwoP3CircleObject's Dpi to the new resolution:
-          customObj.DpiX = ((JaltatiaCustAnnTwoP3CircleObject)annObject).DpiY = newDpi;
+          customObj.DpiX = customObj.DpiY = newDpi;
         }
 
         // Check if the current object from type JaltatiaCustAnnPointLineObject:
@@ -360,7 +360,7 @@ namespace Lead
           // Cast the annObject to a JaltatiaCustAnnPointLineObject:
           JaltatiaCustAnnPointLineObject customObj = (JaltatiaCustAnnPointLineObject)annObject;
           // Change JaltatiaCustAnnPointLineObject's Dpi to the new resolution:
-          customObj.DpiX = ((JaltatiaCustAnnPointLineObject)annObject).DpiY = newDpi;
+          customObj.DpiX = customObj.DpiY = newDpi;
         }
 
         // Check if the current object from type JaltatiaCustAnnEllipseObject:
@@ -369,7 +369,7 @@ namespace Lead
           // Cast the annObject to a JaltatiaCustAnnEllipseObject:
           JaltatiaCustAnnEllipseObject customObj = (JaltatiaCustAnnEllipseObject)annObject;
           // Change JaltatiaCustAnnEllipseObject's Dpi to the new resolution:
-          customObj.DpiX = ((JaltatiaCustAnnEllipseObject)annObject).DpiY = newDpi;
+          customObj.DpiX = customObj.DpiY = newDpi;
         }
 
         // Check if the current object from type AnnPolyRulerObject:
@@ -378,7 +378,7 @@ namespace Lead
           // Cast the annObject to a AnnPolyRulerObject:
           AnnPolyRulerObject polyRuler = (AnnPolyRulerObject)annObject;
           // Change AnnPolyRulerObject's Dpi to the new resolution:
-          polyRuler.DpiX = ((AnnPolyRulerObject)annObject).DpiY = newDpi;
+          polyRuler.DpiX = polyRuler.DpiY = newDpi;
         }
 
         // Check if the current object from type AnnRulerObject or a descendant of AnnRulerObject:
@@ -387,7 +387,7 @@ namespace Lead
           // Cast the annObject to a AnnRulerObject:
           AnnRulerObject ruler = (AnnRulerObject)annObject;
           // Change AnnRulerObject's Dpi to the new resolution:
-          ruler.DpiX = ((AnnRulerObject)annObject).DpiY = newDpi;
+          ruler.DpiX = ruler.DpiY = newDpi;
         }
 
         // Check if the current object type is AnnGroupObject
@@ -730,7 +730,7 @@ namespace Lead
         // setup convertor
         AnnUnitConverter convertor = new AnnUnitConverter((float)iDpi, (float)iDpi);
         fPerimeter = convertor.ConvertHorizontal(per, AnnUnit.Inch, (AnnUnit)iUnit);
-        sPerimeterUnit = getTagStrUnit((int)iUnit, false);
+        sPerimeterUnit = getTagStrUnit(iUnit, false);
 
         // The converter works only on lengths, so the area is converted as the side of a square
         // and then squared again. For example, 1 square inch becomes 1 inch, then 25.4 mm, then
@@ -738,7 +738,7 @@ namespace Lead
         double metre = Math.Sqrt(area);
         metre = convertor.ConvertHorizontal((float)metre, AnnUnit.Inch, (AnnUnit)iUnit);
         fArea = metre * metre;
-        sAreaUnit = getTagStrUnit((int)iUnit, true);
+        sAreaUnit = getTagStrUnit(iUnit, true);
 
         return true;
       }

@@ -348,8 +348,8 @@ namespace Lead.Objects
                 // 10, top 20 and width 40 gives ends (10,40) and (50,40), so the ruler measures
                 // the diameter.
                 Debug.WriteLine("left = " + newRect.Left + ", ua = " + _ruler.UnitAbbreviation);
-                ((AnnLineObject)_ruler).StartPoint = annTransformer.PointToPhysical(new AnnPoint(newRect.Left, newRect.Top + newRect.Height / 2));
-                ((AnnLineObject)_ruler).EndPoint = annTransformer.PointToPhysical(new AnnPoint(newRect.Left + newRect.Width, newRect.Top + newRect.Height / 2));
+                _ruler.StartPoint = annTransformer.PointToPhysical(new AnnPoint(newRect.Left, newRect.Top + newRect.Height / 2));
+                _ruler.EndPoint = annTransformer.PointToPhysical(new AnnPoint(newRect.Left + newRect.Width, newRect.Top + newRect.Height / 2));
                 // Pen and font are pushed again on every draw, so the ruler always matches the
                 // circle.
                 _ruler.Pen = Pen;

@@ -108,7 +108,7 @@ namespace Lead.Objects
             {
                 float widthInInches = BoundingRectangle.ConvertedWidth(UnitConverter, MeasurementUnit)/2;
                 float heightInInches = BoundingRectangle.ConvertedHeight(UnitConverter, MeasurementUnit)/2;
-                float area = (float)((float)widthInInches * (float)heightInInches * Math.PI);
+                float area = (float)(widthInInches * heightInInches * Math.PI);
                 return area;
             }
         }
