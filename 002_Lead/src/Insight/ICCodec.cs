@@ -105,9 +105,6 @@ namespace Insight
         /// </summary>
         public static List<INFO_T> refreshListCodec(int biWidth, int biHeight, int biBitCount)
         {
-            string sName = string.Empty;
-            string sDescription = string.Empty;
-            string sDriver = string.Empty;
             int biCompression = 0;
             listCodec = getCodecList(biWidth, biHeight, biBitCount, biCompression, false);
 
@@ -186,7 +183,6 @@ namespace Insight
             string sName = string.Empty;
             string sDescription = string.Empty;
             string sDriver = string.Empty;
-            int mfccHandler = 0;
             int index = 0;
 
             int hr = 1;

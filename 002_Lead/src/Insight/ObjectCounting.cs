@@ -191,7 +191,7 @@ namespace Insight
             ulong m00 = 0;
             ulong m01 = 0, m10 = 0, m11 = 0, m02 = 0, m20 = 0;
 
-            ulong xc = 0, yc = 0, mx = 0, my = 0, mxy = 0;
+            ulong mx = 0, my = 0, mxy = 0;
 
 
             bool touchBorder = false;

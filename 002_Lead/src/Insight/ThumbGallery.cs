@@ -1213,8 +1213,7 @@ namespace Insight
          // a protected gallery shows this item disabled.
          buttonItemSaveImageToThisGallery.Visible = bCanBeSaved;
          buttonItemOpenImage.Text = localizedString2("ThumbBtnOpenText", "Open") + " " + hoveredFileName;
-         bool tb1 = (hoveredFileName != string.Empty);
-         buttonItemOpenImage.Visible = tb1;
+         buttonItemOpenImage.Visible = (hoveredFileName != string.Empty);
          buttonItemSend.Text = localizedString2("ThumbBtnSendText", "Send") + " " + hoveredFileName;
          buttonItemSend.Visible = (hoveredFileName != string.Empty);
          buttonItemDelete.Text = localizedString2("ThumbBtnDeleteText", "Delete") + " " + hoveredFileName;

@@ -537,7 +537,7 @@ namespace Lead
                            AnnFont sfont = obj.NameFont;
                            isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Bold) == System.Drawing.FontStyle.Bold);
                         }
-                        catch (System.Exception exp)
+                        catch (System.Exception)
                         {
                            //Don't tell me about it
                         }
@@ -562,7 +562,7 @@ namespace Lead
                            AnnFont sfont = obj.NameFont;
                            isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Italic) == System.Drawing.FontStyle.Italic);
                         }
-                        catch (System.Exception exp)
+                        catch (System.Exception)
                         {
                            //Don't tell me about it
                         }
@@ -587,7 +587,7 @@ namespace Lead
                            AnnFont sfont = obj.NameFont;
                            isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Underline) == System.Drawing.FontStyle.Underline);
                         }
-                        catch (System.Exception exp)
+                        catch (System.Exception)
                         {
                            //Don't tell me about it
                         }
@@ -612,7 +612,7 @@ namespace Lead
                            AnnFont sfont = obj.NameFont;
                            isChecked = ((obj.NameFont.Style & System.Drawing.FontStyle.Strikeout) == System.Drawing.FontStyle.Strikeout);
                         }
-                        catch (System.Exception exp)
+                        catch (System.Exception)
                         {
                            //Don't tell me about it
                         }
@@ -996,8 +996,7 @@ namespace Lead
 
         public Lead.UI.AnnotationsControl getActiveAnnotationsControl()
         {
-            UI.AnnotationsControl annControl = this.ActiveAnnotationsControl;
-            return annControl;
+            return this.ActiveAnnotationsControl;
         }
    }
 }

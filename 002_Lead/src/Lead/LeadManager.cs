@@ -177,10 +177,7 @@ namespace Lead
 
     public ExtraInfo getExtraInfo()
     {
-      ExtraInfo extraInfo = new ExtraInfo();
-      // The new ExtraInfo is discarded. The caller gets the control's own instance, not a copy.
-      extraInfo = ActiveAnnotationsControl.ExtraInfo;
-      return extraInfo;
+      return ActiveAnnotationsControl.ExtraInfo;
     }
 
     public int getHeight()
@@ -685,7 +682,6 @@ namespace Lead
       if (annObj is AnnPolylineObject)
       {
         int iUnit = getTagUnit(((AnnPolylineObject)annObj).Tag);
-        int iPoints = ((AnnPolylineObject)annObj).Points.Count;
         long nCount = ((AnnPolylineObject)annObj).Points.Count;
         float area = 0f;
         float per = 0;
@@ -810,7 +806,6 @@ namespace Lead
           {
             ((AnnPolylineObject)annObj).Name += _resourceManager.GetString("LeadManager_MeasPerimeterIs") + sPerimeter + sPerimeterUnit;
           }
-          string s1 = ((AnnPolylineObject)annObj).Name;
           return true;
         }
       }
@@ -843,8 +838,6 @@ namespace Lead
     {
       // Any exception during the save returns false. In that case the image is not closed and the
       // commands are not refreshed.
-      int jpegQualityFactor = getQualityFactor(starRatingFactor);
-
       AnnotationsControl annotationControl = ActiveAnnotationsControl;
       // A live camera frame is never saved.
       if (annotationControl.ImageSource == ImageSource.CameraLive)

@@ -605,9 +605,7 @@ namespace Lead.UI
         /// </summary>
         public RasterImage getImage()
         {
-            RasterImage image = null;
-            image = _viewer.Image;
-            return image;
+            return _viewer.Image;
         }
 
         public static string compactPathEx(string fullPath, int charCnt)
