@@ -317,7 +317,7 @@ namespace Lead.Tests
             string compact = ApplicationEnvironment.compactPath(longPath);
             Assert.True(compact.Length <= 22, compact);
             Assert.EndsWith("/picture.jpg", compact);
-            Assert.Equal(30, ApplicationEnvironment.compactPathEx2("/a/b.jpg", 30).Length);
+            Assert.Equal(30, ApplicationEnvironment.compactPathExPadded("/a/b.jpg", 30).Length);
         }
     }
 }

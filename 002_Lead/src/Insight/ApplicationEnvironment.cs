@@ -159,7 +159,7 @@ namespace Insight
             return fullPath;
         }
 
-        public static String compactPathEx2(String fullPath, int charCnt)
+        public static String compactPathExPadded(String fullPath, int charCnt)
         {
             string s;
 

@@ -176,8 +176,8 @@ namespace Insight
         /// </summary>
         public static List<INFO_T> getCodecList(int biWidth, int biHeight, int biBitCount, int biCompression, bool debugOn )
         {
-            INFO_T mlist;
-            mlist = new INFO_T();
+            INFO_T codecInfo;
+            codecInfo = new INFO_T();
 
             List<INFO_T> list = new List<INFO_T>();
             string sName = string.Empty;
@@ -195,12 +195,12 @@ namespace Insight
                 if (bResult)
                 {
                     // hr holds the handler code from the out parameter, not a status code.
-                    mlist.fccHandler = hr;
-                    mlist.Name = sName;
-                    mlist.Description = sDescription;
-                    mlist.Driver = sDriver;
-                    mlist.index = index - 1;
-                    list.Add(mlist);
+                    codecInfo.fccHandler = hr;
+                    codecInfo.Name = sName;
+                    codecInfo.Description = sDescription;
+                    codecInfo.Driver = sDriver;
+                    codecInfo.index = index - 1;
+                    list.Add(codecInfo);
                 }
 
                 bResult = GetIcInfo(index, biWidth, biHeight, biBitCount, biCompression, out hr, out sName, out sDescription, out sDriver, debugOn);

@@ -67,7 +67,7 @@ namespace Lead
         /// <summary>
         /// Set while Polygon or Freehand is the current tool.
         /// </summary>
-        private bool isSemiCustomAnnOject;
+        private bool isSemiCustomAnnObject;
 
         // Layout of AnnObject.Tag for polygons: bits 0-3 decimals, bits 4-7 unit, then the flags.
         private readonly int tagNibbleMask = 0x0f;
@@ -346,7 +346,7 @@ namespace Lead
         /// </summary>
         private void Objects_ItemAdded(object sender, RasterCollectionEventArgs<AnnObject> e)
         {
-            if (!isSemiCustomAnnOject && e.Item is AnnPolylineObject && (e.Item.Tag & tagInitDone) == 0)
+            if (!isSemiCustomAnnObject && e.Item is AnnPolylineObject && (e.Item.Tag & tagInitDone) == 0)
                 e.Item.Tag = setTagDecimals(setTagUnit(e.Item.Tag | tagInitDone, (int)_unit), DefaultDecimals);
         }
 

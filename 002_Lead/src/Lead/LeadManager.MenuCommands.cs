@@ -762,7 +762,7 @@ namespace Lead
         {
             // The flag is cleared first, so only Polygon and Freehand leave it set. An unknown
             // tool name clears the flag but keeps the previous object id.
-            isSemiCustomAnnOject = false;
+            isSemiCustomAnnObject = false;
             switch (currObj)
             {
                 case "Select":
@@ -799,11 +799,11 @@ namespace Lead
                     _automationManager.CurrentObjectId = 1004;
                     break;
                 case "Polygon":
-                    isSemiCustomAnnOject = true;
+                    isSemiCustomAnnObject = true;
                     _automationManager.CurrentObjectId = -6;
                     break;
                 case "Freehand":
-                    isSemiCustomAnnOject = true;
+                    isSemiCustomAnnObject = true;
                     _automationManager.CurrentObjectId = -10;
                     break;
                 case "Protractor":

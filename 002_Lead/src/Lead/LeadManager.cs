@@ -955,8 +955,8 @@ namespace Lead
         {
           String fileName = this.superSaver.FileName;
           RasterImageFormat format = this.superSaver.Format;
-          int decimalFactor = this.superSaver.QualityFactor;
-          _mainWindow.saveThere(fileName, format, decimalFactor, saveAnnotations, saveExtraInfo);
+          int qualityFactor = this.superSaver.QualityFactor;
+          _mainWindow.saveThere(fileName, format, qualityFactor, saveAnnotations, saveExtraInfo);
 
           // Returns the chosen folder. A cancelled dialog or any exception returns an empty
           // string.

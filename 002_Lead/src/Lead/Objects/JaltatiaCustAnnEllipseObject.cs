@@ -70,27 +70,27 @@ namespace Lead.Objects
                         // Builds a format such as "{0:0.##}" for precision 2, so 3.14159 prints as
                         // "3.14" and trailing zeros are dropped. Precision 0 gives "{0:0.}", a
                         // whole number.
-                        string tmp = "{0:0.";
+                        string areaFormat = "{0:0.";
                         for (int i = 0; i != _precision; ++i)
                         {
-                            tmp+= "#";
+                            areaFormat+= "#";
                         }
-                        tmp += "}";
+                        areaFormat += "}";
 
-                        string tmp2 = string.Format(tmp, area);
-                            tmp2 += UnitAbbreviation;
-                            tmp2 = LeadManager.Manager.localizedString2("LeadManager_MeasAreaIs", "a:") + tmp2;
+                        string areaText = string.Format(areaFormat, area);
+                            areaText += UnitAbbreviation;
+                            areaText = LeadManager.Manager.localizedString2("LeadManager_MeasAreaIs", "a:") + areaText;
                         // The label rectangle is remembered so InvalidRectangle can include it and
                         // the old text gets repainted.
-                        _textInvalidRec.Width = graphics.MeasureString(tmp2 + 50, font).Width;
-                        _textInvalidRec.Height = graphics.MeasureString(tmp2, font).Height;
+                        _textInvalidRec.Width = graphics.MeasureString(areaText + 50, font).Width;
+                        _textInvalidRec.Height = graphics.MeasureString(areaText, font).Height;
                         // Centres the label on the ellipse bounds.
                         _textInvalidRec.X = Bounds.X + Bounds.Width / 2 - _textInvalidRec.Width / 2;
                         _textInvalidRec.Y = Bounds.Y + Bounds.Height / 2 - _textInvalidRec.Height / 2;
                         // The text is drawn in the pen colour, not TextColor.
                         using (Brush brush = new SolidBrush(Pen.Color))
                         {
-                            graphics.DrawString(tmp2, font, brush, _textInvalidRec, sf);
+                            graphics.DrawString(areaText, font, brush, _textInvalidRec, sf);
                         }
                     }
                 }
@@ -106,9 +106,9 @@ namespace Lead.Objects
         {
             get
             {
-                float widthInInches = BoundingRectangle.ConvertedWidth(UnitConverter, MeasurementUnit)/2;
-                float heightInInches = BoundingRectangle.ConvertedHeight(UnitConverter, MeasurementUnit)/2;
-                float area = (float)(widthInInches * heightInInches * Math.PI);
+                float halfWidth = BoundingRectangle.ConvertedWidth(UnitConverter, MeasurementUnit)/2;
+                float halfHeight = BoundingRectangle.ConvertedHeight(UnitConverter, MeasurementUnit)/2;
+                float area = (float)(halfWidth * halfHeight * Math.PI);
                 return area;
             }
         }
