@@ -769,7 +769,7 @@ namespace Lead
                     // These ids are passed straight to the automation manager. Negative values and
                     // values from 1000 up are both used, and an id must match what the manager has
                     // registered.
-                    _automationManager.CurrentObjectId = -1;
+                    _automationManager.CurrentObjectId = AnnAutomationManager.SelectObjectId;
                     break;
                 case "Pointer":
                     _automationManager.CurrentObjectId = -9;
@@ -796,7 +796,7 @@ namespace Lead
                     _automationManager.CurrentObjectId = -12;
                     break;
                 case "Ellipse":
-                    _automationManager.CurrentObjectId = 1004;
+                    _automationManager.CurrentObjectId = (int)CustomObjects.Ellipse;
                     break;
                 case "Polygon":
                     isSemiCustomAnnObject = true;
@@ -816,16 +816,16 @@ namespace Lead
                     _automationManager.CurrentObjectId = -23;
                     break;
                 case "P3Circle":
-                    _automationManager.CurrentObjectId = 1000;
+                    _automationManager.CurrentObjectId = (int)CustomObjects.P3Circle;
                     break;
                 case "TwoP3Circle":
-                    _automationManager.CurrentObjectId = 1001;
+                    _automationManager.CurrentObjectId = (int)CustomObjects.TwoP3Circle;
                     break;
                 case "PointLine":
-                    _automationManager.CurrentObjectId = 1002;
+                    _automationManager.CurrentObjectId = (int)CustomObjects.PointLine;
                     break;
                 case "TwoLine":
-                    _automationManager.CurrentObjectId = 1003;
+                    _automationManager.CurrentObjectId = (int)CustomObjects.TwoLine;
                     break;
 
             }
