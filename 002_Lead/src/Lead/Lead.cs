@@ -729,9 +729,8 @@ namespace Lead
         public void Crop()
         {
             AnnotationsControl tab = ActiveAnnotationsControl;
-            // Records whether a region or a visible floater existed before cropping. The crop acts
-            // on one of them only: the region takes precedence.
-            bool isImageModified = tab.Viewer.Image.HasRegion || ((tab.Viewer.FloaterImage != null) && tab.Viewer.FloaterVisible);
+            // The crop acts on a region or a visible floater, only one of them: the region takes
+            // precedence.
             if (tab.Viewer.Image.HasRegion)
             {
                 // The image is cut to the region's bounds, and the region is dropped with the rest.
@@ -952,7 +951,7 @@ namespace Lead
         /// </summary>
         public bool forceColor(System.Drawing.Color newColor)
         {
-            RasterImage image = (RasterImage)ActiveAnnotationsControl.Viewer.Image;
+            RasterImage image = ActiveAnnotationsControl.Viewer.Image;
             if (null == image)
             {
                 return false;

@@ -49,7 +49,6 @@ namespace Insight.Objects.Lead
                         txt.BorderStyle = BorderStyle.None;
                         txt.Multiline = true;
                         AnnRectangle rect = annObj.Bounds;
-                        Int32 zoomPercent = e.X;
                         AnnTransformer annotationTransformer = new AnnTransformer(Container.UnitConverter, annObj.Transform);
                         rect = annotationTransformer.RectangleToPhysical(rect);
                         float scale = (float)view.ScaleFactor;
@@ -96,10 +95,9 @@ namespace Insight.Objects.Lead
         {
             // Returns false after only arming the flag, so the edit starts on the following
             // mouse-up.
-            Boolean bRet = false;
             doubleClick = true;
 
-            return bRet;
+            return false;
         }
     }
 }
