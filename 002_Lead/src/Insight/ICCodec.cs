@@ -185,17 +185,16 @@ namespace Insight
             string sDriver = string.Empty;
             int index = 0;
 
-            int hr = 1;
+            int handler = 1;
             bool bResult = false;
 
-            while (hr != 0)
+            while (handler != 0)
             {
                 // Stores the result of the previous pass, so the final zero-handler query is never
                 // added to the list. index has already moved one past the index that was queried.
                 if (bResult)
                 {
-                    // hr holds the handler code from the out parameter, not a status code.
-                    codecInfo.fccHandler = hr;
+                    codecInfo.fccHandler = handler;
                     codecInfo.Name = sName;
                     codecInfo.Description = sDescription;
                     codecInfo.Driver = sDriver;
@@ -203,7 +202,7 @@ namespace Insight
                     list.Add(codecInfo);
                 }
 
-                bResult = GetIcInfo(index, biWidth, biHeight, biBitCount, biCompression, out hr, out sName, out sDescription, out sDriver, debugOn);
+                bResult = GetIcInfo(index, biWidth, biHeight, biBitCount, biCompression, out handler, out sName, out sDescription, out sDriver, debugOn);
                 index++;
             }
 

@@ -515,13 +515,13 @@ namespace Insight
          {
             // add to the end of the page
 
-            RasterImageListItem li1 = new RasterImageListItem();
+            RasterImageListItem item = new RasterImageListItem();
             
-            li1.Image = thisBrowser.Codecs.Load(FullPath);
-            li1.Text = Path.GetFileName(FullPath);
-            li1.FileName = FullPath;
-            thisBrowser.Items.Add(li1);
-            int index = thisBrowser.Items.IndexOf(li1);
+            item.Image = thisBrowser.Codecs.Load(FullPath);
+            item.Text = Path.GetFileName(FullPath);
+            item.FileName = FullPath;
+            thisBrowser.Items.Add(item);
+            int index = thisBrowser.Items.IndexOf(item);
          }
          catch (Exception ex)
          {
@@ -708,8 +708,8 @@ namespace Insight
          // A new file name has been saved in the current viewer file
          // get the new active file name
          string newFileName = e.FullPath;
-         delegateAdd dac = new delegateAdd(Add);
-         thisBrowser.Invoke(dac, new object[] { newFileName });
+         delegateAdd add = new delegateAdd(Add);
+         thisBrowser.Invoke(add, new object[] { newFileName });
          return;
       }
 
@@ -721,8 +721,8 @@ namespace Insight
       {
          // get deleted file
          string newFileName = e.FullPath;
-         delegateDelete ddc = new delegateDelete(FileDeleted);
-         thisBrowser.Invoke(ddc, new object[] { newFileName });
+         delegateDelete delete = new delegateDelete(FileDeleted);
+         thisBrowser.Invoke(delete, new object[] { newFileName });
          return;
       }
 
@@ -744,8 +744,8 @@ namespace Insight
       {
          if (Keys.Delete == e.KeyCode)
          {
-            delegateDeleteSelected drc = new delegateDeleteSelected(DeleteSelected);
-            drc();
+            delegateDeleteSelected deleteSelected = new delegateDeleteSelected(DeleteSelected);
+            deleteSelected();
          }
       }
 
