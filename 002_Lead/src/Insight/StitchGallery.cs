@@ -149,7 +149,7 @@ namespace Insight {
 				int index = thisBrowser.Items.IndexOf(item);
 			}
 			catch (Exception ex) {
-				string s = ex.Message.ToString();
+				string s = ex.Message;
 			}
 		}
 
@@ -175,8 +175,7 @@ namespace Insight {
 			fbBrowser.Description = localizedString2("MainForm_buttonItemFastSaveLocation", "Select Directory");
 			fbBrowser.ShowNewFolderButton = true;
 			if (currentFolder == null) {
-				string s = Leadtools.Demos.DemosGlobal.ImagesFolder;
-				fbBrowser.SelectedPath = s;
+				fbBrowser.SelectedPath = Leadtools.Demos.DemosGlobal.ImagesFolder;
 			}
 			else
 				fbBrowser.SelectedPath = currentFolder;

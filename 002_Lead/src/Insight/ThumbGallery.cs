@@ -525,7 +525,7 @@ namespace Insight
          }
          catch (Exception ex)
          {
-            string msg = ex.Message.ToString();
+            string msg = ex.Message;
          }
       }
 
