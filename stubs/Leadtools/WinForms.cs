@@ -112,7 +112,8 @@ namespace Leadtools.WinForms
         }
         private void Image_Changed(object sender, RasterImageChangedEventArgs e) { DropCache(); UpdateView(); }
         private void DropCache() { if (_cache != null) { _cache.Dispose(); _cache = null; } }
-        internal Bitmap Bitmap { get { if (_cache == null && _image != null) _cache = _image.ToBitmap(); return _cache; } }
+        // a 32-bit copy: libgdiplus leaves the double buffer blank when a 24-bit bitmap covers it all at 1:1
+        internal Bitmap Bitmap { get { if (_cache == null && _image != null) using (Bitmap b = _image.ToBitmap()) _cache = new Bitmap(b); return _cache; } }
 
         public double ScaleFactor
         {
